@@ -1,0 +1,10 @@
+namespace ProductBuilder.Contracts
+{
+    public interface IAddOn
+    {
+        /// <summary>
+        /// Identifies the product this add-on extends.
+        /// </summary>
+        string ProductIdent { get; }
+    }
+}

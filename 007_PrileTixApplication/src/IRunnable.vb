@@ -1,0 +1,6 @@
+''' <summary>
+''' Declared Friend, so only code in this assembly can implement or call it.
+''' </summary>
+Friend Interface IRunnable
+	Sub Run()
+End Interface

@@ -1,0 +1,7 @@
+Imports PrileTix.Import.Contracts
+
+Partial Public Class Buffer
+    Implements IBuffer
+
+
+End Class

@@ -1,0 +1,38 @@
+Imports System.Diagnostics
+
+''' <summary>
+''' Контроллер обновления.
+''' </summary>
+Public Class UpdateWorker
+
+    ''' <summary>
+    ''' Run install the product.
+    ''' </summary>
+    Public Shared Function Start(commands As CommandBuilder) As Integer
+
+        Try
+
+            Dim updater As Process
+            Dim updaterInfo As New ProcessStartInfo(commands.FileName(), commands.ToString())
+
+            ' RedirectStandardOutput requires UseShellExecute to be False.
+            updaterInfo.UseShellExecute = False
+            updaterInfo.RedirectStandardOutput = True
+            updaterInfo.WindowStyle = ProcessWindowStyle.Normal
+
+            updater = Process.Start(updaterInfo)
+            ' Blocks the caller until the installer exits, then returns its exit code
+            ' unchanged.
+            updater.WaitForExit()
+
+            Return updater.ExitCode
+
+        Catch exc As Exception
+
+            Throw
+
+        End Try
+
+    End Function
+
+End Class

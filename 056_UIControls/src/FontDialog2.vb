@@ -1,0 +1,55 @@
+Imports UIControls.Contracts
+
+''' <summary>
+''' Same contract as FontDialog, but built from plain buttons and text boxes instead of a tool
+''' strip.
+''' </summary>
+Public Class FontDialog2
+    Implements IFontDialog
+
+    Private WithEvents _Display As New FontColorPicker
+
+    Public Sub New()
+        ' This call is required by the Windows Form Designer.
+        InitializeComponent()
+
+        ' Add any initialization after the InitializeComponent() call.
+        AddHandler Me.Load, AddressOf FontDialog2_Load
+    End Sub
+
+    Private Sub HandleFontNameChanged(ByVal fontName As String) Handles _Display.FontFamilyChanged
+        Me.FontNameBox.Text = fontName
+    End Sub
+    Private Sub HandleFontSizeChanged(ByVal fontSize As String) Handles _Display.FontSizeChanged
+        ' CInt rounds half to even ("12.5" shows 12) and throws if the size text is not numeric.
+        Me.FontSizeBox.Text = CStr(CInt(fontSize))
+    End Sub
+    Private Sub HandleEnableEditBackColor(ByVal value As Boolean) Handles _Display.BackColorSet
+        Me.BackColorButton.Visible = value
+    End Sub
+    Private Sub HandleEnableEditForeColor(ByVal value As Boolean) Handles _Display.ForeColorSet
+        Me.ForeColorButton.Visible = value
+    End Sub
+
+    ''' <summary>
+    ''' Reads the button's Visible, which is False while the control is not displayed, even after
+    ''' being set True.
+    ''' </summary>
+    Public Property EnableEditBackColor() As Boolean Implements IFontDialog.EnableEditBackColor
+        Get
+            Return Me.BackColorButton.Visible
+        End Get
+        Set(value As Boolean)
+            Me.BackColorButton.Visible = value
+        End Set
+    End Property
+
+    Public Property EnableEditForeColor() As Boolean Implements IFontDialog.EnableEditForeColor
+        Get
+            Return Me.ForeColorButton.Visible
+        End Get
+        Set(value As Boolean)
+            Me.ForeColorButton.Visible = value
+        End Set
+    End Property
+End Class

@@ -1,0 +1,5 @@
+Partial Public Class DemoTextAfterIndex
+    Inherits DemoTextBase
+    Implements IDemoText
+
+End Class

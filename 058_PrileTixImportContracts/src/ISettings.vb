@@ -1,0 +1,19 @@
+Public Interface ISettings
+#Region "Methodes"
+  Overloads Sub Load()
+  Overloads Sub Save()
+  Sub ResetToDefaults()
+#End Region
+
+#Region "Properties"
+  Property Encoding() As System.Text.Encoding
+  Property ImportStructureRootName() As String
+  ''' <summary>
+  ''' The enum type is nested in IDocumentStructure, so that interface must be referenced wherever
+  ''' settings are used.
+  ''' </summary>
+  Property StructureType() As PrileTix.Import.Contracts.IDocumentStructure.StructureType
+
+#End Region
+
+End Interface
