@@ -21,7 +21,7 @@ Public Class NavigationList(Of T)
         End If
     End Function
 
-    Public Function IsEndOfList() As Boolean
+    Public Function IsEndOfList() As Boolean Implements INavigationList(Of T).eol
         ' True after moving past either end, on an empty list, or when MoveTo(item) finds nothing.
         Return _currentPosition = -1
     End Function
@@ -84,15 +84,14 @@ Public Class NavigationList(Of T)
         End Try
     End Function
 
-    Public Function Pos() As Integer
+    Public Function Pos() As Integer Implements INavigationList(Of T).Pos
         Return _currentPosition
     End Function
 
     ''' <summary>
-    ''' Because this shadows Clear, the cursor is reset only when the call is made through a
-    ''' NavigationList reference.
+    ''' Resets the cursor, also when the call is made through INavigationList.
     ''' </summary>
-    Public Shadows Sub Clear()
+    Public Shadows Sub Clear() Implements ICollection(Of T).Clear
         MyBase.Clear()
         _currentPosition = -1
     End Sub
