@@ -8,7 +8,7 @@ Public Class Key
     ''' Goes through the property setter, but the event has no subscribers yet at this point.
     ''' </summary>
     Public Sub New(ByVal Key As String)
-        Me.KeyName = Key
+        Me.Key = Key
     End Sub
 
     Public Sub New()
@@ -23,13 +23,13 @@ Public Class Key
     End Sub
 
     ''' <summary>
-    ''' KeyName must not be Nothing here, since String.Copy throws on a null string.
+    ''' Key must not be Nothing here, since String.Copy throws on a null string.
     ''' </summary>
     Public Function clone() As Key
-        Return New Key(String.Copy(Me.KeyName))
+        Return New Key(String.Copy(Me.Key))
     End Function
 
-    Public Property KeyName As String
+    Public Property Key As String
         Get
             Return Me._KeyName
         End Get

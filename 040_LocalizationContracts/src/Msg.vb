@@ -5,11 +5,11 @@ Public Class Msg
     Implements INotifyPropertyChanged
 
     ''' <summary>
-    ''' Text is set before Lng, so the given language number stays even when Msg is empty and Text
+    ''' Msg is set before Lng, so the given language number stays even when it is empty and Msg
     ''' resets Lng to 0.
     ''' </summary>
     Public Sub New(ByVal Msg As String, ByVal Lng As Integer)
-        Me.Text = Msg
+        Me.Msg = Msg
         Me.Lng = Lng
     End Sub
 
@@ -26,13 +26,13 @@ Public Class Msg
     End Sub
 
     ''' <summary>
-    ''' Text must not be Nothing, since String.Copy throws on a null string.
+    ''' Msg must not be Nothing, since String.Copy throws on a null string.
     ''' </summary>
     Public Function clone() As Msg
-        Return New Msg(String.Copy(Me.Text), Me.Lng)
+        Return New Msg(String.Copy(Me.Msg), Me.Lng)
     End Function
 
-    Public Property Text As String
+    Public Property Msg As String
         Get
             Return Me._Text
         End Get

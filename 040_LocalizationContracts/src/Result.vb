@@ -33,7 +33,7 @@ Public Class Result
         Get
             ' Uses the first message only. Gives an empty string when there are no messages.
             If (MyBase.MsgList.Count > 0) Then
-                Return MyBase.MsgList(0).Text
+                Return MyBase.MsgList(0).Msg
             End If
 
             Return String.Empty
