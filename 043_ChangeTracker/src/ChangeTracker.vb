@@ -42,7 +42,7 @@ Public Class ChangeTracker
     ''' <param name="sender">The tracked item which triggered the event.</param>
     ''' <param name="e">The event arguments. Note that for IList properties, the name of the property and 
     ''' any changes made to it MUST follow the format "Property.Position.Property"</param>
-    Public Event PropertyChanging As PropertyChangingEventHandler
+    Public Event PropertyChanging As PropertyChangingEventHandler Implements INotifyPropertyChanging.PropertyChanging
 
     ''' <summary>
     ''' Fires when a property is changed on the tracked item.
@@ -67,7 +67,7 @@ Public Class ChangeTracker
     ''' When <see cref="ChangeTracker.ChangeTracker.AcceptChanges" /> is called,
     ''' this collection is updated to reflect the new changes.
     ''' </summary>
-    Public Function OrigValues() As IDictionary(Of String, Object)
+    Public Function OrigValues() As IDictionary(Of String, Object) Implements Contracts.IChangeTracker.OrigValues
         Return _origValues
     End Function
 
@@ -144,14 +144,14 @@ Public Class ChangeTracker
     ''' <summary>
     ''' A collection of KeyValuePair objects to tracked
     ''' </summary>
-    Function Buffer() As IList(Of KeyValuePair(Of String, Object))
+    Function Buffer() As IList(Of KeyValuePair(Of String, Object)) Implements Contracts.IChangeTracker.Buffer
         Return Me._changeBuffer
     End Function
 
     ''' <summary>
     ''' Begins editing the object.
     ''' </summary>
-    Public Sub BeginEdit()
+    Public Sub BeginEdit() Implements Contracts.IChangeTracker.BeginEdit
         Me.BeginTracking()
     End Sub
 
@@ -198,7 +198,7 @@ Public Class ChangeTracker
     ''' the internal buffer to track changes.
     ''' </summary>
     ''' <returns>True when a change is undone, false when the buffer is empty.</returns>
-    Function Undo() As Boolean
+    Function Undo() As Boolean Implements Contracts.IChangeTracker.Undo
         Return Me.UndoCore()
     End Function
 
@@ -258,7 +258,7 @@ Public Class ChangeTracker
     ''' Redoes changes that were previously undone.
     ''' </summary>
     ''' <returns>True when a change is redone, false when the buffer is empty.</returns>
-    Function Redo() As Boolean
+    Function Redo() As Boolean Implements Contracts.IChangeTracker.Redo
         Return Me.RedoCore()
     End Function
 
@@ -290,7 +290,7 @@ Public Class ChangeTracker
     ''' Rolls back changes made since the last call to AcceptChanges. 
     ''' To undo a change call <see cref="ChangeTracker.ChangeTracker.Undo" /> instead. 
     ''' </summary>
-    Public Sub RollbackChanges()
+    Public Sub RollbackChanges() Implements Contracts.IChangeTracker.RollbackChanges
         Me.RollBackChangesCore()
     End Sub
 
@@ -328,7 +328,7 @@ Public Class ChangeTracker
     ''' <summary>
     ''' Ends the current edit and internally calls the <see cref="ChangeTracker.ChangeTracker.AcceptChanges" />
     ''' </summary>
-    Public Sub EndEdit()
+    Public Sub EndEdit() Implements Contracts.IChangeTracker.EndEdit
         Me.EndTracking()
     End Sub
 

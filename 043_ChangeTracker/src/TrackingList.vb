@@ -80,14 +80,14 @@ Public Class TrackingList(Of T)
     End Sub
 
     Private Sub Track(e As IList)
-        For Each item In e
+        For Each item As Object In e
             If TypeOf item Is INotifyPropertyChanging Then AddHandler DirectCast(item, INotifyPropertyChanging).PropertyChanging, AddressOf Me.Untrack
             If TypeOf item Is INotifyPropertyChanged Then AddHandler DirectCast(item, INotifyPropertyChanged).PropertyChanged, AddressOf Me.Untrack
         Next
     End Sub
 
     Private Sub Untrack(e As IList)
-        For Each item In e
+        For Each item As Object In e
             If TypeOf item Is INotifyPropertyChanging Then RemoveHandler DirectCast(item, INotifyPropertyChanging).PropertyChanging, AddressOf Me.Untrack
             If item IsNot Nothing Then RemoveHandler DirectCast(item, INotifyPropertyChanged).PropertyChanged, AddressOf Me.Untrack
         Next

@@ -50,7 +50,7 @@ Public MustInherit Class TrackingObject
     End Function
 
 
-    Public Sub AcceptChanges() Implements IChangeTracker.AcceptChanges
+    Public Sub AcceptChanges() Implements IChangeTracker.AcceptChanges, IChangeTracking.AcceptChanges
         _ChangeTracker.AcceptChanges()
     End Sub
 
@@ -66,7 +66,7 @@ Public MustInherit Class TrackingObject
         _ChangeTracker.EndEdit()
     End Sub
 
-    Public ReadOnly Property IsChanged As Boolean Implements IChangeTracker.IsChanged
+    Public ReadOnly Property IsChanged As Boolean Implements IChangeTracker.IsChanged, IChangeTracking.IsChanged
         Get
             Return _ChangeTracker.IsChanged
         End Get

@@ -12,4 +12,9 @@ Public Interface ITrackingList
     ''' </summary>
     ReadOnly Property IsModified() As Boolean
 
+    ''' <summary>
+    ''' Reads a property of an item by name.
+    ''' </summary>
+    Function GetProperty(this As Object, propertyName As String) As Object
+
 End Interface
