@@ -18,4 +18,14 @@ Public Interface IWebBrowser
     ''' Gets or sets the given URL/Address the implementation is opening.
     ''' </summary>
     Property Address As String
+
+    ''' <summary>
+    ''' Settings shared by the implementations.
+    ''' </summary>
+    Class Config
+        ''' <summary>
+        ''' The address a new browser opens first.
+        ''' </summary>
+        Public Const GoogleURL As String = "https://www.google.com/"
+    End Class
 End Interface
