@@ -12,6 +12,14 @@ Public Interface IWcfConnector
     <OperationContract()> Function Ping(Optional sender As String = "") As String
 
     ''' <summary>
+    ''' Connection settings of an implementation; they are not service operations.
+    ''' </summary>
+    Function Address() As String
+    ReadOnly Property Binding As Channels.Binding
+    ReadOnly Property MaxBufferSize As Integer
+    ReadOnly Property MaxReceivedMessageSize As Integer
+
+    ''' <summary>
     ''' Handler types only; they are not service operations.
     ''' </summary>
     Delegate Function MessageHandler(message As IMessage) As String
