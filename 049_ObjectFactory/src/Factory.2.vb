@@ -9,7 +9,7 @@ Imports System.Xml
 ''' Represents the basic class for interacting with the ObjectFactory framework.
 ''' </summary>
 Public Class Factory
-	Implements IDisposable
+	Implements IDisposable, IObjectFactory
 #Region " Fields "
 	''' <summary>
 	''' Used to determine if dispose resources already called.
@@ -201,7 +201,7 @@ Public Class Factory
 	''' </summary>
 	''' <param name="mapFile">FileInfo object specifiying the xml file containing the mappings.</param>
 	''' <remarks><paramref name="mapFile"/> 	Property set relative assembly loading enabled for the XML file passed in this parameter. Otherwise remains disabled.</remarks>
-	Public Sub LoadMappings(mapFile As FileInfo)
+	Public Sub LoadMappings(mapFile As FileInfo) Implements IObjectFactory.LoadMappings
 		LoadFromXml(mapFile)
 	End Sub
 
@@ -266,7 +266,7 @@ Public Class Factory
 	''' </summary>
 	''' <returns>IFactoryMapping object.</returns>
 	''' <remarks></remarks>
-	Public Function NewMapping() As IFactoryMapping
+	Public Function NewMapping() As IFactoryMapping Implements IObjectFactory.NewMapping
 		Try
 			Return New FactoryMapping
 		Catch
@@ -283,7 +283,7 @@ Public Class Factory
 	''' <param name="singleton">Specifies whether this object will be instantiated as a shared object.</param>
 	''' <returns>An IFactoryMapping object.</returns>
 	''' <remarks></remarks>
-	Public Function AddMapping(Of T)(location As String, mapTo As String, Optional key As String = "", Optional singleton As Boolean = False) As IFactoryMapping
+	Public Function AddMapping(Of T)(location As String, mapTo As String, Optional key As String = "", Optional singleton As Boolean = False) As IFactoryMapping Implements IObjectFactory.AddMapping
 		Return AddTypedMapping(Of T)(location, mapTo, key, singleton)
 	End Function
 	''' <summary>
@@ -312,7 +312,7 @@ Public Class Factory
 	''' <param name="key">The key used to identify this object.</param>
 	''' <returns>An IFactoryMapping object.</returns>
 	''' <remarks></remarks>
-	Public Function AddSingletonObject(Of T)(obj As Object, Optional key As String = "") As IFactoryMapping
+	Public Function AddSingletonObject(Of T)(obj As Object, Optional key As String = "") As IFactoryMapping Implements IObjectFactory.AddSingletonObject
 		Return AddSingleton(Of T)(obj, key)
 	End Function
 	''' <summary>
@@ -352,11 +352,23 @@ Public Class Factory
 	''' <param name="params">The parameters to be passed to the constructor.</param>
 	''' <returns>T object requested by key.</returns>
 	''' <remarks></remarks>
-	Public Function Resolve(Of T)(key As String, ByVal ParamArray params() As Object) As T
+	Public Function Resolve(Of T)(key As String, ByVal ParamArray params() As Object) As T Implements IObjectFactory.Resolve
 		Try
 			Return ResolveMapping(Of T)(key, params)
 		Catch
 			Throw
+		End Try
+	End Function
+	''' <summary>
+	''' Retrieves an object instance based on the provided key; a failure is handed back in exception
+	''' and Nothing is returned.
+	''' </summary>
+	Public Function Resolve(Of T)(ByRef exception As Exception, key As String, ByVal ParamArray params() As Object) As T Implements IObjectFactory.Resolve
+		Try
+			Return ResolveMapping(Of T)(key, params)
+		Catch ex As Exception
+			exception = ex
+			Return Nothing
 		End Try
 	End Function
 	Private Function ResolveMapping(Of T)(key As String, params() As Object) As T
@@ -488,7 +500,7 @@ Public Class Factory
 	''' </summary>
 	''' <param name="key">The key to access the target.</param>
 	''' <remarks></remarks>
-	Public Sub Release(key As String)
+	Public Sub Release(key As String) Implements IObjectFactory.Release
 		ReleaseMapping(key)
 	End Sub
 	Private Sub ReleaseMapping(key As String)
@@ -516,7 +528,7 @@ Public Class Factory
 	''' </summary>
 	''' <returns>IEnumerable(Of String) Object.</returns>
 	''' <remarks></remarks>
-	Public ReadOnly Property Keys() As IEnumerable(Of String)
+	Public ReadOnly Property Keys() As IEnumerable(Of String) Implements IObjectFactory.Keys
 		Get
 			Return m_Mappings.Keys
 		End Get
@@ -528,7 +540,7 @@ Public Class Factory
 	''' <param name="Key">The key to check for.</param>
 	''' <returns>Boolean; True if key exists; False if not.</returns>
 	''' <remarks></remarks>
-	Public Function ContainsKey(Key As String) As Boolean
+	Public Function ContainsKey(Key As String) As Boolean Implements IObjectFactory.ContainsKey
 		' A Nothing key throws.
 		Return m_Mappings.ContainsKey(Key.ToLower)
 	End Function
@@ -537,7 +549,7 @@ Public Class Factory
 	''' </summary>
 	''' <returns></returns>
 	''' <remarks></remarks>
-	Public ReadOnly Property Count As Integer
+	Public ReadOnly Property Count As Integer Implements IObjectFactory.Count
 		Get
 			Return m_Mappings.Count
 		End Get
@@ -548,7 +560,7 @@ Public Class Factory
 	''' <value></value>
 	''' <returns></returns>
 	''' <remarks></remarks>
-	Public ReadOnly Property Mappings() As Dictionary(Of String, IFactoryMapping)
+	Public ReadOnly Property Mappings() As Dictionary(Of String, IFactoryMapping) Implements IObjectFactory.Mappings
 		Get
 			' This returns the live dictionary, so a caller's changes affect this factory. Its
 			' keys are expected to be lower-case.
@@ -586,14 +598,14 @@ Public Class Factory
 	''' Disposes all assembly references stored in the IFactoryMapping.Assembly property.
 	''' </summary>
 	''' <remarks></remarks>
-	Public Sub Dispose() Implements IDisposable.Dispose
+	Public Sub Dispose() Implements IDisposable.Dispose, IObjectFactory.Dispose
 		Dispose(True)
 		GC.SuppressFinalize(Me)
 	End Sub
 #End Region
 
 #Region "Removal Methods"
-	Public Sub Remove(key As String)
+	Public Sub Remove(key As String) Implements IObjectFactory.Remove
 		Try
 			If m_Mappings.ContainsKey(key.ToLower()) Then
 				' The instance is cleared first so that any caller still holding this mapping
@@ -606,7 +618,7 @@ Public Class Factory
 		End Try
 	End Sub
 
-	Public Sub RemoveAll()
+	Public Sub RemoveAll() Implements IObjectFactory.RemoveAll
 		Try
 			For Each mapping In m_Mappings
 				' Every mapping is detached from its instance before the collection is
@@ -620,6 +632,36 @@ Public Class Factory
 		End Try
 	End Sub
 
+#End Region
+
+#Region "Shared Members"
+	Private Shared s_CurrentFactory As IObjectFactory = Nothing
+
+	''' <summary>
+	''' Sets the factory that the shared GetObject members resolve from.
+	''' </summary>
+	Public Shared Sub CurrentFactory(factory As IObjectFactory)
+		s_CurrentFactory = factory
+	End Sub
+
+	''' <summary>
+	''' Resolves an object by key from the current factory.
+	''' </summary>
+	Public Shared Function GetObject(Of T)(key As String, ByVal ParamArray params() As Object) As T
+		Return s_CurrentFactory.Resolve(Of T)(key, params)
+	End Function
+
+	''' <summary>
+	''' Resolves an object by key from the current factory and logs a failure before rethrowing it.
+	''' </summary>
+	Public Shared Function GetObject(Of T)(log As log4net.ILog, key As String, ByVal ParamArray params() As Object) As T
+		Try
+			Return GetObject(Of T)(key, params)
+		Catch ex As Exception
+			log.Error("Key: """ & key & """ could not be resolved.", ex)
+			Throw
+		End Try
+	End Function
 #End Region
 
 End Class
