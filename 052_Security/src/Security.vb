@@ -1,4 +1,3 @@
-Imports Security.Contracts.ISecurity
 
 Partial Public Class Security
     Implements Contracts.ISecurity
