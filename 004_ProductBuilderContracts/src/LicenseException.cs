@@ -13,7 +13,11 @@ namespace ProductBuilder.Contracts
 
 		public int Target;
 
-		public LicenseException(string message, int target, Uri uri)
+		public LicenseException()
+		{
+		}
+
+		public LicenseException(string message, int target, Uri uri = null)
 			: base(message)
 		{
             // Both fields are public and writable, so a handler can change them after the throw.

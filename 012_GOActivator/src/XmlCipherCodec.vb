@@ -147,7 +147,7 @@ Friend Class XmlCipherCodec
 
             xData = DecryptString(xData)
 
-            RetDataType = ParseType(xData.Substring(0, 32))
+            RetDataType = ParseType(xData.Substring(0, 32).TrimEnd())
 
             If (RetDataType <> IActivator.EObjectType.Unknown) Then
                 result = ParseXml(xData.Substring(32))
@@ -170,7 +170,7 @@ Friend Class XmlCipherCodec
         Dim result As String
 
         Try
-            Dim strCodedData As String = EncryptString(GetStringFromType(xType) & xData.OuterXml)
+            Dim strCodedData As String = EncryptString(GetStringFromType(xType).PadRight(32) & xData.OuterXml)
 
             Select Case Format
                 Case IActivator.ETransferFormat.HexLines
@@ -183,7 +183,7 @@ Friend Class XmlCipherCodec
                     result = String.Empty
 
                 Case Else
-                    result = String.Empty
+                    result = strCodedData
             End Select
         Catch
             Throw
@@ -223,6 +223,8 @@ Friend Class XmlCipherCodec
 
     Private Function ParseType(ByVal ts As String) As IActivator.EObjectType
         Select Case ts
+            Case "Installation" : Return IActivator.EObjectType.INSTALLATION
+            Case "Product" : Return IActivator.EObjectType.PRODUCT
             Case "Session" : Return IActivator.EObjectType.Session
             Case "Action" : Return IActivator.EObjectType.Action
             Case "Function" : Return IActivator.EObjectType.Function
@@ -239,6 +241,8 @@ Friend Class XmlCipherCodec
 
     Private Function GetStringFromType(ByVal xType As IActivator.EObjectType) As String
         Select Case xType
+            Case IActivator.EObjectType.INSTALLATION : Return "Installation"
+            Case IActivator.EObjectType.PRODUCT : Return "Product"
             Case IActivator.EObjectType.Session : Return "Session"
             Case IActivator.EObjectType.Context : Return "Context"
             Case IActivator.EObjectType.Action : Return "Action"
