@@ -13,7 +13,8 @@ Public Class UpdateWorker
         Try
 
             Dim updater As Process
-            Dim updaterInfo As New ProcessStartInfo(commands.FileName(), commands.ToString())
+            ' The file name comes quoted; Process quotes it itself (Mono finds no file with the quotes).
+            Dim updaterInfo As New ProcessStartInfo(commands.FileName().Trim(Chr(34)), commands.ToString())
 
             ' RedirectStandardOutput requires UseShellExecute to be False.
             updaterInfo.UseShellExecute = False
