@@ -90,7 +90,7 @@ Public Class Entities
 
     Private Function FileInfoFromSegments(ident As String) As FileInfo
         Return WithinLocation(New FileInfo(String.Concat(_location.FullName, "\",
-                                      _rootPartition, ".", ident, ".tns")))
+                                      _rootPartition, "\", ident, ".tns")))
     End Function
 
     Private Function WithinLocation(f As FileInfo) As FileInfo
