@@ -114,12 +114,12 @@ Public Class Server
                 Dim reader = New StreamReader(_Stream)
                 Dim tinc = reader.ReadLine
                 If tinc IsNot Nothing AndAlso tinc.Length > 0 Then
-                    Dim sCh = tinc.IndexOf("^")
+                    Dim sCh = tinc.IndexOf("$$$$$$")
                     Dim inc As String = String.Empty
                     Dim type As Integer = 0
                     If sCh > 0 Then
                         Integer.TryParse(tinc.Substring(0, sCh), type)
-                        inc = tinc.Substring(sCh + 1)
+                        inc = tinc.Substring(sCh + 6)
                     Else
                         inc = tinc
                     End If
