@@ -25,5 +25,16 @@ Public Interface IListNode
     Property Enabled() As Boolean
     Property HasChildNodes() As Boolean
     Property Visible() As Boolean
+    Property CanCheck() As Boolean
+    Property Bold() As Boolean
+    Property Underline() As Boolean
+    Property Highlighted() As Boolean
+    Property Expanded() As Boolean
+    Property ErrorState() As Boolean
+    Property ErrorText() As String
+    Property ToolTipText() As String
+    Property ControlImage() As Image
+    Property DataSource() As Object
+    Property DataItem() As Object
     Sub CopyTo(target As IListNode)
 End Interface

@@ -22,5 +22,32 @@ Public Interface IMessage
         [error]
         critical
         fatal
+        ' Further names that callers use for the same levels; each equals its level, so it is
+        ' stored and counted as that level.
+        Normal = trace
+        Confirmation = debug
+        Information = info
+        Warning = warn
+        violation = [error]
+        Exception = critical
+        Freeze = fatal
+        DebugLevel = debug
+        InfoLevel = info
+        WarningLevel = warn
+        ErrorLevel = [error]
+        CriticalLevel = critical
+        AlertLevel = fatal
+        ' Levels of their own.
+        NoticeLevel = 7
+        None
+        Cancel
+        Use_Case
+        Warning_Save
+    End Enum
+    ''' <summary>
+    ''' Captions of the message columns.
+    ''' </summary>
+    Enum MessageColProp
+        msgText
     End Enum
 End Interface

@@ -34,4 +34,12 @@ Public Interface INotifications
     Function Items() As IList
     Function Item(id As Integer) As INotification
 
+    ''' <summary>
+    ''' Names of the fixed columns a notification is read from.
+    ''' </summary>
+    Enum Notifications
+        id
+        level
+    End Enum
+
 End Interface

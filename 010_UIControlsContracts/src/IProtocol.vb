@@ -27,6 +27,18 @@ Public Interface IProtocol
         Header
         Body 'Datarows
         Footer
+        ' Further names that callers use for the same three tables; each equals its table.
+        Top = Header
+        Source = Header
+        MsgPreface = Header
+        Log = Body
+        bodyText = Body
+        Import = Body
+        MsgText = Body
+        msgr_Protocol = Body
+        Bottom = Footer
+        Message = Footer
+        MsgLog = Footer
     End Enum
 
     Delegate Function GetCaption(protocol As IProtocol) As String

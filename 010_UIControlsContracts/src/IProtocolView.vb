@@ -44,6 +44,7 @@ Public Interface IProtocolView
     Sub Clear(protocol As IProtocol)
     Function SelectItem(Id As Integer, Optional disableSelectedItemEvents As Boolean = False) As Boolean
     Function Count() As Integer
+    Function FindProtocol(id As Guid) As IProtocol
     Property ColumnInfo As String
 
 

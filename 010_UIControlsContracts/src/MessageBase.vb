@@ -33,41 +33,41 @@ Public Class MessageBase
 
     Public ReadOnly Property Id As Integer Implements IMessage.Id
         Get
-            Return _Row.Item("рзопертур_расч_id")
+            Return _Row.Item("id")
         End Get
     End Property
 
     Public ReadOnly Property ProtocolId As Guid Implements IMessage.ProtocolId
         Get
-            Return _Row.Item("несоответствие_расч_id")
+            Return _Row.Item("ProtocolId")
         End Get
     End Property
 
     Public Property Visible As Boolean Implements IMessage.Visible
         Get
-            Return _Row.Item("видно")
+            Return _Row.Item("Visible")
         End Get
         Set(value As Boolean)
-            _Row.Item("видно") = value
+            _Row.Item("Visible") = value
         End Set
     End Property
 
     Public Property Source As String Implements IMessage.Source
         Get
-            Return _Row.Item("источник")
+            Return _Row.Item("Source")
         End Get
         Set(value As String)
-            _Row.Item("источник") = value
+            _Row.Item("Source") = value
         End Set
     End Property
 
     Public Property Level As IMessage.MessageLevel Implements IMessage.Level
         Get
             ' Reads the name written by the setter. An unknown name or DBNull throws.
-            Return [Enum].Parse(GetType(IMessage.MessageLevel), _Row.Item("степень"))
+            Return [Enum].Parse(GetType(IMessage.MessageLevel), _Row.Item("Level"))
         End Get
         Set(value As IMessage.MessageLevel)
-            _Row.Item("степень") = value.ToString
+            _Row.Item("Level") = value.ToString
         End Set
     End Property
 
@@ -121,20 +121,20 @@ Public Class MessageBase
             x.SetAttribute("видно", Visible.ToString)
 
             key = doc.CreateElement("рзопертур_расч_id")
-            key.SetAttribute("column-caption", GetColunmInfo(tname, "рзопертур_расч_id").Caption)
-            key.SetAttribute("видно", GetColunmInfo(tname, "рзопертур_расч_id").Visible.ToString)
+            key.SetAttribute("column-caption", GetColunmInfo(tname, "id").Caption)
+            key.SetAttribute("видно", GetColunmInfo(tname, "id").Visible.ToString)
             key.AppendChild(doc.CreateTextNode(Id.ToString))
             x.AppendChild(key)
 
             txt = doc.CreateElement("источник")
-            txt.SetAttribute("column-caption", GetColunmInfo(tname, "источник").Caption)
-            txt.SetAttribute("видно", GetColunmInfo(tname, "источник").Visible.ToString)
+            txt.SetAttribute("column-caption", GetColunmInfo(tname, "Source").Caption)
+            txt.SetAttribute("видно", GetColunmInfo(tname, "Source").Visible.ToString)
             txt.AppendChild(doc.CreateTextNode(Source))
             x.AppendChild(txt)
 
             txt = doc.CreateElement("степень")
-            txt.SetAttribute("column-caption", GetColunmInfo(tname, "степень").Caption)
-            txt.SetAttribute("видно", GetColunmInfo(tname, "степень").Visible.ToString)
+            txt.SetAttribute("column-caption", GetColunmInfo(tname, "Level").Caption)
+            txt.SetAttribute("видно", GetColunmInfo(tname, "Level").Visible.ToString)
             txt.AppendChild(doc.CreateTextNode(Level.ToString))
             x.AppendChild(txt)
 
@@ -143,20 +143,18 @@ Public Class MessageBase
                 xitem = doc.CreateElement("элемент")
                 xmsg = doc.CreateElement("рзопертур_расч_id")
                 xmsg.AppendChild(doc.CreateTextNode(ToText(Items(i).MsgNo)))
-                ' The caption and visibility of the item number come from the
-                ' "номер_сообщенияN" column, even though the element is named
-                ' "рзопертур_расч_id".
-                xmsg.SetAttribute("column-caption", GetColunmInfo(tname, "номер_сообщения" + i.ToString).Caption)
-                xmsg.SetAttribute("видно", GetColunmInfo(tname, "номер_сообщения" + i.ToString).Visible.ToString)
+                ' The caption and visibility of the item number come from the "nrN" column,
+                ' even though the element is named "рзопертур_расч_id".
+                xmsg.SetAttribute("column-caption", GetColunmInfo(tname, "nr" + i.ToString).Caption)
+                xmsg.SetAttribute("видно", GetColunmInfo(tname, "nr" + i.ToString).Visible.ToString)
                 xitem.AppendChild(xmsg)
                 txt = doc.CreateElement("сообщение")
                 txt.AppendChild(doc.CreateTextNode(Items(i).Msg))
-                txt.SetAttribute("column-caption", GetColunmInfo(tname, "сообщение" + i.ToString).Caption)
-                txt.SetAttribute("видно", GetColunmInfo(tname, "сообщение" + i.ToString).Visible.ToString)
+                txt.SetAttribute("column-caption", GetColunmInfo(tname, "msg" + i.ToString).Caption)
+                txt.SetAttribute("видно", GetColunmInfo(tname, "msg" + i.ToString).Visible.ToString)
 
-                ' The navigation key of each item is taken from its "сообщениеN" column
-                ' description.
-                xitem.SetAttribute("key", GetColunmInfo(tname, "сообщение" + i.ToString).Key)
+                ' The navigation key of each item is taken from its "msgN" column description.
+                xitem.SetAttribute("key", GetColunmInfo(tname, "msg" + i.ToString).Key)
                 xitem.AppendChild(txt)
 
                 xitems.AppendChild(xitem)
@@ -196,8 +194,8 @@ Public Class MessageBase
                 ReDim arr((_Row.Table.Columns.Count - 5) \ 2 - 1)
                 For i = 0 To arr.Length - 1
                     ' DBNull becomes Nothing, so ProtocolItem never receives DBNull. A missing
-                    ' "номер_сообщенияN" or "сообщениеN" column throws.
-                    arr(i) = New ProtocolItem(RemoveNull(_Row.Item("номер_сообщения" + i.ToString)), RemoveNull(_Row.Item("сообщение" + i.ToString)), Nothing)
+                    ' "nrN" or "msgN" column throws.
+                    arr(i) = New ProtocolItem(RemoveNull(_Row.Item("nr" + i.ToString)), RemoveNull(_Row.Item("msg" + i.ToString)), Nothing)
                 Next
                 _Items = arr
             End If

@@ -88,6 +88,10 @@ Public MustInherit Class ProtocolBase : Implements IProtocol
         MyClass.GetFooter = getFooter
     End Sub
 
+    Public Sub New(name As String, getMessageText As IProtocol.GetMessageText)
+        Me.New(name, getMessageText, Nothing, Nothing)
+    End Sub
+
     Private Sub SetCaption(col As DataColumn, ByVal caption As String)
         If Not String.IsNullOrEmpty(caption) Then
             col.Caption = caption
@@ -148,9 +152,9 @@ Public MustInherit Class ProtocolBase : Implements IProtocol
             Dim region As IProtocol.MsgRegion
             Dim tableName As String = tab.TableName.ToLower
             Select Case tableName
-                Case "header" : region = IProtocol.MsgRegion.Header
-                Case "body" : region = IProtocol.MsgRegion.Body
-                Case "footer" : region = IProtocol.MsgRegion.Footer
+                Case IProtocol.MsgRegion.Header.ToString.ToLower : region = IProtocol.MsgRegion.Header
+                Case IProtocol.MsgRegion.Body.ToString.ToLower : region = IProtocol.MsgRegion.Body
+                Case IProtocol.MsgRegion.Footer.ToString.ToLower : region = IProtocol.MsgRegion.Footer
             End Select
             AddColumnExtension(region, tab, pos, visible, caption, width, textAlign)
         Catch
