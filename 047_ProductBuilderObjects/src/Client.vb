@@ -65,7 +65,7 @@ Public Class Client
     Private Function IsActive(ByVal Binding As Binding) As Boolean
         Return Binding.Expirationdatetime > Time And Binding.Counter <> 0
     End Function
-    Public Property Keys() As String
+    Public Property Keys() As String Implements IClient.Keys
         Get
             Return _Key
         End Get
@@ -199,7 +199,7 @@ Public Class Client
                 Common.FillAttribute(ClientFile, "DateTime", _DateTime, returnvalue)
 
                 _Plugins = New List(Of CLPlugin)
-                Common.FillList(ClientFile, "Plugin", _Plugins, returnvalue)
+                Common.FillList(Of CLPlugin)(ClientFile, "Plugin", _Plugins, returnvalue)
 
                 _Machine = New Machine
                 returnvalue.AddRange(_Machine.Load(ClientFile.Element("Machine")))
@@ -245,10 +245,10 @@ Public Class Client
 
 #End Region
 #Region "producer functions"
-    Public Function AllowedTOAnswer(ByVal Cyphertext As String) As String
+    Public Function AllowedTOAnswer(ByVal Cyphertext As String) As String Implements IClient.AllowedTOAnswer
         Return AllowedTOAnswer1(Cyphertext)
     End Function
-    Public Function GetBindings(ByVal Cyphertext As String) As String
+    Public Function GetBindings(ByVal Cyphertext As String) As String Implements IClient.GetBindings
         Return GetBindings1(Cyphertext)
     End Function
 #End Region
@@ -394,7 +394,7 @@ Public Class Client
     End Property
 #End Region
 #Region "Activation"
-    Public Function CheckActivation() As Boolean
+    Public Function CheckActivation() As Boolean Implements IClient.CheckActivation
         Return CheckActivation1()
     End Function
 
@@ -411,7 +411,7 @@ Public Class Client
         End Try
     End Function
 
-    Public Function Register(ByVal Keys As String) As Boolean
+    Public Function Register(ByVal Keys As String) As Boolean Implements IClient.Register
         Return Register1(Keys)
     End Function
 

@@ -283,6 +283,8 @@ Public Class Product
             Else
                 Throw New LicenseException("File not Found", 1, Nothing)
             End If
+        Catch ex As LicenseException
+            Throw
         Catch ex As Exception
             Throw New LicenseException("Unknown Exception.", 2, HomeURI)
         End Try
