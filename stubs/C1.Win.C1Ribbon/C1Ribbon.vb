@@ -15,6 +15,9 @@ Namespace C1.Win.C1Ribbon
 
         Private ReadOnly m_Items As RibbonItemCollection
 
+        ''' <summary>Raised by the group's launcher button, shown beside its caption when handled.</summary>
+        Public Event DialogLauncherClick As EventHandler
+
         Public Sub New()
             m_Items = New RibbonItemCollection(Me)
         End Sub
@@ -30,6 +33,16 @@ Namespace C1.Win.C1Ribbon
         Public Property Visible As Boolean = True
         Public Property Enabled As Boolean = True
         Public Property Image As Image
+
+        Public Sub PerformDialogLauncherClick()
+            RaiseEvent DialogLauncherClick(Me, EventArgs.Empty)
+        End Sub
+
+        Friend ReadOnly Property HasLauncher As Boolean
+            Get
+                Return DialogLauncherClickEvent IsNot Nothing
+            End Get
+        End Property
         Public Property ToolTip As String
         ''' <summary>The tab that holds the group; set when the group is added to a tab.</summary>
         Public Property Tab As RibbonTab
@@ -353,6 +366,12 @@ Namespace C1.Win.C1Ribbon
                     For Each g In t.Groups
                         If strip.Items.Count > 0 Then strip.Items.Add(New ToolStripSeparator())
                         strip.Items.Add(New ToolStripLabel(g.Text) With {.Font = New Font(strip.Font, FontStyle.Bold), .Visible = g.Visible})
+                        If g.HasLauncher Then
+                            Dim grp = g
+                            Dim launcher As New ToolStripButton("...") With {.Visible = g.Visible, .Enabled = g.Enabled}
+                            AddHandler launcher.Click, Sub() grp.PerformDialogLauncherClick()
+                            strip.Items.Add(launcher)
+                        End If
                         For Each it In g.Items
                             Dim v = it.GetView()
                             If Not g.Visible Then v.Visible = False
