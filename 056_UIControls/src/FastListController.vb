@@ -7,7 +7,7 @@ Imports UIControls.Contracts
 ''' Adapts a list of nodes to a virtual list control. The control holds no rows of its own and
 ''' asks for each row's text, colours and checkbox through the handlers wired in DelegateEvents.
 ''' </summary>
-Public Class FastListController(Of T)
+Public Class FastListController(Of T As IListNode)
 	Implements IListViewController(Of T)
 
 	#Region "Private Data"
@@ -275,7 +275,7 @@ Public Class FastListController(Of T)
 		End Try
 	End Sub 'OnItemExpandedNeeded
 
-	Public Sub PropertyChangedHandler(PropertyName As String, Node As IListNode)
+	Public Sub PropertyChangedHandler(PropertyName As String, Node As IListNode) Implements IListViewController(Of T).PropertyChangedHandler
 
 		Try
 			' Dispatch is skipped until m_UseEvents has been set to True below. That happens

@@ -628,7 +628,7 @@ Public Class FastTreeController
     ''' должны принимать на вход только объект-узел и не возвращать результатов.
     ''' Cвязывание событий изменения свойств узла и его представления 
     ''' будет происходить через этот фабричный метод</remarks>
-    Public Sub PropertyChangedHandler(PropertyName As String, Node As IListNode)
+    Public Sub PropertyChangedHandler(PropertyName As String, Node As IListNode) Implements ITreeViewController.PropertyChangedHandler
         Try
             If Me.mCrtl Then
                 Select Case PropertyName

@@ -201,7 +201,7 @@ Public Class FlexGridProtocolView
 
     Delegate Sub PaintGridCallback(ByVal grid As C1.Win.C1FlexGrid.C1FlexGridBase, ByVal items As List(Of Object()))
 
-    Public Property FlexGrid() As C1.Win.C1FlexGrid.C1FlexGrid
+    Public Property FlexGrid() As C1.Win.C1FlexGrid.C1FlexGrid Implements Contracts.IProtocolView.FlexGrid
         Get
             Return _FlexGrid
         End Get
@@ -690,7 +690,7 @@ Public Class FlexGridProtocolView
     End Sub
 
 
-    Public Sub ClearAll()
+    Public Sub ClearAll() Implements Contracts.IProtocolView.ClearAll
         Try
             If GrisFilledComlete Then Return
             If Protocols.Count > 0 Then

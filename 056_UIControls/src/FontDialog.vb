@@ -48,4 +48,19 @@ Public Class FontDialog
             Me.ForeColorButton.Visible = value
         End Set
     End Property
+
+    ''' <summary>
+    ''' Wires the font and colour buttons to the picker once the control is loaded.
+    ''' </summary>
+    Private Sub FontDialog_Load(sender As Object, e As EventArgs)
+        AddHandler FirstButton.Click, AddressOf _Display.OnFontButtonClick
+        AddHandler ForeColorButton.Click, AddressOf _Display.OnForeColorButtonClick
+        AddHandler BackColorButton.Click, AddressOf _Display.OnBackColorButtonClick
+    End Sub
+
+    Public Sub Initialize(ByRef font As Font, OnAfterEdit As IFontDialog.AfterEdit, Optional foreColor As Color? = Nothing, Optional backColor As Color? = Nothing, Optional enableEditForeColor As Boolean = False, Optional enableEditBackColor As Boolean = False) Implements IFontDialog.Initialize
+        _Display.ApplyFontAndColors(Nothing, Nothing, font, OnAfterEdit, backColor, foreColor)
+        Me.EnableEditForeColor = enableEditForeColor
+        Me.EnableEditBackColor = enableEditBackColor
+    End Sub
 End Class

@@ -22,7 +22,9 @@ Public Class Notifications
 
         'Call base constructor to add a GetMessagetext function
         'This function will aggregate the notifications and present the summary as text
-        MyBase.New(name, AddressOf GetAllMessagesAsText)
+        ' An instance method cannot be handed to the base constructor, so it is set right after.
+        MyBase.New(name, Nothing)
+        GetMessageText = AddressOf GetAllMessagesAsText
 
         'Set properties
         Me.Haeder = haeder
@@ -53,11 +55,11 @@ Public Class Notifications
                                                                                    INotifications.Notifications.id.ToString),
                                                                      .Level = GetMessageTypeEnum(row.Item( _
                                                                                    INotifications.Notifications.level.ToString)),
-                                                                     .MsgNo = CType(IIf(IsDBNull(row.Item("Msg no")),
+                                                                     .MsgNo = CType(IIf(IsDBNull(row.Item("nr0")),
                                                                                     Nothing,
-                                                                                         row.Item("Msg no")), Integer?),
-                                                                     .Message = row.Item("Message"),
-                                                                     .Link = row.Item("Link")}) _
+                                                                                         row.Item("nr0")), Integer?),
+                                                                     .Message = row.Item("msg0"),
+                                                                     .Link = row.Item("msg1")}) _
                                                                      .ToList
             Return lt
         Catch ex As Exception
@@ -74,11 +76,11 @@ Public Class Notifications
                                                                                    INotifications.Notifications.id.ToString),
                                                                      .Level = GetMessageTypeEnum(row.Item( _
                                                                                    INotifications.Notifications.level.ToString)),
-                                                                     .MsgNo = CType(IIf(IsDBNull(row.Item("Msg no")),
+                                                                     .MsgNo = CType(IIf(IsDBNull(row.Item("nr0")),
                                                                                     Nothing,
-                                                                                         row.Item("Msg no")), Integer?),
-                                                                     .Message = row.Item("Message"),
-                                                                     .Link = row.Item("Link")}) _
+                                                                                         row.Item("nr0")), Integer?),
+                                                                     .Message = row.Item("msg0"),
+                                                                     .Link = row.Item("msg1")}) _
                                                                      .FirstOrDefault
             Return lt
         Catch ex As Exception
@@ -174,9 +176,7 @@ Public Class Notifications
             Dim rt As String
 
             rt = Msgs.ToString.Replace(vbNewLine, vbCrLf).Trim
-            ' With no entries the trimmed text is empty, so Length - 1 is -1, Substring throws,
-            ' and the Catch returns String.Empty.
-            Return rt.Substring(0, rt.Length - 1)
+            Return rt
 
         Catch ex As Exception
             Return String.Empty
@@ -214,8 +214,8 @@ Public Class Notifications
             If Me.dtBody.Rows.Count > 1 Then Exit Sub
 
             'Do customizing
-            With MyBase.ColProperties(IProtocol.MsgRegion.bodyText, NotificationCol.text.ToString)
-                ' The raw body text column is hidden, and the "Message" column shows the text
+            With MyBase.ColProperties(IProtocol.MsgRegion.bodyText, "Source")
+                ' The source column is hidden, and the message column (msg0) shows the text
                 ' instead.
                 .Caption = IMessage.MessageColProp.msgText.ToString
                 'Makes body text invisible
@@ -223,9 +223,9 @@ Public Class Notifications
             End With
 
 
-            ' This is the visible message-number column; the column keyed by NotificationCol.msgNo
+            ' This is the visible message-number column; the number column of the link item (nr1)
             ' below is kept hidden.
-            With MyBase.ColProperties(IProtocol.MsgRegion.bodyText, "Msg no")
+            With MyBase.ColProperties(IProtocol.MsgRegion.bodyText, "nr0")
                 .Caption = NotificationCol.msgNo.ToString
                 .Key = IProtocol.MsgRegion.bodyText.ToString
                 .Visible = True
@@ -233,14 +233,14 @@ Public Class Notifications
                 .TextAlign = IProtocol.TextAlign.RightCenter
             End With
 
-            With MyBase.ColProperties(IProtocol.MsgRegion.bodyText, "Message")
+            With MyBase.ColProperties(IProtocol.MsgRegion.bodyText, "msg0")
                 .Caption = IMessage.MessageColProp.msgText.ToString
                 .Key = NotificationCol.text.ToString
                 .Visible = True
             End With
 
 
-            With MyBase.ColProperties(IProtocol.MsgRegion.bodyText, NotificationCol.msgNo.ToString)
+            With MyBase.ColProperties(IProtocol.MsgRegion.bodyText, "nr1")
                 .Caption = String.Empty
                 .Key = IProtocol.MsgRegion.bodyText.ToString
                 .Visible = False
@@ -249,7 +249,7 @@ Public Class Notifications
             End With
 
 
-            With MyBase.ColProperties(IProtocol.MsgRegion.bodyText, "Link")
+            With MyBase.ColProperties(IProtocol.MsgRegion.bodyText, "msg1")
                 .Caption = NotificationCol.ref.ToString
                 .Key = NotificationCol.ref.ToString
                 .Visible = False
@@ -284,7 +284,7 @@ Public Class Notifications
 
     End Function
 
-    Public WriteOnly Property Haeder As String
+    Public WriteOnly Property Haeder As String Implements INotifications.Haeder
         Set(value As String)
             msHaeder = value
         End Set
