@@ -79,7 +79,7 @@ Module Program
             If String.IsNullOrEmpty(srcInp) Then srcInp = src.FullName
             If String.IsNullOrEmpty(destInp) Then destInp = dest.FullName
 
-            For Each dir In src.GetDirectories()
+            For Each dir As DirectoryInfo In src.GetDirectories()
                 CopyFiles(dir, dest, mask)
             Next
 
