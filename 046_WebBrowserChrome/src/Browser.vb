@@ -1,7 +1,7 @@
 Imports System.Windows.Forms
 Imports CefSharp
 Imports CefSharp.WinForms
-Imports WebBrowser.Contracts
+Imports IWebBrowser = WebBrowser.Contracts.IWebBrowser
 
 ''' <summary>
 ''' Chromium implementation of IWebBrowser. Disposing an instance also calls Cef.Shutdown, which
