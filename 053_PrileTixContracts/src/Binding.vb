@@ -11,6 +11,26 @@ Public Class Binding
         _Limiter = Limiter
     End Sub
 
+    ''' <summary>
+    ''' Limiter values that the plug-ins tell apart (039 TextCompare.LoadLicense).
+    ''' </summary>
+    Public Enum enLimiter
+        GAEB = 1
+        VB = 2
+    End Enum
+
+    ''' <summary>
+    ''' Reads a binding from the licence service's answer: expiry (invariant date), counter and
+    ''' limiter, separated by "|". An answer of another form throws.
+    ''' </summary>
+    Sub New(ByVal data As String)
+        Dim parts As String() = data.Split("|"c)
+        If parts.Length <> 3 Then Throw New FormatException(data)
+        _ExpirationDateTime = DateTime.Parse(parts(0), Globalization.CultureInfo.InvariantCulture)
+        _Counter = Int32.Parse(parts(1), Globalization.CultureInfo.InvariantCulture)
+        _Limiter = Int32.Parse(parts(2), Globalization.CultureInfo.InvariantCulture)
+    End Sub
+
     Private _ExpirationDateTime As DateTime
     Public ReadOnly Property ExpirationDateTime As DateTime
         Get

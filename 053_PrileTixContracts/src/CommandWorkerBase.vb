@@ -5,7 +5,7 @@ Imports System.Windows.Forms
 Imports ObjectFactory.Contracts
 
 ''' <summary>
-''' Subclasses supply DoWork. The handlers are attached at each start and detached on completion, so
+''' Subclasses supply Work. The handlers are attached at each start and detached on completion, so
 ''' a worker can be run again without receiving duplicate events.
 ''' </summary>
 Public MustInherit Class CommandWorkerBase
@@ -22,10 +22,9 @@ Public MustInherit Class CommandWorkerBase
     Protected Factory As IObjectFactory = Nothing
     Protected ConfigFile As System.IO.FileInfo = Nothing
     ''' <summary>
-    ''' Shadows the base DoWork event. This method is wired to MyBase.DoWork only while a run is
-    ''' active.
+    ''' This method is wired to MyBase.DoWork only while a run is active.
     ''' </summary>
-    Public MustOverride Shadows Sub DoWork(ByVal sender As Object, ByVal e As System.ComponentModel.DoWorkEventArgs) Implements ICommandWorker.DoWork
+    Public MustOverride Sub Work(ByVal sender As Object, ByVal e As System.ComponentModel.DoWorkEventArgs) Implements ICommandWorker.DoWork
 
     Public Sub New(ByVal factory As IObjectFactory, ByVal configFile As System.IO.FileInfo)
         Try
@@ -41,21 +40,21 @@ Public MustInherit Class CommandWorkerBase
     End Sub
 
     Private Sub CompletedChangedHandler(ByVal e As Object, ByVal f As System.ComponentModel.RunWorkerCompletedEventArgs)
-        ' RunCompleted is raised before the handlers are detached, so the next run re-attaches
-        ' exactly one set.
-        RaiseEvent RunCompleted(e, f)
-        RemoveHandler MyBase.DoWork, AddressOf Me.DoWork
+        ' The handlers are detached before RunCompleted is raised, so a next run started from
+        ' or after it re-attaches exactly one set.
+        RemoveHandler MyBase.DoWork, AddressOf Me.Work
         RemoveHandler MyBase.RunWorkerCompleted, AddressOf CompletedChangedHandler
         ' Change ReportsProgress only between runs, because attaching and detaching each test it
         ' at their own moment.
         If MyBase.WorkerReportsProgress Then RemoveHandler MyBase.ProgressChanged, AddressOf ProgressChangedHandler
+        RaiseEvent RunCompleted(e, f)
     End Sub
 
     Public Overloads Sub RunWorkerAsync() Implements ICommandWorker.RunWorkerAsync
         Try
             ' All handlers must be attached before the start call, because DoWork runs on a pool
             ' thread right after it.
-            AddHandler MyBase.DoWork, AddressOf Me.DoWork
+            AddHandler MyBase.DoWork, AddressOf Me.Work
             AddHandler MyBase.RunWorkerCompleted, AddressOf CompletedChangedHandler
             If MyBase.WorkerReportsProgress Then AddHandler MyBase.ProgressChanged, AddressOf ProgressChangedHandler
             MyBase.RunWorkerAsync()
@@ -66,7 +65,7 @@ Public MustInherit Class CommandWorkerBase
 
     Public Overloads Sub RunWorkerAsync(ByVal argument As Object) Implements ICommandWorker.RunWorkerAsync
         Try
-            AddHandler MyBase.DoWork, AddressOf Me.DoWork
+            AddHandler MyBase.DoWork, AddressOf Me.Work
             AddHandler MyBase.RunWorkerCompleted, AddressOf CompletedChangedHandler
             If MyBase.WorkerReportsProgress Then AddHandler MyBase.ProgressChanged, AddressOf ProgressChangedHandler
             MyBase.RunWorkerAsync(argument)

@@ -13,6 +13,27 @@ Public Interface IActionHandler
         Save = 16
         SaveAs = 32
         All = &H3F
+        ' The host's (007) action-bar buttons and the names its option pages and the plug-ins use.
+        OK = 64
+        Edit = 128
+        Apply = 256
+        Print = 512
+        OkCancel = OK Or Cancel
+        accept = OK
+        cmdSave = Save
+        cmdCancel = Cancel
+        Saving = Save
+        Closing = Close
+        Undo = 1024
+        rollback = Undo
+        Activated = 2048
+        ClearAll = 4096
+        ClearSession = 8192
+        DoExport = 16384
+        DoImport = 32768
+        DoSearch = 65536
+        ExpandAll = 131072
+        FirstItem = 262144
     End Enum
 
 

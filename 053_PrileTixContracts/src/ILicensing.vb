@@ -12,6 +12,8 @@ Public Interface ILicensing
         ProgramEnd = 2
         Registration = 4
         Activation = 8
+        ' The name Core (019) sends at InitLicensing.
+        Start = ProgramStart
     End Enum
 
     WriteOnly Property IPClient() As TCPIPConnector.Contracts.IClient

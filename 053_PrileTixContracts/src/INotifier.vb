@@ -44,6 +44,19 @@ Public Interface INotifier
 		AnyKey = 2
 		MouseMove = 4
 		MouseClick = 8
+		' The names the host (007) and the plug-ins use.
+		Escape = Esc
+		byEsc = Esc
+		F1TO12 = AnyKey
+		OTHER = MouseClick
+		Button = 16
+		User = Button
+		user_press_cancel = Button
+		Auto = 32
+		Command = 64
+		Instance = 128
+		[Object] = 256
+		All = &H1FF
 	End Enum
 	Sub StartProgress(ByVal sender As IPlugin, ByVal maxValue As Integer, ByVal [step] As Integer, ByVal canCancelBy As CancelBy, ByVal statusText As String, ByVal showPercent As Boolean, ByVal showWaitCursor As Boolean, ByVal cancelRequestMessage As String)
     ''' <summary>
@@ -70,6 +83,7 @@ Public Interface INotifier
 		Cancel = 8
 		Retry = 16
 		Close = 32
+		YesNo = Yes Or No
 	End Enum
     <System.Serializable()> Enum TaskDialogResult
         None = 0
@@ -80,6 +94,8 @@ Public Interface INotifier
         No = 5
         Close = 6
         Custom = 7
+        ButtonOK = Ok
+        ButtonCancel = Cancel
     End Enum
 
     ''' <summary>
@@ -92,6 +108,10 @@ Public Interface INotifier
         Information
         [Error]
         Warning
+        ShieldIcon = Shield
+        Security = Shield
+        TaskDialogWarningIcon = Warning
+        BalloonError = [Error]
     End Enum
     ''' <summary>
     ''' Returns the clicked result together with the radio, custom-button and check-box state in one
@@ -149,6 +169,21 @@ Public Interface INotifier
         ProjectSaveAs
         Options
         Close
+        ' The host's (007) application menu, numbered 0 to 7 as its reset loop walks them.
+        Ribbonmimimize = 0
+        SaveLayout = 1
+        RestoreLayout = 2
+        Navbar = 3
+        ShowPath = 4
+        CheckOptions = 5
+        OptionEditor = 6
+        AboutBox = 7
+        ' Items the text-compare plug-in (039) hides; the host's menu has none of them.
+        Import = 8
+        Information = 9
+        Print = 10
+        Export = 11
+        Menu = 12
     End Enum
     Sub EnableAppMenuItem(ByVal item As AppMenuItem, ByVal enabled As Boolean)
     Sub ShowAppMenuItem(ByVal item As AppMenuItem, ByVal visible As Boolean)

@@ -24,6 +24,16 @@ Public Interface IPlugin : Inherits INotifier
 		Right
 		Bottom
 		Left
+		' The names the host (007), Core (019) and the plug-ins (039) use for these regions.
+		MainRibbon = Top
+		ContextRibbon = Right
+		Window = Bottom
+		Ribbon = Top
+		Navigation = Left
+		SideBar = Left
+		TextCompareRight = Right
+		All = 4
+		None = -1
 	End Enum
     ''' <summary>
     ''' Controls the plugin created, keyed by name.
