@@ -27,7 +27,7 @@ Public Interface INotifications
     Sub Fatal(message As String, Optional link As String = "")
     Sub Fatal(msgNo As Integer, message As String, Optional link As String = "")
 
-    Function Count() As Integer
+    Overloads Function Count() As Integer
     ''' <summary>
     ''' Non-generic list, so callers cast the elements.
     ''' </summary>

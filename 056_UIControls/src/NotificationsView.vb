@@ -138,7 +138,7 @@ Public Class NotificationsView
                 Case C_CTRAll
                     ' Each protocol is cleared and then reported on its own, so listeners get one
                     ' event per protocol.
-                    For Each ip In Protocols.ToList()
+                    For Each ip In Protocols
                         Clear(ip.Protocol)
                         RaiseEvent AfterRemoveProtocol(ip.Protocol)
                     Next
