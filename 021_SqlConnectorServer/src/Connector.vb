@@ -90,7 +90,7 @@ Public Class Connector
     ''' other keywords in the string are dropped. On any failure, including a malformed string,
     ''' _connection is cleared and the exception is rethrown.
     ''' </summary>
-    Public Sub Connect(connection As String)
+    Public Sub Connect(connection As String) Implements ISqlConnector.Connect
         Try
 
             Dim sqlstringbuilder As New SqlConnectionStringBuilder(connection)
@@ -104,7 +104,7 @@ Public Class Connector
     ''' <summary>
     ''' Same rules as the string overload; a Nothing builder also clears _connection.
     ''' </summary>
-    Public Sub Connect(connection As SqlConnectionStringBuilder)
+    Public Sub Connect(connection As SqlConnectionStringBuilder) Implements ISqlConnector.Connect
         Try
 
             Dim sqlstringbuilder As SqlConnectionStringBuilder = connection
