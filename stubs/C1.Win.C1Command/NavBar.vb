@@ -25,6 +25,7 @@ Namespace C1.Win.C1Command
 
         Public ReadOnly Property Panel As C1NavBarPanel
         Public Property SmallImage As Image
+        Public Property ImageTransparentColor As Color
     End Class
 
     ''' <summary>One page of the navigation bar, with its button.</summary>

@@ -92,7 +92,22 @@ Namespace C1.Win.C1Command
             Me.Text = text
         End Sub
 
+        Public Sub New(text As String, toolTipText As String, imageIndex As Integer, tag As Object, collapsed As Boolean, links As IEnumerable(Of C1TopicLink))
+            Me.New(text)
+            Me.ToolTipText = toolTipText
+            Me.ImageIndex = imageIndex
+            Me.Tag = tag
+            m_Collapsed = collapsed
+            If links IsNot Nothing Then
+                For Each l In links
+                    Me.Links.Add(l)
+                Next
+            End If
+        End Sub
+
         Public ReadOnly Property Links As C1TopicLinkCollection
+        Public Property ToolTipText As String
+        Public Property ImageIndex As Integer = -1
         Public Property Text As String
         Public Property Tag As Object
         Public Property ImageList As ImageList

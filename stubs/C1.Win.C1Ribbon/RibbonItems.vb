@@ -51,6 +51,7 @@ Namespace C1.Win.C1Ribbon
         Friend m_View As ToolStripItem
 
         Public Event Click As EventHandler
+        Public Event MouseEnter As EventHandler
 
         Public Property Name As String = String.Empty
         Public Property Tag As Object
@@ -135,6 +136,7 @@ Namespace C1.Win.C1Ribbon
             m_View.ToolTipText = ToolTip
             m_View.Visible = Visible
             m_View.Enabled = Enabled
+            AddHandler m_View.MouseEnter, Sub(s, e) RaiseEvent MouseEnter(Me, e)
             Return m_View
         End Function
     End Class
@@ -295,6 +297,7 @@ Namespace C1.Win.C1Ribbon
 
         Public Property Minimum As Integer
         Public Property Maximum As Integer = 100
+        Public Property [Step] As Integer = 1
         Public Property Width As Integer = 100
 
         Public Property Value As Integer
@@ -367,6 +370,8 @@ Namespace C1.Win.C1Ribbon
         Public Sub New(ParamArray items As RibbonItem())
             Me.Items.AddRange(items)
         End Sub
+
+        Public Property AllowSelection As Boolean
     End Class
 
     ''' <summary>Hosts a WinForms control among the ribbon items.</summary>

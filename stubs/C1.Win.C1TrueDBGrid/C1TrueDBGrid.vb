@@ -41,7 +41,7 @@ Namespace C1.Win.C1TrueDBGrid
 
         Public Sub New()
             Columns = New C1DataColumnCollection(Me)
-            Splits.Add(New Split())
+            Splits.Add(New GridSplit())
             m_View.BindingContext = New BindingContext()
             Controls.Add(m_View)
             AddHandler m_View.CellValueNeeded, AddressOf View_CellValueNeeded

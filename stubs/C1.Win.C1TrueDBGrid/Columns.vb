@@ -312,12 +312,13 @@ Namespace C1.Win.C1TrueDBGrid
         End Sub
     End Class
 
-    Public Class Split
+    ''' <summary>A split (a pane of the grid); the grid has one.</summary>
+    Public Class GridSplit
         Public ReadOnly Property DisplayColumns As New C1DisplayColumnCollection
     End Class
 
     Public Class SplitCollection
-        Inherits Collection(Of Split)
+        Inherits Collection(Of GridSplit)
     End Class
 
     Public Class PrintInfo
