@@ -21,6 +21,9 @@ Public Interface IProtocol
         GeneralCenter
         GeneralBottom
 
+        ' Further names that callers use for the same alignments; each equals its alignment.
+        MiddleLeft = LeftCenter
+        MiddleCenter = CenterCenter
     End Enum
 
     Enum MsgRegion
