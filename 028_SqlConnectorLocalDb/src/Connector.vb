@@ -117,7 +117,7 @@ Public Class Connector
     ''' Create connection to specified database
     ''' </summary>
     ''' <param name="connection">Connection settings</param>
-    Public Sub Connect(ByVal connection As SqlConnectionStringBuilder)
+    Public Sub Connect(ByVal connection As SqlConnectionStringBuilder) Implements ISqlConnector.Connect
         Try
             With connection
                 'Create connection
@@ -472,7 +472,7 @@ Public Class Connector
     ''' <summary>
     ''' Public dispose call
     ''' </summary>
-    Public Sub Dispose() Implements ISqlConnector.Dispose, IDisposable.Dispose
+    Public Sub Dispose() Implements ISqlConnector.Dispose
         Dispose(True)
         GC.SuppressFinalize(Me)
     End Sub
