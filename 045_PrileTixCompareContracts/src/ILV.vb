@@ -7,6 +7,10 @@ Public Interface ILV
     ''' </summary>
     Left = 1
     Right
+    LV = Left
+    OZ = Right
+    LV_Left = Left
+    LV_Right = Right
   End Enum
 
   Event StartProgress(sender As Object, count As Integer)

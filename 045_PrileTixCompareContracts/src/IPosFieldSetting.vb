@@ -6,6 +6,13 @@ Public Interface IPosFieldSetting
     Precise
     OZ
     Fuzzy
+    Normal
+    Str
+    Int
+    IntStr
+    Text
+    Verborgen
+    BuchstabenkreisL
   End Enum
 
   Property SelectedField As Boolean

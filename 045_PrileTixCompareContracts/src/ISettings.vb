@@ -62,6 +62,10 @@ Public Interface ISettings
     ''' </summary>
     Standard
     Expert
+    CurrentUnit
+    SettingGUI
+    positionsvergleich
+    schnell
   End Enum
 
   ''' <summary>
@@ -70,6 +74,9 @@ Public Interface ISettings
   Enum enVersion
     Lite
     Pro
+    CurrentVersion
+    Others
+    Stage1
   End Enum
 
   Property Modus() As enMode
@@ -85,13 +92,24 @@ Public Interface ISettings
     Hinweis
     VR
     AB
+    None = 0
+    NOT_DEFINED = None
+    DETAIL
+    PARAGRAPH
+    FORMULA
+    TABLE
+    Titel
+    Los
+    Stoffgruppe
+    Stoff
   End Enum
 
   'We don't want to have an alphabetical sorting of the enum entrys !
   Enum enPosFields
     ''' <summary>
-    ''' Starts at 1, so 0 is no field. Each later entry counts up by one, ending with ZeitAnsatz =
-    ''' 23. Inserting or moving an entry shifts the value of every entry after it.
+    ''' Starts at 1, so 0 is no field. Each later entry counts up by one (ZeitAnsatz = 23, then
+    ''' the fields from EP_Art on). Inserting or moving an entry shifts the value of every entry
+    ''' after it.
     ''' </summary>
     Art = 1
     OZ
@@ -116,11 +134,32 @@ Public Interface ISettings
     EPAnteil5
     EPAnteil6
     ZeitAnsatz
+    EP_Art
+    Einheitspreis
+    GesamtBetrag
+    Z_BetragMatch
+    Text
+    PositionsCode
+    Flags
+    Start
+    StartCode
+    Ende
+    EndeCode
+    Zeile
+    TextZeile
+    GPU
+    QuantityFactor
+    Ref_Text
+    StdLB
+    SummeBedingung
+    SummenFaktor
+    ZEinheit
   End Enum
 
   Enum enDirection
     Left
     Right
+    LeftToRight
   End Enum
 
   Enum enTrigger
@@ -130,6 +169,14 @@ Public Interface ISettings
     null
     left
     right
+    None = null
+    OnLVLeftChanged = left
+    OnLVRightChanged = right
+    _1 = left
+    _2 = right
+    AutoCompare
+    AutoCompareRight
+    Prepare
   End Enum
 
   Enum enSynchronize
@@ -138,12 +185,43 @@ Public Interface ISettings
     Manual
     SelectedField
     Order
+    NOT_DEFINED
+    OrderNumber
+    OrdinalNumber = OrderNumber
+    ordnungszahl = OrderNumber
+    Langtext
+    LongText = Langtext
+    Kurztext
+    ShortText = Kurztext
+    Langtext_ShortText
+    Line
+    byForcedPosCode
+    ByContent
+    ByIdent
+    None
+    Normal
+    Auto
+    All
+    OZ
+    differences
+    filter_nachtrag
+    ist_soll
+    soll_ist
   End Enum
 
   Enum enCompareMethods
     ByChar
     ByWord
     ByLine
+    ByCharacters = ByChar
+    ByWords = ByWord
+    ByLines = ByLine
+    Zeichenbasiert = ByChar
+    Wortbasiert = ByWord
+    Zeilenbasiert = ByLine
+    Reality
+    AnhandLangtext
+    diff_match_patch_improved
   End Enum
 
   Enum enRibbonTab
@@ -154,11 +232,19 @@ Public Interface ISettings
   Enum enWeightMethod
     TextLength
     FieldWeight
+    length = TextLength
+    LängeGewichtung = TextLength
+    count = FieldWeight
+    FaktorGewichtung = FieldWeight
+    WeightPos
+    gleich
+    None
   End Enum
 
   Enum enRegion
     Right
     Bottom
+    DefaultRegion
   End Enum
 
   ''' <summary>
@@ -168,6 +254,20 @@ Public Interface ISettings
     Trial
     LiteLicense
     ProLicense
+    basic
+    professional
+    Demo
+    Test
+    testversion
+    Full
+    Student
+    Read
+    Write
+    Advanced
+    NotActivated
+    ActivatedSimple
+    ActivatedExtendet
+    Lizenziert_Free
   End Enum
   ReadOnly Property License As enLicense
 

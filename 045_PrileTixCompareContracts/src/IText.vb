@@ -12,6 +12,14 @@ Public Interface IText
     TXT = 1
     RTF
     HTML
+    NOT_DEFINED = 0
+    Plain = TXT
+    Short_Text
+    ANSI
+    UNICODE
+    Normal
+    Paragraph
+    Petitions
   End Enum
 
   Property TextType() As enTextType
