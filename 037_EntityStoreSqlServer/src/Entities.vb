@@ -72,7 +72,7 @@ Public Class Entities
         End Using
     End Sub
 
-    Public Sub Initialize(connectionString As String, Optional rootPartition As String = "") Implements IEntityStore.Initialize
+    Public Sub Initialize(connectionString As String, Optional rootPartition As String = "")
         Try
             Me._innerConnection = New SqlClient.SqlConnection(connectionString)
             Me._innerConnection.Open()
@@ -466,7 +466,7 @@ Public Class Entities
 
                     Dim partitions = GetPartitionList(keys, mPartition)
 
-                    For Each partition In partitions
+                    For Each partition As String In partitions
                         Dim value = New Generic.Dictionary(Of String, Object)
 
                         For Each k In keys
