@@ -34,6 +34,7 @@ Public Interface ITextCompare
 
 #Region "Methoden"
     Sub ShowInfoMessage(message As String)
+    Sub LogDebug(text As String)
     Function WriteNotifications(name As String, compareUnit As ICompareUnit, type As String, hintMessage As String, InfoMessage As String) As INotifications
 
     Function GetProgressBarCount(settings As ISettings) As Int32
