@@ -1,7 +1,7 @@
 Option Compare Text
 Option Explicit On
 Imports System
-Imports PrileTix.Contracts.ICore
+Imports IDirs = PrileTix.Contracts.ICore.IDirs
 Partial Public Class Core
     Partial Public Class CoreDirs
         Implements IDirs

@@ -2,7 +2,7 @@ Option Compare Text
 
 Imports System
 Imports PrileTix.Contracts
-Imports PrileTix.Contracts.ICore
+Imports IGAEB = PrileTix.Contracts.ICore.IGAEB
 Imports log4net
 
 Partial Public Class Core

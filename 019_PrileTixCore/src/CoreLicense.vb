@@ -3,7 +3,6 @@ Option Explicit On
 
 Imports log4net
 Imports System.IO
-Imports PrileTix.Contracts.ICore
 Partial Public Class Core
     Partial Public Class CoreLicense
         Implements PrileTix.Contracts.ICore.ILicense
@@ -20,6 +19,10 @@ Partial Public Class Core
         Private _clientFile, _productFile, _installationFile, _clientFilePath, _prodcutFilePath As String
         Private _installationID As Guid
         Private _regRequestType, _regNumber As String
+
+        Public Sub New(ByVal core As PrileTix.Contracts.ICore)
+            _c = core
+        End Sub
 
         Private Sub InitPaths()
             Try

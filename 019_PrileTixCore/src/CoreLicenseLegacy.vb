@@ -1,6 +1,6 @@
 Option Compare Text
 
-Imports PrileTix.Contracts.ICore
+Imports ILicenseLegacy = PrileTix.Contracts.ICore.ILicenseLegacy
 Partial Public Class Core
     Partial Public Class CoreLicenseLegacy
         Implements PrileTix.Contracts.ICore.ILicenseLegacy

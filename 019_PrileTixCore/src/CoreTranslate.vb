@@ -3,7 +3,6 @@ Option Explicit On
 
 Imports System
 Imports PrileTix.Contracts
-Imports PrileTix.Contracts.ICore
 Imports log4net
 Imports System.Windows.Forms
 Imports System.IO

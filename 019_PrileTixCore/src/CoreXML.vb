@@ -4,7 +4,7 @@ Option Explicit On
 Imports log4net
 Imports System.Xml.Linq
 Imports System.Xml
-Imports PrileTix.Contracts.ICore
+Imports IXML = PrileTix.Contracts.ICore.IXML
 
 Partial Public Class Core
     Partial Public Class CoreXML

@@ -6,8 +6,9 @@ Imports System.Xml
 Imports log4net
 
 Imports ttActivator.Contracts
-Imports ttActivator.Contracts.IActivator
-Imports PrileTix.Contracts.ICore
+Imports EVersion = ttActivator.Contracts.IActivator.EVersion
+Imports ILicenseLegacy = PrileTix.Contracts.ICore.ILicenseLegacy
+Imports IDirs = PrileTix.Contracts.ICore.IDirs
 
 Partial Public Class Core
     ''' <summary>
@@ -120,7 +121,7 @@ Partial Public Class Core
             Return ValidationKey("installationID")
         End Function
 
-        Public Function ProductContent() As String
+        Public Function ProductContent() As String Implements ILicenseLegacy.ILicenseFiles.ProductContent
             Try
                 Return GetActivator.SerializeInstallation(_product.data, EVersion.Activator90)
             Catch ex As Exception

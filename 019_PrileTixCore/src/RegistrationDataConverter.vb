@@ -1,7 +1,7 @@
 Option Compare Text
 Option Explicit On
 
-Imports PrileTix.Contracts.ICore
+Imports ILicenseLegacy = PrileTix.Contracts.ICore.ILicenseLegacy
 Imports log4net
 
 Partial Public Class Core

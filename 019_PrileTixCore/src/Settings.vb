@@ -51,7 +51,7 @@ Public Class Settings
         Set(value As String)
             ' With Application.Name A and value U, user partitions become A.U, and A.U.P for a
             ' named partition P.
-            currentUserKey = Application.Name + "." + value
+            currentUserKey = My.Application.Info.ProductName + "." + value
             CType(userStore, UserSettings).CurrentUser = currentUserKey
         End Set
         Get
@@ -155,7 +155,7 @@ Public Class Settings
     Private Sub RaisePropertyChanged(ByVal propertyName As String)
         RaiseEvent PropertyChanged(Me, New System.ComponentModel.PropertyChangedEventArgs(propertyName))
     End Sub
-    Public Sub AcceptChanges() Implements IChangeTracker.AcceptChanges
+    Public Sub AcceptChanges() Implements IChangeTracker.AcceptChanges, System.ComponentModel.IChangeTracking.AcceptChanges
         GetChangeTracker.AcceptChanges()
     End Sub
     Public Sub BeginEdit() Implements IChangeTracker.BeginEdit
@@ -167,7 +167,7 @@ Public Class Settings
     Public Sub EndEdit() Implements IChangeTracker.EndEdit
         GetChangeTracker.EndEdit()
     End Sub
-    Public ReadOnly Property IsChanged() As Boolean Implements IChangeTracker.IsChanged
+    Public ReadOnly Property IsChanged() As Boolean Implements IChangeTracker.IsChanged, System.ComponentModel.IChangeTracking.IsChanged
         Get
             Return GetChangeTracker.IsChanged
         End Get

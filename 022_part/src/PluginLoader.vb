@@ -93,7 +93,7 @@ Friend NotInheritable Class PluginLoader
                 ' Get Check Sum Of Plugin
                 Dim checkSum = GetChecksum(filePath)
                 Return Reflection.Assembly.LoadFrom(filePath, checkSum,
-                                                    Configuration.Assemblies.AssemblyHashAlgorithm.MD5)
+                                                    System.Configuration.Assemblies.AssemblyHashAlgorithm.MD5)
             Else
                 Return Nothing
             End If
