@@ -9,4 +9,12 @@ Public Enum CreateImportResult
     NotImplemented
     UnknownFormat
     UnexpectedError
+    ' The names the importer (011) returns and the text compare (039) reads.
+    Successful = OK
+    NoObject = UnknownFormat
+    Unknown = UnknownFormat
+    ErrorCreate = UnexpectedError
+    Failed = UnexpectedError
+    isGaebOrXML
+    FileNotFound
 End Enum

@@ -38,6 +38,13 @@ Public Interface IBuffer
         Canceled
         OK
         Unknown
+        ' The names the buffer (011) returns and the text compare (039) reads.
+        Success = OK
+        Successful = OK
+        Cancel = Canceled
+        CancelByUser = Canceled
+        CanceledByUser = Canceled
+        Failed = Unknown
     End Enum
     Overloads Function LoadFromFile() As LoadFromFileResults
     Overloads Function LoadFromFile(ByVal Encoding As System.Text.Encoding) As LoadFromFileResults

@@ -57,6 +57,59 @@ Public Interface IDocumentStructure
         stTML
         stOENormA
         stEFB
+        ' The names the importers (011, 015, 036, 041) and the text compare (039) use.
+        None = stUnknown
+        Undefined = stUnknown
+        Unset = stUnknown
+        eUNDEFINED = stUnknown
+        GAEB90 = stGaeb90
+        gaebXML30 = stGaebXML30
+        gaebXML31 = stGaebXML31
+        gaebXML20 = stEFB + 1
+        gaebXML21
+        Positions
+        GAEBAufmass
+        LV
+        LVeintragen
+        BEWering
+        VV
+        ICatalogGroup
+        ICatalogSubGroup
+        ICatalogItem
+        ICatalogUGroup
+        ICatalogTml
+        ICatalogKennzeichnungen
+        IProcGroup
+        IProcCatalogGroup
+        IFilter
+        IGroup
+        IGroupItem
+        Vergabeverfahren
+        VergabeverAngebote
+        VergabeverInsert
+        isGaebOrXML
+        Catalog
+        f81Catalog
+        Katalog
+        Bereich
+        BereichAGroup
+        BereichLVgroup
+        BereichHierarchisch
+        Position
+        Texte
+        Text
+        Langtext
+        ScrapBook
+        Angebot
+        Auftrag
+        Artikelliste
+        GAEB_DA_XML_X80
+        GAEB_DA_XML_X81
+        GAEB_DA_XML_X83
+        GAEB_DA_XML_X84
+        X81__X84_X86__Import
+        X81__X84_X86_Import_noAccess
+        X81__X84_X86_Import_Offline
     End Enum
 
     ReadOnly Property ThisStructureType As StructureType

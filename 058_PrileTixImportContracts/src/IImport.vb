@@ -40,4 +40,9 @@ Public Interface IImport
     '''Speicherort des Kataloges (read/write)
     Property CatalogDir As String
 
+    ''' <summary>
+    ''' The import settings (011 Import holds them).
+    ''' </summary>
+    Property Settings As ISettings
+
 End Interface

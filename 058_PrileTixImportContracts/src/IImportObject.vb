@@ -26,6 +26,22 @@ Public Interface IImportObject
         MissingStylesheet
         BufferNotLoaded
         Cancel
+        ' The names the importers (015, 036, 041) return and the text compare (039) reads.
+        Successful = OK
+        None = OK
+        StructureComplete = OK
+        [Error] = UnexpectedError
+        UnknownError = UnexpectedError
+        DoneWithError = UnexpectedError
+        StructureError = UnexpectedError
+        BadInput = BufferNotLoaded
+        FileNotLoaded = BufferNotLoaded
+        Canceled = Cancel
+        UserInterrupted = Cancel
+        eAbgelehnt
+        NoStructure
+        InvalidFile
+        IdError
     End Enum
 
     Enum MakeGenericResults
@@ -36,6 +52,11 @@ Public Interface IImportObject
         BufferNotLoaded
         StructureNotLoaded
         Cancel
+        ' The names the importers (015, 036, 041) return.
+        None = OK
+        UnknownError = UnexpectedError
+        Undefined
+        eAbgelehnt
     End Enum
 
     ''' <summary>
@@ -52,6 +73,23 @@ Public Interface IImportObject
         StructureNotLoaded
         UnexpectedError
         Cancel
+        ' The names the importers (015, 036, 041) return and the text compare (039) reads.
+        Success = OK
+        Successful = OK
+        [Error] = UnexpectedError
+        Fehler = UnexpectedError
+        UnknownError = UnexpectedError
+        eSystemfehler = UnexpectedError
+        Abgebrochen = Cancel
+        BadInput = BufferNotLoaded
+        FileNotLoaded = BufferNotLoaded
+        StructureError = StructureNotLoaded
+        MakeStructureIncomplete = StructureNotLoaded
+        TemplateFailed
+        eAbgelehnt
+        MultiKeyError
+        MultiKeyExists
+        NoMultiImportPossible
     End Enum
 
     ''' <summary>
@@ -92,14 +130,22 @@ Public Interface IImportObject
     ''' </summary>
     Enum ProtocolKeys
         ''' <summary>
-        ''' ImportBase creates one protocol per member and names it in ProtokollName. A new
-        ''' member without a case there gets an empty name.
+        ''' ImportBase creates one protocol per member and names it in ProtokollName. A member
+        ''' without a case there is named by its member name.
         ''' </summary>
         pkCreate
         pkMakeBuffer
         pkMakeStructure
         pkMakeTML
         pkMakeGeneric
+        ' The keys the importers (036, 041) write to; each is a protocol of its own.
+        Import
+        [Structure]
+        TmlImport
+        ImportNotifications
+        Info
+        [Error]
+        Transformation2TML
     End Enum
     ''' <summary>
     ''' Filled in the ImportBase constructor, one entry per ProtocolKeys member.

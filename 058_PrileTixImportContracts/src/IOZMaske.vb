@@ -11,6 +11,20 @@ Public Interface IOZMaske
         mtOENormA2063   'OENorm A 2063
         mtText          'GAEB DA XML Textdokument
         mtTT            'GAEB TargetTrader
+        ' The names the importer (011) uses.
+        Undefined = mtUnknown
+        GAEB90 = mtGaeb90
+        GAEBDA = mtGaebXML
+        GAEB80
+        GAEB82
+        GAEB83
+        GAEB85
+        Katalog
+        LV
+        Bereich
+        Gruppe
+        Position
+        Artikel
     End Enum
 
     Enum ECheckOZError
@@ -35,6 +49,8 @@ Public Interface IOZMaske
     Enum ELevelFillChars
         lfcZero     'Leading Zeros
         lfcSpace    'Leading Spaces
+        Zero = lfcZero
+        Blank = lfcSpace
     End Enum
 
     ''' <summary>
@@ -69,6 +85,13 @@ Public Interface IOZMaske
         lvgPosIndex
         lvgNull
         lvgUndef
+        ' The names the importer (011) uses.
+        UNDEFINED = lvgUndef
+        LV_TEXT
+        LV_GLIED
+        LV_MENGE
+        LV_TOTAL
+        EP
     End Enum
     Enum ELVPosTyp
         lvposLos

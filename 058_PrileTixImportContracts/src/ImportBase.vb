@@ -53,8 +53,7 @@ Public MustInherit Class ImportBase
     End Function
 
     ''' <summary>
-    ''' A key without a case here gets an empty name, so a new ProtocolKeys value needs its own
-    ''' case.
+    ''' A key without a case here is named by its member name.
     ''' </summary>
     Private Function ProtokollName(ByVal e As IImportObject.ProtocolKeys) As String
         Select Case e
@@ -64,7 +63,7 @@ Public MustInherit Class ImportBase
             Case IImportObject.ProtocolKeys.pkMakeStructure : Return "MakeStructure"
             Case IImportObject.ProtocolKeys.pkMakeTML : Return "MakeTML"
             Case Else
-                Return String.Empty
+                Return e.ToString()
         End Select
     End Function
     Protected ReadOnly Property [Structure] As IDocumentStructure
