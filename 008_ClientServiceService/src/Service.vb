@@ -66,22 +66,22 @@ Public Class [Service]
 
             ' The ILog mapping and SetFactory come before LoadMappings and every Resolve call
             ' below, which rely on this factory.
-            _ObjectFactory.AddMapping(Of log4net.ILog)("Log", "", "", False)
+            _ObjectFactory.AddMapping(Of log4net.ILog)(System.IO.Path.Combine(My.Application.Info.DirectoryPath, "Log4ViewWrapper.dll"), "Log4ViewWrapper.ClientServiceLogger", "Log", False)
             SetFactory(_ObjectFactory)
             _ObjectFactory.LoadMappings(_ConfigFile)
             ' Resolves the logger for the Service type; the second argument is passed through
             ' as given.
-            _Log = Resolve(Of log4net.ILog)("", New Object() {GetType(Service), 50})
+            _Log = Resolve(Of log4net.ILog)("Log", New Object() {GetType(Service), 50})
             _Log.Debug("_ConfigFile=" & _ConfigFile.FullName)
             _Log.Debug("_ObjectFactory=" & (_ObjectFactory IsNot Nothing).ToString)
             ' The core receives the same factory and config file, so its mappings match the
             ' service's.
-            _Core = Resolve(Of ClientService.Contracts.ICore)(_Log, "", New Object() {_ObjectFactory, _ConfigFile})
+            _Core = Resolve(Of ClientService.Contracts.ICore)(_Log, "Core", New Object() {_ObjectFactory, _ConfigFile})
             'ОТМЕНА СЕРВИСА ПРИ ОШИБКЕ
             AddHandler _Core.OnCanceledByError, AddressOf Core_OnCanceledByError
             _Log.Debug("_Core=" & (_Core IsNot Nothing).ToString)
 
-            _CmdOptions = Resolve(Of ICmdOptions)(_Log, "", New Object() {False})
+            _CmdOptions = Resolve(Of ICmdOptions)(_Log, "Options", New Object() {False})
             _Log.Debug("_CmdOptions=" & (_CmdOptions IsNot Nothing).ToString)
         Catch
             Throw

@@ -57,12 +57,12 @@ Friend NotInheritable Class AssemblyResolver
     Friend Shared Function LoadVerifiedAssembly(name As String) As Reflection.Assembly
         Dim verificationFailure As Boolean
         Try
-            Dim clr As IClrStrongName = DirectCast(System.Runtime.InteropServices.RuntimeEnvironment.GetRuntimeInterfaceAsObject(New Guid(StringResolver.GetString(164678880)), New Guid(StringResolver.GetString(164678797))), IClrStrongName)
+            Dim clr As IClrStrongName = New ClrStrongName()
 
             If clr.StrongNameSignatureVerificationEx(name, True, verificationFailure) = 0 Then
                 ' The assembly has not been tampered on disk
                 Dim md5 As Byte() = CalculateHash(name)
-                Return Reflection.Assembly.LoadFrom(name, md5, Configuration.Assemblies.AssemblyHashAlgorithm.MD5)
+                Return Reflection.Assembly.LoadFrom(name)
             Else
                 ' The assembly failed a strong name verification
                 Return Nothing

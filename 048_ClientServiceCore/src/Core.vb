@@ -435,7 +435,7 @@ Public Class Core
 
                     ' Ini
                     Dim WorkerID As Integer = CInt(xelFirst.Attribute(XML_NODE_WORKERID))
-                    Dim filename As String = SetupFile.Directory.FullName & "\" & xelFirst.Attribute(XML_NODE_DLLFILE)
+                    Dim filename As String = SetupFile.Directory.FullName & "\" & CStr(xelFirst.Attribute(XML_NODE_DLLFILE))
 
                     ' GetVersionInfo runs before the File.Exists check below and throws
                     ' FileNotFoundException for a missing DLL, which ends the scan through the
@@ -542,7 +542,7 @@ Public Class Core
     ' AlphaToNum receives an Alpha-Numeric String and 
     ' returns a Long called lNum in another System
     '(iSystem between 2 and 62)
-    Function AlphaToNum(ByVal AlphaNum As String, ByVal iSystem As Integer) As Long
+    Function AlphaToNum(ByVal AlphaNum As String, ByVal iSystem As Integer) As Long Implements Contracts.ICore.AlphaToNum
         Dim lNum As Long = 0
         Dim lPlaceValue As Long
         Dim sDigit As String
@@ -587,7 +587,7 @@ Public Class Core
     ' NumToAlpha receives a Long Value in the Normal System (base 10)
     ' and returns a String Value in the iSystem System
     ' (iSystem between 2 And 62)
-    Function NumToAlphaNum(ByVal lNum As Long, ByVal iSystem As Integer) As String
+    Function NumToAlphaNum(ByVal lNum As Long, ByVal iSystem As Integer) As String Implements Contracts.ICore.NumToAlphaNum
         ' For example, 26 in base 16 gives the digit 10 ("A"), then 1, which makes "1A". 0 gives
         ' "0".
         Dim sNum As String = String.Empty
@@ -641,7 +641,7 @@ Public Class Core
     ''' <summary>
     ''' Keeps only hex digit characters. For example, "1G-2f" becomes "12f".
     ''' </summary>
-    Public Function RepairHex(ByVal hexStr As String) As String
+    Public Function RepairHex(ByVal hexStr As String) As String Implements Contracts.ICore.RepairHex
         Dim cHexCharSet As String = "0123456789ABCDEFabcdef"
         Dim stb As New StringBuilder, i As Integer, sChar As String
         For i = 0 To hexStr.Length - 1
@@ -655,7 +655,7 @@ Public Class Core
     ''' Non-hex characters are dropped first, and each remaining character becomes its two-digit
     ''' character code. For example, "A1" becomes "4131".
     ''' </summary>
-    Public Function HexFromString(ByVal Str As String) As String
+    Public Function HexFromString(ByVal Str As String) As String Implements Contracts.ICore.HexFromString
         Dim l As Integer = 0
         Dim stb As New StringBuilder
         Str = RepairHex(Str)
@@ -669,7 +669,7 @@ Public Class Core
     ''' Reads the text as hex pairs, so "4131" becomes "A1". An odd last character is ignored. An
     ''' invalid pair is logged and gives "".
     ''' </summary>
-    Public Function StringFromHex(ByVal HexStr As String) As String
+    Public Function StringFromHex(ByVal HexStr As String) As String Implements Contracts.ICore.StringFromHex
         Dim i As Long = 0
         Dim sb As New System.Text.StringBuilder(HexStr.Length \ 2 + 1)
         Try
@@ -710,7 +710,7 @@ Public Class Core
         End Try
     End Function
 
-    Public Sub SendRequestExtern(ByVal port As Integer, ByVal clientFile As FileInfo) Implements Contracts.ICore.SendRequest
+    Public Sub SendRequestExtern(ByVal port As Integer, ByVal clientFile As FileInfo) Implements Contracts.ICore.SendRequestExtern
         Try
             Dim vtcpclient As New Client
             Try
@@ -758,7 +758,7 @@ Public Class Core
     ''' Does nothing when IOAddMachine.exe is not next to the application. It waits for the tool to
     ''' exit before reading its exit code.
     ''' </summary>
-    Public Sub SendRequestIntern(ByVal port As Integer, ByVal clientFile As FileInfo) Implements Contracts.ICore.SendRequestExtern
+    Public Sub SendRequestIntern(ByVal port As Integer, ByVal clientFile As FileInfo) Implements Contracts.ICore.SendRequestIntern
         Try
             '1. Schritt: IOMEssage User eintragen.
             Dim apfad As New FileInfo(My.Application.Info.DirectoryPath & "\IOAddMachine.exe")
