@@ -27,12 +27,12 @@ Public Class Client
 
             Select Case (address.AbsoluteUri.ToLower().Split(":"c)(0))
                 Case "http"
-                    _binding = New System.ServiceModel.NetHttpBinding()
+                    _binding = New System.ServiceModel.BasicHttpBinding()
                     ' For buffered transfers WCF requires MaxBufferSize to equal
                     ' MaxReceivedMessageSize, so pass the same value for both. The default is
                     ' 1024 * 64 = 65536 bytes.
-                    DirectCast(_binding, System.ServiceModel.NetHttpBinding).MaxBufferSize = _maxBufferSize
-                    DirectCast(_binding, System.ServiceModel.NetHttpBinding).MaxReceivedMessageSize = _maxReceivedMessageSize
+                    DirectCast(_binding, System.ServiceModel.BasicHttpBinding).MaxBufferSize = _maxBufferSize
+                    DirectCast(_binding, System.ServiceModel.BasicHttpBinding).MaxReceivedMessageSize = _maxReceivedMessageSize
 
                 Case "https"
                     Throw New Exception("HTTPS service not supported. Use TCP for secured connection")
@@ -159,10 +159,10 @@ Public Class Host
             ' Nothing, and AddServiceEndpoint then fails into the handler.
             Select Case (address.AbsoluteUri.ToLower().Split(":"c)(0))
                 Case "http"
-                    _binding = New System.ServiceModel.NetHttpBinding()
+                    _binding = New System.ServiceModel.BasicHttpBinding()
 
-                    DirectCast(_binding, System.ServiceModel.NetHttpBinding).MaxBufferSize = _maxBufferSize
-                    DirectCast(_binding, System.ServiceModel.NetHttpBinding).MaxReceivedMessageSize = _maxReceivedMessageSize
+                    DirectCast(_binding, System.ServiceModel.BasicHttpBinding).MaxBufferSize = _maxBufferSize
+                    DirectCast(_binding, System.ServiceModel.BasicHttpBinding).MaxReceivedMessageSize = _maxReceivedMessageSize
 
                 Case "https"
                     Throw New Exception("HTTPS service not supported. Use TCP for secured connection")

@@ -78,6 +78,31 @@ Friend NotInheritable Class WcfConnectorService
         Return Convert.ToBase64String(System.Text.Encoding.Default.GetBytes(OnMessageEvent.Invoke(New Request(ident, Value.FromBase64)))).ToBase64
     End Function
 
+    ''' <summary>
+    ''' The connection settings belong to the Host that serves this instance.
+    ''' </summary>
+    Public Function Address() As String Implements IWcfConnector.Address
+        Return String.Empty
+    End Function
+
+    Public ReadOnly Property Binding As Channels.Binding Implements IWcfConnector.Binding
+        Get
+            Return Nothing
+        End Get
+    End Property
+
+    Public ReadOnly Property MaxBufferSize As Integer Implements IWcfConnector.MaxBufferSize
+        Get
+            Return 0
+        End Get
+    End Property
+
+    Public ReadOnly Property MaxReceivedMessageSize As Integer Implements IWcfConnector.MaxReceivedMessageSize
+        Get
+            Return 0
+        End Get
+    End Property
+
 #Region " IDisposable Support "
 
     ' To detect redundant calls
@@ -98,7 +123,7 @@ Friend NotInheritable Class WcfConnectorService
         Me.disposedValue = True
     End Sub
 
-    Public Sub Dispose()
+    Public Sub Dispose() Implements IDisposable.Dispose
         ReleaseResources(True)
         GC.SuppressFinalize(Me)
     End Sub
