@@ -81,7 +81,7 @@ Friend NotInheritable Class FactoryResolver
     Friend Shared Function LoadVerifiedAssembly(asmPath As String) As System.[Reflection].Assembly
         Try
             Dim strongNameSignatureVerified As Int32, verificationForced As Boolean
-            Dim clrStrongName = DirectCast(System.Runtime.InteropServices.RuntimeEnvironment.GetRuntimeInterfaceAsObject(GetType(Security.Contracts.ClrStrongName).GUID, GetType(IClrStrongName).GUID), IClrStrongName)
+            Dim clrStrongName As IClrStrongName = New ClrStrongName()
 
             strongNameSignatureVerified = clrStrongName.StrongNameSignatureVerificationEx(asmPath, True, verificationForced)
 
