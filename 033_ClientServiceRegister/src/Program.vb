@@ -13,12 +13,12 @@ Module Program
                 appDir = New DirectoryInfo(Path.Combine(Environment.GetFolderPath(Environment.SpecialFolder.ProgramFilesX86), "ClientService"))
             End If
             If appDir.Exists Then
-                _ConfigFile = New FileInfo(Path.Combine(appDir.FullName, "ClientService.config"))
+                _ConfigFile = New FileInfo(Path.Combine(appDir.FullName, "ClientServiceCore.xml"))
                 If _ConfigFile.Exists Then
                     Dim reader As ConfigReader.Contracts.IConfigReader = New ConfigReader.Reader(_ConfigFile)
                     ' A missing key yields "0" and an unparsable value leaves _Port at 0, so Main
                     ' skips the connection.
-                    Integer.TryParse(reader.GetValue("settings", "ServicePort", "0"), _Port)
+                    Integer.TryParse(reader.GetValue("System", "ServicePort", "0"), _Port)
                 End If
             End If
             Return _Port

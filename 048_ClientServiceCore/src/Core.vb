@@ -88,8 +88,8 @@ Public Class Core
     End Function
 
     ''' <summary>
-    ''' Returns the names of all *.ready files without extension, joined by ":". For example,
-    ''' A.ready and B.ready give "A:B", and no files give "". If the Workflow folder is missing,
+    ''' Returns the names of all *.tns marker files that StoreMessage writes without extension, joined by ":". For example,
+    ''' A.tns and B.tns give "A:B", and no files give "". If the Workflow folder is missing,
     ''' GetFiles throws and the exception is passed on.
     ''' </summary>
     Private Function LoadMessage() As String
@@ -97,7 +97,7 @@ Public Class Core
             Dim retVal As String = String.Empty
 
             Dim wfoStore As New System.IO.DirectoryInfo(Path.Combine(_dataDir, "Workflow"))
-            For Each fileItem As FileInfo In wfoStore.GetFiles("*.ready")
+            For Each fileItem As FileInfo In wfoStore.GetFiles("*.tns")
                 Dim blockVerfahrenLicence As String = Path.GetFileNameWithoutExtension(fileItem.FullName)
 
                 ' IIf evaluates both arms. Only the choice of a leading ":" depends on retVal

@@ -25,12 +25,12 @@ Public Class RegisterTests
         Dim port = CType(probe.LocalEndpoint, IPEndPoint).Port
         probe.Stop()
 
-        ' The program looks for ClientService\ClientService.config under the program files folder,
+        ' The program looks for ClientService\ClientServiceCore.xml (the service's settings) under the program files folder,
         ' which Mono gives as "", so the folder is taken from the current directory.
         Dim dir = Path.Combine(Path.GetTempPath(), "csreg-" & Guid.NewGuid().ToString("N"))
         Directory.CreateDirectory(Path.Combine(dir, "ClientService"))
-        File.WriteAllText(Path.Combine(dir, "ClientService", "ClientService.config"),
-                          "<config><settings><param Name=""ServicePort"" value=""" & port & """/></settings></config>")
+        File.WriteAllText(Path.Combine(dir, "ClientService", "ClientServiceCore.xml"),
+                          "<configuration><System><add Name=""ServicePort"" value=""" & port & """/></System></configuration>")
         Dim previous = Environment.CurrentDirectory
         Environment.CurrentDirectory = dir
         Try
