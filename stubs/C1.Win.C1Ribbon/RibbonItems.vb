@@ -59,6 +59,8 @@ Namespace C1.Win.C1Ribbon
         Public Property Font As Font
         Public Property TextImageRelation As TextImageRelation
         Public Property Selected As Boolean
+        Public Property MarginTop As Integer
+        Public Property MarginBottom As Integer
         ''' <summary>The collection owner: a group, a tab's item, a menu or the application menu.</summary>
         Public Property Parent As Object
 
@@ -179,6 +181,11 @@ Namespace C1.Win.C1Ribbon
         Public Overloads Function Add(item As RibbonItem) As Integer
             MyBase.Add(item)
             Return Count - 1
+        End Function
+
+        ''' <summary>Adds a button with the text, as combo boxes list their entries.</summary>
+        Public Overloads Function Add(text As String) As Integer
+            Return Add(New RibbonButton(text))
         End Function
 
         Public Sub AddRange(items As RibbonItem())
@@ -415,8 +422,6 @@ Namespace C1.Win.C1Ribbon
         Public Property DropDownAlign As DropDownAlignment
         Public Property DropDownStyle As RibbonComboBoxStyle
         Public Property TextAlign As HorizontalAlignment
-        Public Property MarginTop As Integer
-        Public Property MarginBottom As Integer
         Public Property [ReadOnly] As Boolean
 
         Public ReadOnly Property Items As RibbonItemCollection

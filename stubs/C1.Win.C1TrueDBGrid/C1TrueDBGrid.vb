@@ -390,6 +390,10 @@ Namespace C1.Win.C1TrueDBGrid
         End Sub
 
         Private Sub View_CellBeginEdit(sender As Object, e As DataGridViewCellCancelEventArgs)
+            If e.RowIndex < RowCount AndAlso FetchStyleFor(e.RowIndex, e.ColumnIndex).Locked Then
+                e.Cancel = True
+                Return
+            End If
             Dim a As New BeforeColEditEventArgs(DataIndex(e.ColumnIndex), DisplayColumn(e.ColumnIndex))
             RaiseEvent BeforeColEdit(Me, a)
             e.Cancel = a.Cancel
@@ -402,14 +406,20 @@ Namespace C1.Win.C1TrueDBGrid
         End Sub
 
         Private Sub View_CellFormatting(sender As Object, e As DataGridViewCellFormattingEventArgs)
-            Dim dc = DisplayColumn(e.ColumnIndex)
-            If dc Is Nothing OrElse e.RowIndex >= RowCount Then Return
-            Dim s As New Style() With {.BackColor = dc.Style.BackColor, .ForeColor = dc.Style.ForeColor, .Font = dc.Style.Font}
-            If dc.FetchStyle Then RaiseEvent FetchCellStyle(Me, New FetchCellStyleEventArgs(e.RowIndex, DataIndex(e.ColumnIndex), dc, s))
+            If DisplayColumn(e.ColumnIndex) Is Nothing OrElse e.RowIndex >= RowCount Then Return
+            Dim s = FetchStyleFor(e.RowIndex, e.ColumnIndex)
             If Not s.BackColor.IsEmpty Then e.CellStyle.BackColor = s.BackColor
             If Not s.ForeColor.IsEmpty Then e.CellStyle.ForeColor = s.ForeColor
             If s.Font IsNot Nothing Then e.CellStyle.Font = s.Font
         End Sub
+
+        ''' <summary>The column's style for a cell, changed by FetchCellStyle where the column fetches styles.</summary>
+        Private Function FetchStyleFor(row As Integer, viewCol As Integer) As Style
+            Dim dc = DisplayColumn(viewCol)
+            Dim s As New Style() With {.BackColor = dc.Style.BackColor, .ForeColor = dc.Style.ForeColor, .Font = dc.Style.Font, .Locked = dc.Locked OrElse dc.Style.Locked}
+            If dc.FetchStyle Then RaiseEvent FetchCellStyle(Me, New FetchCellStyleEventArgs(row, DataIndex(viewCol), dc, s))
+            Return s
+        End Function
 
         Private Sub View_UserDeletingRow(sender As Object, e As DataGridViewRowCancelEventArgs)
             Dim a As New CancelEventArgs()

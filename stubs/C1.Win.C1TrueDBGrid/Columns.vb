@@ -55,6 +55,8 @@ Namespace C1.Win.C1TrueDBGrid
         Public Property ForeColor As Color = Color.Empty
         Public Property Font As Font
         Public Property HorizontalAlignment As AlignHorzEnum
+        ''' <summary>A locked cell cannot be edited.</summary>
+        Public Property Locked As Boolean
     End Class
 
     ''' <summary>Named styles; an unknown name adds a style under it.</summary>
