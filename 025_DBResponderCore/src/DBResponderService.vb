@@ -87,6 +87,24 @@ Friend Class DBResponderService
 
     End Sub
 
+    Public ReadOnly Property Binding As Channels.Binding Implements DBResponder.Contracts.IDBResponder.Binding
+        Get
+            Return _DBResponder.Binding
+        End Get
+    End Property
+
+    Public ReadOnly Property MaxBufferSize As Integer Implements DBResponder.Contracts.IDBResponder.MaxBufferSize
+        Get
+            Return _DBResponder.MaxBufferSize
+        End Get
+    End Property
+
+    Public ReadOnly Property MaxReceivedMessageSize As Integer Implements DBResponder.Contracts.IDBResponder.MaxReceivedMessageSize
+        Get
+            Return _DBResponder.MaxReceivedMessageSize
+        End Get
+    End Property
+
 #End Region
 
 End Class

@@ -147,7 +147,7 @@ Public Class ServiceHandler
     ''' <summary>
     ''' communication with DB resources via wcf
     ''' </summary>
-    Public Function SendRequest(ByVal Type As Integer, ByVal Data As String) As String Implements WCFConnector.Contracts.IWcfConnector.SendRequest
+    Public Function SendRequest(ByVal Type As Integer, ByVal Data As String) As String Implements IDBResponder.SendRequest
 
         Dim methodResult As String = String.Empty
         Try
@@ -167,9 +167,30 @@ Public Class ServiceHandler
         Return methodResult
     End Function
 
-    Public Sub SetRequestTimeOut(ByVal MilliSeconds As Integer) Implements WCFConnector.Contracts.IWcfConnector.SetRequestTimeOut
+    Public Sub SetRequestTimeOut(ByVal MilliSeconds As Integer) Implements IDBResponder.SetRequestTimeOut
 
     End Sub
+
+    ''' <summary>
+    ''' The handler holds no binding: each forwarded call opens its own connector client.
+    ''' </summary>
+    Public ReadOnly Property Binding As Channels.Binding Implements IDBResponder.Binding
+        Get
+            Return Nothing
+        End Get
+    End Property
+
+    Public ReadOnly Property MaxBufferSize As Integer Implements IDBResponder.MaxBufferSize
+        Get
+            Return Me.mMaxBufferSize
+        End Get
+    End Property
+
+    Public ReadOnly Property MaxReceivedMessageSize As Integer Implements IDBResponder.MaxReceivedMessageSize
+        Get
+            Return Me.mMaxReceivedMessageSize
+        End Get
+    End Property
 
     Private Shared Function getNewtoBase(ByVal num As Long, ByVal base As Integer) As String
         Dim remainder As Decimal

@@ -37,11 +37,11 @@ Public Class ServiceHost
             Select Case serviceAddress.AbsoluteUri.ToLower.Split(":"c)(0)
                 Case "http"
 
-                    Me.mBinding = New NetHttpBinding
-                    CType(Me.mBinding, NetHttpBinding).MaxBufferSize = Me.mMaxBufferSize
-                    CType(Me.mBinding, NetHttpBinding).MaxReceivedMessageSize = Me.mMaxReceivedMessageSize
-                    CType(Me.mBinding, NetHttpBinding).MessageEncoding = NetHttpMessageEncoding.Text
-                    CType(Me.mBinding, NetHttpBinding).TextEncoding = System.Text.Encoding.UTF8
+                    Me.mBinding = New BasicHttpBinding
+                    CType(Me.mBinding, BasicHttpBinding).MaxBufferSize = Me.mMaxBufferSize
+                    CType(Me.mBinding, BasicHttpBinding).MaxReceivedMessageSize = Me.mMaxReceivedMessageSize
+                    CType(Me.mBinding, BasicHttpBinding).MessageEncoding = WSMessageEncoding.Text
+                    CType(Me.mBinding, BasicHttpBinding).TextEncoding = System.Text.Encoding.UTF8
 
                 Case "https"
                     Throw New Exception("protocol is not implemented [https].")
