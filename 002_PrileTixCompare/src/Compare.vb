@@ -19,6 +19,14 @@ Public Class Compare : Inherits PluginBase : Implements Contracts.ICompare
 
 #Region "Constructors"
 
+    ''' <summary>
+    ''' The form in which templates and the text compare settings resolve this plugin: with the
+    ''' factory alone, so without a notifier.
+    ''' </summary>
+    Public Sub New(factory As ObjectFactory.Contracts.IObjectFactory)
+        Me.New(factory, Nothing)
+    End Sub
+
     Public Sub New(factory As ObjectFactory.Contracts.IObjectFactory, notifier As PrileTix.Contracts.INotifier)
         MyBase.New(factory, notifier)
         Assert.NotNull(factory)
@@ -195,7 +203,7 @@ Public Class Compare : Inherits PluginBase : Implements Contracts.ICompare
     Public Overrides Sub WillProjectSaveAs(project As IProject, ByRef cancel As Boolean)
     End Sub
 
-    Public Function GetObject(Of T)(factory As IObjectFactory, ByVal ParamArray params() As Object) As T
+    Public Function GetObject(Of T)(factory As IObjectFactory, ByVal ParamArray params() As Object) As T Implements Contracts.ICompare.GetObject
 
         GetObject = Nothing
 
@@ -259,7 +267,7 @@ Public Class Compare : Inherits PluginBase : Implements Contracts.ICompare
 
     End Function
 
-    Public Function GetObject(Of T)(serialized As String) As T
+    Public Function GetObject(Of T)(serialized As String) As T Implements Contracts.ICompare.GetObject
         Try
             Return CType(BinarySerializer.DeserializeFromBase64(serialized), T)
 
@@ -268,7 +276,7 @@ Public Class Compare : Inherits PluginBase : Implements Contracts.ICompare
         End Try
     End Function
 
-    Public Function Serialize(obj As Object) As String
+    Public Function Serialize(obj As Object) As String Implements Contracts.ICompare.Serialize
         Try
             Return BinarySerializer.SerializeToBase64(obj)
 

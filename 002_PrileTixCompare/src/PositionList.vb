@@ -1,6 +1,5 @@
 Imports UIControls.Contracts
 Imports PrileTix.Compare.Contracts
-Imports PrileTix.Contracts
 Imports ObjectFactory.Contracts
 Imports log4net
 Imports System.Text
@@ -13,12 +12,12 @@ Imports System.Text.RegularExpressions
 ''' comparison and the display texts built from the current template.
 ''' </summary>
 Public Class PositionList
-    Implements IPositionList
+    Implements ILV
 
 #Region "Field"
     Private _Log As ILog = LogManager.GetLogger(GetType(PositionList))
     Private _ObjectFactory As IObjectFactory = Nothing
-    Private _Plugin As IPlugin = Nothing
+    Private _Plugin As PrileTix.Contracts.IPlugin = Nothing
     Private _OZFormatString As String = String.Empty
     Private _LVPosList As IList(Of IListNode) = Nothing
     Private _LVPosRowLength As Integer = 0
@@ -64,7 +63,7 @@ Public Class PositionList
     ''' <summary>
     ''' Load Positions list
     ''' </summary>
-    Public Sub LoadPosList() Implements IPositionList.LoadPosList
+    Public Sub LoadPosList() Implements ILV.LoadPosList
         Try
             If _file IsNot Nothing Then
                 Me.FileName = _file.name
@@ -115,11 +114,11 @@ Public Class PositionList
         End Try
     End Sub
 
-    Public Property FileName As String = String.Empty Implements IPositionList.FileName
+    Public Property FileName As String = String.Empty Implements ILV.FileName
 
-    Public Property LVTextType As IText.enTextType = IText.enTextType.Short_Text Implements IPositionList.LVTextType
+    Public Property LVTextType As IText.enTextType = IText.enTextType.Short_Text Implements ILV.LVTextType
 
-    Public Property PosList As IList(Of IListNode) Implements IPositionList.PosList
+    Public Property PosList As IList(Of IListNode) Implements ILV.PosList
         Get
             ' Rebuilt from _LVPosList on every read, with the root (ParentId 0) excluded and the
             ' rest ordered by Id. A value assigned through the setter is replaced at the next
@@ -133,8 +132,8 @@ Public Class PositionList
         End Set
     End Property
 
-    Public Property NotTrialList As IList(Of IListNode) Implements IPositionList.NotTrialList
-    Public Property TrialList As IList(Of IListNode) Implements IPositionList.TrialList
+    Public Property NotTrialList As IList(Of IListNode) Implements ILV.NotTrialList
+    Public Property TrialList As IList(Of IListNode) Implements ILV.TrialList
 
     ''' <summary>
     ''' Wandelt z.B. einen Doublezeilenumbruch in 
@@ -746,7 +745,7 @@ Public Class PositionList
             Next
             lvl -= 1
             posIndex = 0
-        Catch To_early_to_optimize
+        Catch To_early_to_optimize As Exception
             Throw
         End Try
     End Sub
@@ -856,7 +855,7 @@ Public Class PositionList
         Return ret
     End Function
 
-    Public Function RootNode() As IListNode Implements IPositionList.RootNode
+    Public Function RootNode() As IListNode Implements ILV.RootNode
         Try
             Return GetLVRootNode()
         Catch
@@ -1148,7 +1147,7 @@ Public Class PositionList
                 Next
             End If
             Return str
-        Catch To_early_to_optimize
+        Catch To_early_to_optimize As Exception
             Throw
         End Try
     End Function
@@ -1318,7 +1317,7 @@ Public Class PositionList
                     End If
                 End If
             End If
-        Catch To_early_to_optimize
+        Catch To_early_to_optimize As Exception
             Throw
         End Try
         Return ret
@@ -1504,9 +1503,9 @@ Public Class PositionList
     ''' StartProgress carries the document's total Item count. SuccProgress fires once per Item
     ''' before it is converted, and ClearProgress fires after the walk.
     ''' </summary>
-    Public Event StartProgress(sender As Object, itemCount As Integer) Implements IPositionList.StartProgress
-    Public Event SuccProgress(sender As Object, ByRef cancel As Boolean) Implements IPositionList.SuccProgress
-    Public Event ClearProgress() Implements IPositionList.ClearProgress
+    Public Event StartProgress(sender As Object, itemCount As Integer) Implements ILV.StartProgress
+    Public Event SuccProgress(sender As Object, ByRef cancel As Boolean) Implements ILV.SuccProgress
+    Public Event ClearProgress() Implements ILV.ClearProgress
 #End Region
 
 

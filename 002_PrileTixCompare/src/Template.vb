@@ -9,7 +9,7 @@ Imports System.ComponentModel
 ''' </summary>
 <Serializable()> _
 Partial Public Class Template
-    Implements Compare.Contracts.ITemplate
+    Implements Contracts.ITemplate
     Implements INotifyPropertyChanging
 
     <NonSerialized()> Private _Owner As ITemplates
@@ -82,7 +82,7 @@ Partial Public Class Template
         Return Me._Owner
     End Function
 
-    Public Property IsProtected() As Boolean Implements Compare.Contracts.ITemplate.IsProtected
+    Public Property IsProtected() As Boolean Implements Contracts.ITemplate.IsProtected
         Get
             Return _IsProtected
         End Get
@@ -402,7 +402,7 @@ Partial Public Class Template
 
 #Region "Implements IChangeTracking"
 
-    Public Sub AcceptChanges() Implements Contracts.ITemplate.AcceptChanges
+    Public Sub AcceptChanges() Implements Contracts.ITemplate.AcceptChanges, IChangeTracking.AcceptChanges
         If (Not (ChangeTracker Is Nothing)) Then ChangeTracker.AcceptChanges()
     End Sub
 
@@ -420,7 +420,7 @@ Partial Public Class Template
         If (Not (ChangeTracker Is Nothing)) Then ChangeTracker.EndEdit()
     End Sub
 
-    Public ReadOnly Property IsChanged() As Boolean Implements Contracts.ITemplate.IsChanged
+    Public ReadOnly Property IsChanged() As Boolean Implements Contracts.ITemplate.IsChanged, IChangeTracking.IsChanged
         Get
             Return (Not (ChangeTracker Is Nothing)) AndAlso ChangeTracker.IsChanged
         End Get
@@ -446,7 +446,7 @@ Partial Public Class Template
 
 #Region "Serialization"
 
-    Public Function Serialize() As String Implements Compare.Contracts.ITemplate.Serialize
+    Public Function Serialize() As String Implements Contracts.ITemplate.Serialize
         Try
             Return BinarySerializer.SerializeToBase64(Me)
         Catch

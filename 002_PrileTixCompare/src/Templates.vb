@@ -200,7 +200,7 @@ Public Class Templates
         Return Nothing
     End Function
     ' Liefert den Index zum Schlüssel
-    Public Function IndexOf(key As String) As Integer
+    Public Function IndexOf(key As String) As Integer Implements ITemplates.IndexOf
         Try
             Dim n = 0
             For Each kvp As KeyValuePair(Of String, ITemplate) In Me
@@ -213,14 +213,14 @@ Public Class Templates
         End Try
     End Function
     ' Gibt das Template am aktuellen Index zurück
-    Public Function GetCurrentTemplate() As ITemplate
+    Public Function GetCurrentTemplate() As ITemplate Implements ITemplates.GetCurrentTemplate
         If CurrentIndex >= 0 Then
             Return ItemAt(CurrentIndex)
         End If
         Return Nothing
     End Function
     ' Gibt das aktuelle Template zurück
-    Public Function CurrentTemplate() As ITemplate
+    Public Function CurrentTemplate() As ITemplate Implements ITemplates.CurrentTemplate
         If Not String.IsNullOrEmpty(CurrentTemplateName) Then
             Return Item(CurrentTemplateName)
         End If
@@ -375,9 +375,9 @@ Public Class Templates
         Try
             If vorlage Is Nothing Then Return
             If vorlage.WeightTextLength Then
-                vorlage.WeightMethod = ISettings.enWeightMethod.length
+                vorlage.WeightMethod = Contracts.ISettings.enWeightMethod.length
             Else
-                vorlage.WeightMethod = ISettings.enWeightMethod.count
+                vorlage.WeightMethod = Contracts.ISettings.enWeightMethod.count
             End If
         Catch
             Throw

@@ -63,7 +63,7 @@ Public Class UnitReplacements
     Public Event PropertyChanged As PropertyChangedEventHandler Implements INotifyPropertyChanged.PropertyChanged
     Private Function FillDictionary_me(ByVal replacements As IDictionary(Of String, String)) As IDictionary(Of String, String)
         Try
-            For Each rep As Compare.Contracts.IUnitReplacement In Me
+            For Each rep As Contracts.IUnitReplacement In Me
                 Dim key As String = rep.Unit
                 Dim values() As String
                 ' Keys are stored exactly as split, case and spaces included. The dictionary uses
@@ -138,7 +138,7 @@ Public Class UnitReplacements
     Private _Replacements As IDictionary(Of String, String) = New Dictionary(Of String, String)
 #End Region
 
-    Public Function ContainsValue(ByVal value As String) As Boolean
+    Public Function ContainsValue(ByVal value As String) As Boolean Implements Contracts.IUnitReplacements.ContainsValue
         Try
             If Not _Replacements Is Nothing Then
                 ' This checks main units, not spellings, with a linear scan over all values. A
