@@ -184,7 +184,12 @@ Namespace C1.Win.C1TrueDBGrid
         Public Sub Rebind(holdFields As Boolean)
             m_List = If(m_DataSource Is Nothing, Nothing, ListBindingHelper.GetList(m_DataSource, m_DataMember))
             If m_List IsNot Nothing AndAlso Not TypeOf m_List Is IList Then m_List = New ArrayList(CType(CObj(m_List), ICollection))
-            m_Props = If(m_DataSource Is Nothing, Nothing, ListBindingHelper.GetListItemProperties(m_DataSource, m_DataMember, Nothing))
+            m_Props = Nothing
+            If TypeOf m_List Is ITypedList Then
+                m_Props = CType(m_List, ITypedList).GetItemProperties(Nothing)
+            ElseIf m_List IsNot Nothing AndAlso m_List.Count > 0 Then
+                m_Props = TypeDescriptor.GetProperties(m_List(0))
+            End If
             If Not holdFields AndAlso m_Props IsNot Nothing Then
                 Columns.Clear()
                 For Each p As PropertyDescriptor In m_Props
