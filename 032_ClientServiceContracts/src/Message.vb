@@ -14,7 +14,7 @@ Public Class Message : Implements IMessage
   ''' <param name="MsgType"></param>
   ''' <remarks></remarks>
   Sub New(ByVal MsgType As Integer)
-    _WorkerID = MsgType \ 1000 * 1000            'WorkerConstant
+    _WorkerID = (MsgType \ 1000) * 1000          'WorkerConstant
     ' For non-negative MsgType the command is the last three digits with bit 512 cleared, so it
     ' ranges from 0 to 511. For example, 3517 gives 517, then 5.
     _CommandID = MsgType Mod 1000 And Not 512    'Mask Out Global flagss ex: IsRequest
