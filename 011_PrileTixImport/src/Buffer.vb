@@ -96,7 +96,8 @@ Public Class Buffer
         ' This runs outside the Try, so an invalid file name throws before any progress is
         ' started.
         Dim _msg As String = _plugin.MsgText("LoadFromFile_Title", "LoadFromFile_Msg", New FileInfo(sFileName).Name)
-        Dim msgCancel As String = _plugin.MsgText("Login_Cancel", "Loading aborted.")
+        Dim msgCancel As String = DirectCast(_plugin, PrileTix.Contracts.INotifier).MsgText("Login_Cancel", "Loading aborted.")
+
 
         Const secondBasis = 5
         Dim cancelPending As Boolean = False

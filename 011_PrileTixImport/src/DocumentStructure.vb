@@ -4,7 +4,7 @@ Imports System.Xml
 Imports System.Xml.Linq
 Imports System.IO
 Imports System.Linq
-Imports PrileTix.Import.Contracts.IDocumentStructure
+Imports StructureType = PrileTix.Import.Contracts.IDocumentStructure.StructureType
 
 Imports PrileTix.Import.Contracts
 Imports log4net

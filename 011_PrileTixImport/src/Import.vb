@@ -4,6 +4,8 @@ Imports System.Reflection
 Imports ObjectFactory.Contracts
 Imports PrileTix.Contracts
 Imports UIControls.Contracts
+Imports ISettings = PrileTix.Import.Contracts.ISettings
+
 
 
 ''' <summary>

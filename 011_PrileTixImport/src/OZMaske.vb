@@ -6,7 +6,10 @@ Imports System.Xml
 Imports PrileTix.Contracts
 Imports log4net
 Imports PrileTix.Import.Contracts
-Imports PrileTix.Import.Contracts.IOZMaske
+Imports EOZMaskeTyp = PrileTix.Import.Contracts.IOZMaske.EOZMaskeTyp
+Imports ELVGliedTyp = PrileTix.Import.Contracts.IOZMaske.ELVGliedTyp
+Imports ELevelFillChars = PrileTix.Import.Contracts.IOZMaske.ELevelFillChars
+Imports TLVGlied = PrileTix.Import.Contracts.IOZMaske.TLVGlied
 Imports ObjectFactory.Contracts
 
 Public Class OZMaske
@@ -114,13 +117,14 @@ Public Class OZMaske
 
     End Sub
 
-    Public ReadOnly Property LVGliedLevels() As TLVGlied()
+    Public ReadOnly Property LVGliedLevels() As TLVGlied() Implements IOZMaske.LVGliedLevels
         Get
             Return Me.aLVGliedStruct
         End Get
     End Property
 
-    Public ReadOnly Property LVGliedLevelCount() As Integer
+    Public ReadOnly Property LVGliedLevelCount() As Integer Implements IOZMaske.LVGliedLevelCount
+
         Get
             Return UBound(Me.aLVGliedStruct)
         End Get

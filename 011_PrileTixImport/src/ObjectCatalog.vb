@@ -82,7 +82,7 @@ Public Class ObjectCatalog
 	'''return the element in the template tree
 	''' </summary>
 	''' <param name="sObjectName">tag</param>
-	Public Function GetObject(ByVal sObjectName As String) As XElement
+	Public Function GetObject(ByVal sObjectName As String) As XElement Implements Contracts.IObjectCatalog.GetObject
 		Try
 			' The name is lower-cased to match how keys were stored, so any casing finds the
 			' entry.
@@ -102,7 +102,8 @@ Public Class ObjectCatalog
 	'''return the element in the template tree
 	''' </summary>
 	''' <param name="sObjectName">tag</param>
-	Public Function GetTemplateObject(ByVal sObjectName As String) As XElement
+	Public Function GetTemplateObject(ByVal sObjectName As String) As XElement Implements Contracts.IObjectCatalog.GetTemplateObject
+
 		Try
 			Dim index As Integer = _TemplateObjects.IndexOfKey(sObjectName.ToLower)
 			If index < 0 Then

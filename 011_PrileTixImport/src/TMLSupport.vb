@@ -225,7 +225,8 @@ Public Class TMLSupport
     End Function
     '================================================================================================
 
-    Public Sub CreateIDs(elem As XElement, reset As Boolean)
+    Public Sub CreateIDs(elem As XElement, reset As Boolean) Implements ITMLSupport.CreateIDs
+
         If reset Then
             ' The next ID handed out after a reset is 1.
             _idCounter = 0

@@ -1,4 +1,5 @@
-Imports PrileTix.Import.Contracts.IDocumentStructure
+Imports StructureType = PrileTix.Import.Contracts.IDocumentStructure.StructureType
+
 
 ''' <summary>
 ''' Groups the nested text format classes ANSI, RTF and XHTML.
