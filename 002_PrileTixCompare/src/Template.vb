@@ -239,7 +239,6 @@ Partial Public Class Template
             Return _ReplaceUnits
         End Get
         Set(ByVal value As Boolean)
-            _ReplaceUnits = value
             ChangeProperty(_ReplaceUnits, "ReplaceUnits", value)
         End Set
     End Property
@@ -249,7 +248,6 @@ Partial Public Class Template
             Return _ReplaceUmlauts
         End Get
         Set(ByVal value As Boolean)
-            _ReplaceUmlauts = value
             ChangeProperty(_ReplaceUmlauts, "ReplaceUmlauts", value)
         End Set
     End Property
