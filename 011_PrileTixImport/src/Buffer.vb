@@ -98,7 +98,6 @@ Public Class Buffer
         Dim _msg As String = _plugin.MsgText("LoadFromFile_Title", "LoadFromFile_Msg", New FileInfo(sFileName).Name)
         Dim msgCancel As String = DirectCast(_plugin, PrileTix.Contracts.INotifier).MsgText("Login_Cancel", "Loading aborted.")
 
-
         Const secondBasis = 5
         Dim cancelPending As Boolean = False
         Dim fileSizeInBytes As Integer = 0

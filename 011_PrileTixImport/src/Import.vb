@@ -7,7 +7,6 @@ Imports UIControls.Contracts
 Imports ISettings = PrileTix.Import.Contracts.ISettings
 
 
-
 ''' <summary>
 ''' Import plugin: detects the exchange file type, creates the matching import object with settings
 ''' and encoding, and exposes the catalogs and TML support it uses.

@@ -124,7 +124,6 @@ Public Class OZMaske
     End Property
 
     Public ReadOnly Property LVGliedLevelCount() As Integer Implements IOZMaske.LVGliedLevelCount
-
         Get
             Return UBound(Me.aLVGliedStruct)
         End Get

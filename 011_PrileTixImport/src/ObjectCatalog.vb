@@ -103,7 +103,6 @@ Public Class ObjectCatalog
 	''' </summary>
 	''' <param name="sObjectName">tag</param>
 	Public Function GetTemplateObject(ByVal sObjectName As String) As XElement Implements Contracts.IObjectCatalog.GetTemplateObject
-
 		Try
 			Dim index As Integer = _TemplateObjects.IndexOfKey(sObjectName.ToLower)
 			If index < 0 Then

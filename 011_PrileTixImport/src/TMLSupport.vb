@@ -226,7 +226,6 @@ Public Class TMLSupport
     '================================================================================================
 
     Public Sub CreateIDs(elem As XElement, reset As Boolean) Implements ITMLSupport.CreateIDs
-
         If reset Then
             ' The next ID handed out after a reset is 1.
             _idCounter = 0

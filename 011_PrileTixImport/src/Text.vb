@@ -1,6 +1,5 @@
 Imports StructureType = PrileTix.Import.Contracts.IDocumentStructure.StructureType
 
-
 ''' <summary>
 ''' Groups the nested text format classes ANSI, RTF and XHTML.
 ''' </summary>

@@ -114,10 +114,9 @@ Friend NotInheritable Class ComponentHost
         Try
             Dim wasVerified As Boolean
 
-            ' The first Guid is passed as the class id and the second as the interface id. The
-            ' result is cast to IClrStrongName.
-            Dim strongName As IClrStrongName = CType(RuntimeEnvironment.GetRuntimeInterfaceAsObject(
-                                              New Guid(StringDecoder.ex(-2040207727)), New Guid(StringDecoder.ex(-2040207620))), IClrStrongName)
+            ' The strong-name service (stubs/ClrStrongName) verifies the signature for real.
+            Dim strongName As IClrStrongName = New ClrStrongName
+
 
             ' Passing True forces verification of the signature in the file at path.
             Dim verificationResult As Integer = strongName.StrongNameSignatureVerificationEx(path, True, wasVerified)

@@ -174,7 +174,7 @@ Friend NotInheritable Class DelimitedList
     '' <summary>
     '' Gets the Number of Identifiers found
     '' </summary>
-    Public Function IdentifierCount() As Integer
+    Public Function IdentifierCount() As Integer Implements ITextBuffer.Count
 
         Return Me.m_Identifier.Count
     End Function
@@ -187,7 +187,7 @@ Friend NotInheritable Class DelimitedList
     ''' <summary>
     ''' gets the Value of Indentifier on Position as String
     ''' </summary>
-    Public Function GetItem(ByVal index As Integer) As String
+    Public Function GetItem(ByVal index As Integer) As String Implements ITextBuffer.GetItem
         Try
 
             ' The index is 1-based. An index outside 1 to Count throws.

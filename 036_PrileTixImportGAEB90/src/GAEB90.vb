@@ -52,6 +52,20 @@ Public Class GAEB90
    Private _notification As UIControls.Contracts.INotifications
 
    ''' <summary>
+   ''' Created by the import plug-in through the factory with its factory, the settings and itself
+   ''' (Import.Create, "IPositionsImport").
+   ''' </summary>
+   Public Sub New(ByVal factory As ObjectFactory.Contracts.IObjectFactory, ByVal settings As PrileTix.Import.Contracts.ISettings, ByVal plugIn As IPlugin)
+      MyBase.New(factory, settings)
+      _Log = log4net.LogManager.GetLogger(GetType(GAEB90))
+      _plugin = plugIn
+      _Import = DirectCast(plugIn, IImport)
+      _core = plugIn.Core
+      _notification = GetProtocol(IImportObject.ProtocolKeys.Structure)
+      ComponentHost.SetResolver(factory)
+   End Sub
+
+   ''' <summary>
    ''' Returns True for demo files or when the licence answer arrives with an empty result.
    ''' InfoFileName is ByRef: it is set to Nothing for demo files and replaced by the answer
    ''' otherwise.
@@ -108,7 +122,7 @@ Public Class GAEB90
 
    Private Function IsDemoVersion() As Boolean
       Try
-         Dim S As ISecurity = ComponentHost.Resolve(Of ISecurity)(_Log, "Security")
+         Dim S As ISecurity = ComponentHost.Resolve(Of ISecurity)(_Log, "Security", New Object() {})
          Dim DemoHashValue As Integer
          Dim fName As String = _Import.ImportObject.Buffer.FileName
          Dim info As New FileInfo(fName)
@@ -187,8 +201,8 @@ Public Class GAEB90
       Try
 
          Dim sw As Stopwatch = Stopwatch.StartNew
-         Dim sProgressText As String = _plugin.MsgText("Kapitel aus der RTF-Datei holen...", "RTF-Daten")
-         Dim sCancelText As String = _plugin.MsgText("aktuelles Kapitel wird aufbereitet..", "Abbruch der Kapitel auslesen")
+         Dim sProgressText As String = DirectCast(_plugin, INotifier).MsgText("Kapitel aus der RTF-Datei holen...", "RTF-Daten")
+         Dim sCancelText As String = DirectCast(_plugin, INotifier).MsgText("aktuelles Kapitel wird aufbereitet..", "Abbruch der Kapitel auslesen")
          ' Two steps per row, one in the parsing pass and one in the tree pass, so 500 rows
          ' give 1000 steps.
          _plugin.StartProgress(Me._Import, Buffer.Count * 2, 5, INotifier.CancelBy.Object,

@@ -7,6 +7,7 @@ Imports PrileTix.Import.Contracts
 Imports log4net
 Imports ObjectFactory.Contracts
 Imports UIControls.Contracts
+Imports ISettings = PrileTix.Import.Contracts.ISettings
 
 ''' <summary>
 ''' Applies the conversion rules of one GAEB90 import to the target XML. The stem, the pos part
@@ -1241,7 +1242,7 @@ Friend NotInheritable Class GaebRuleProcessor
                 xe = Sibling(_tagXE, name)
                 Dim format As String
                 Dim value As String = xe.Value
-                catalog = CType(_map(StringDecoder.Decode(-2040202757)).SubObjects(StringDecoder.Decode(-2040202766)), CatalogObject)
+                catalog = CType(_map(StringDecoder.Decode(-2040202757)).SubObjects.Item(StringDecoder.Decode(-2040202766)), CatalogObject)
                 format = catalog.Format
                 SetValue(_attributesXE, Me.FormatText(value, format), _rule.ParameterAction)
                 Exit Sub
@@ -1594,9 +1595,9 @@ Friend NotInheritable Class GaebRuleProcessor
             ' attributes.
             For idx = 0 To args.GetItems().Count - 1
                 tml = _import.TMLSupport.GetTMLObject(_attributesXE.Parent, StringDecoder.Decode(-2040202418), False)
-                SetValue(tml.Element(StringDecoder.Decode(-2040202307)), args.GetItems()(idx).GetName(), Rule.RuleParameterActions.replace)
+                SetValue(tml.Element(StringDecoder.Decode(-2040202307)), args.GetItems()(idx).GetKey(), Rule.RuleParameterActions.replace)
                 SetValue(tml.Element(StringDecoder.Decode(-2040202327)), args.GetItems()(idx).GetValue(), Rule.RuleParameterActions.replace)
-                SetValue(tml.Element(StringDecoder.Decode(-2040202342)), args.GetItems()(idx).GetDescription(), Rule.RuleParameterActions.replace)
+                SetValue(tml.Element(StringDecoder.Decode(-2040202342)), args.GetItems()(idx).GetLabel(), Rule.RuleParameterActions.replace)
             Next
 
         Catch ex As Exception

@@ -6,7 +6,7 @@ Friend Interface ITextBuffer
 
     Sub Label(ByVal value As String)
 
-    Function Contains(ByVal text As String, ByVal start As Integer, ByVal length As Integer) As Boolean
+    Function Contains(ByVal text As String, Optional ByVal start As Integer = 1, Optional ByVal length As Integer = -1) As Boolean
 
     Sub SetEnabled(ByVal value As Boolean)
 
@@ -20,8 +20,14 @@ Friend Interface ITextBuffer
     ''' items is ByRef, so an implementation may replace the caller's Collection instead of only
     ''' filling it.
     ''' </summary>
-    Sub Fill(ByRef items As Collection, ByVal start As Integer, ByVal count As Integer)
+    Sub Fill(ByRef items As Collection, Optional ByVal start As Integer = 1, Optional ByVal count As Integer = -1)
 
-    Function Replace(ByVal oldText As String, ByVal newText As String) As String
+    Function Replace(Optional ByVal oldText As String = ", ", Optional ByVal newText As String = " and ") As String
+
+    ''' <summary>The number of items (GAEB90 counts and reads the lists through the interface).</summary>
+    Function Count() As Integer
+
+    Function GetItem(ByVal index As Integer) As String
+
 
 End Interface

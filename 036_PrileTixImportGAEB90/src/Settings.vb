@@ -1,4 +1,4 @@
-Imports PrileTix.Import.Contracts.IDocumentStructure
+Imports StructureType = PrileTix.Import.Contracts.IDocumentStructure.StructureType
 Imports PrileTix.Import.Contracts
 Imports PrileTix.Contracts
 

@@ -240,8 +240,8 @@ Friend NotInheritable Class TmlImporter
 
 
             Dim summ As Long = datenteil.Descendants.Count
-            Dim msgHeader As String = m_plugin.MsgText("makeTML_TML_aufbau_Progresstrigger_msg_header", "AUFBAU TML", New Object() {})
-            Dim msgLine1 As String = m_plugin.MsgText("makeTML_TML_aufbau_Progresstrigger_msg_line1", "Elemente werden ausgewertet...", New Object() {})
+            Dim msgHeader As String = DirectCast(m_plugin, INotifier).MsgText("makeTML_TML_aufbau_Progresstrigger_msg_header", "AUFBAU TML", New Object() {})
+            Dim msgLine1 As String = DirectCast(m_plugin, INotifier).MsgText("makeTML_TML_aufbau_Progresstrigger_msg_line1", "Elemente werden ausgewertet...", New Object() {})
 
             m_plugin.StartProgress(m_plugin, CInt(summ), 5, INotifier.CancelBy.Escape, msgHeader, True, True, msgLine1)
 
