@@ -37,6 +37,31 @@ Public Class GAEBXML
     Private myMSG As MessageNotifier
 #End Region
 
+    ''' <summary>
+    ''' Created by the import plug-in through the factory with its factory, the settings and itself
+    ''' (Import.Create, "IGAEBImport").
+    ''' </summary>
+    Public Sub New(ByVal factory As IObjectFactory, ByVal settings As PrileTix.Import.Contracts.ISettings, ByVal plugIn As IPlugin)
+        MyBase.New(factory, settings)
+        _Log = log4net.LogManager.GetLogger(GetType(GAEBXML))
+        myPlugIn = plugIn
+        myImport = DirectCast(plugIn, IImport)
+        myHost = plugIn.Core
+        myDialogs = GetProtocol(IImportObject.ProtocolKeys.Info)
+        myMSG = New MessageNotifier(plugIn, GetProtocol(IImportObject.ProtocolKeys.Error))
+        formatName = settings.StructureType.ToString()
+        SecureAssemblyLoader.SetObjectFactory(factory)
+    End Sub
+
+    Public Overrides Function CreateViewer(ByRef SecurityToken As String) As String
+        Return String.Empty
+    End Function
+
+    Public Overrides Function DoTest(ByRef SecurityToken As String) As Boolean
+        Return True
+    End Function
+
+
 
     ''' <summary>
     ''' SecurityCheck vomachen (veraltet)
@@ -115,7 +140,7 @@ Public Class GAEBXML
         ' full here. Any failure is logged as a warning and yields False.
         Try
             Dim mySec As ISecurity
-            mySec = SecureAssemblyLoader.ResolveService(Of ISecurity)(_Log, StringTable.GetString(-1602950528))
+            mySec = SecureAssemblyLoader.ResolveService(Of ISecurity)(_Log, StringTable.GetString(-1602950528), New Object() {})
             Dim FullXmlPath As String = myImport.ImportObject.Buffer.FileName
             Dim fi As New FileInfo(FullXmlPath)
             Select Case fi.Length
@@ -199,8 +224,8 @@ Public Class GAEBXML
             ' The message texts are optional; if they fail, the progress display only loses its
             ' labels.
             Try
-                statusText = myPlugIn.MsgText(StringTable.GetString(-1602949637), StringTable.GetString(-1602949682))
-                userCancelText = myPlugIn.MsgText(StringTable.GetString(-1602949722), StringTable.GetString(-1602949747))
+                statusText = DirectCast(myPlugIn, INotifier).MsgText(StringTable.GetString(-1602949637), StringTable.GetString(-1602949682))
+                userCancelText = DirectCast(myPlugIn, INotifier).MsgText(StringTable.GetString(-1602949722), StringTable.GetString(-1602949747))
             Catch ex As Exception
                 _Log.DebugFormat(StringTable.GetString(-1602949785), ex.Message.ToString)
             End Try
@@ -364,7 +389,7 @@ Public Class GAEBXML
     ''' <returns></returns>
     ''' <remarks></remarks>
     Private Function GetReaderFromFile(ByVal path As String) As XmlReader
-        Dim mySec As ISecurity = SecureAssemblyLoader.ResolveService(Of ISecurity)(_Log, StringTable.GetString(-1602950528))
+        Dim mySec As ISecurity = SecureAssemblyLoader.ResolveService(Of ISecurity)(_Log, StringTable.GetString(-1602950528), New Object() {})
         Dim securedFile As ICommon.ISecuredFile = New Common.cSecuredFile()
         Dim fileContent As String = securedFile.ReadFile(mySec, path)
         Using FileStream As New MemoryStream
@@ -397,7 +422,7 @@ Public Class GAEBXML
                 Case IDocumentStructure.StructureType.gaebXML30
                     importFileType = StringTable.GetString(-1602950058)
                 Case IDocumentStructure.StructureType.gaebXML31
-                    myMSG.ReportWarning(MessageFormatter.MessageCode.ValueMessage)
+                    myMSG.ReportWarning(MessageFormatter.MessageCode.ValueMessage, New Object() {})
                     _Log.Warn(StringTable.GetString(-1602950085))
                     importFileType = StringTable.GetString(-1602949148)
             End Select
@@ -407,8 +432,8 @@ Public Class GAEBXML
 
 
             If IO.File.Exists(tmlTemplatePath) = False Then
-                myMSG.ReportError(MessageFormatter.MessageCode.CheckedMessage, tmlTemplatePath)
-                _Log.ErrorFormat(myMSG.GetMessageText(MessageFormatter.MessageCode.CheckedMessage, tmlTemplatePath))
+                myMSG.ReportError(MessageFormatter.MessageCode.CheckedMessage, New Object() {tmlTemplatePath})
+                _Log.ErrorFormat(myMSG.GetMessageText(MessageFormatter.MessageCode.CheckedMessage, New Object() {tmlTemplatePath}))
             End If
             Return tmlTemplatePath
         Catch ex As Exception

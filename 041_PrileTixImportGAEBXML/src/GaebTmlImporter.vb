@@ -49,9 +49,9 @@ Friend NotInheritable Class GaebTmlImporter
 
   Public Function MakeTml(ByVal importFileName As String) As IImportObject.MakeTMLResults
     Try
-      Dim msg As String = Me._Plugin.MsgText(StringTable.GetString(-1602952749),
+      Dim msg As String = DirectCast(Me._Plugin, INotifier).MsgText(StringTable.GetString(-1602952749),
                                              StringTable.GetString(-1602952781))
-      Dim strKeepBy As String = Me._Plugin.MsgText(StringTable.GetString(-1602949637),
+      Dim strKeepBy As String = DirectCast(Me._Plugin, INotifier).MsgText(StringTable.GetString(-1602949637),
                                                    StringTable.GetString(-1602949682))
       Dim isCanceled As Boolean = False
       Dim maxSteps As Integer = 0

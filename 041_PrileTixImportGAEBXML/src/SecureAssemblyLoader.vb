@@ -77,11 +77,8 @@ Friend NotInheritable Class SecureAssemblyLoader
         Dim ret As Assembly
 
         Try
-            Dim ver As IClrStrongName
-            Dim iidClsid As Guid = New System.Guid(GAEB.CLR_STRONG_NAME_GUID)
-            Dim riid As Guid = New System.Guid(GAEB.I_CLR_STRONG_NAME_GUID)
-
-            ver = DirectCast(RuntimeEnvironment.GetRuntimeInterfaceAsObject(iidClsid, riid), IClrStrongName)
+            ' The strong-name service (stubs/ClrStrongName) verifies the signature for real.
+            Dim ver As IClrStrongName = New ClrStrongName
             signatureVerificationResultCode = ver.StrongNameSignatureVerificationEx(filename, True, bypassed)
             ' Only a zero result code loads the file. Any other code returns Nothing rather than
             ' throwing.
