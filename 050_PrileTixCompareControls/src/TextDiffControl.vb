@@ -282,7 +282,7 @@ Public Class TextDiffControl
     Private Function replaceContent(ByVal Content As String) As String
         Try
             ' Carriage returns are removed before NEW_STRING is replaced, so whatever CRLF inserts
-            ' is not stripped again. Example: "a" & vbCr & vbLf & "b" becomes "a" & vbLf & "b".
+            ' is not stripped again. Example: "a" & vbCr & vbLf & "b" becomes "a" & CRLF & "b".
             ' Content must not be Nothing.
             If Content.Contains(vbCr) Then
                 Content = Replace(Content, vbCr, String.Empty)

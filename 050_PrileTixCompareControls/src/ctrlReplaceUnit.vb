@@ -19,7 +19,7 @@ Public Class ctrlReplaceUnit
 
   Private _objFactory As IObjectFactory = Nothing
   Private log As log4net.ILog = log4net.LogManager.GetLogger(GetType(ctrlReplaceUnit))
-  Private _settings As ISettings = Nothing
+  Private _settings As PrileTix.Compare.Contracts.ISettings = Nothing
   Private _plugin As IPlugin = Nothing
   Private _gridBackColor As Color = Color.White
   Private _appName As String = String.Empty
@@ -42,11 +42,11 @@ Public Class ctrlReplaceUnit
 
 #Region "Properties"
 
-  Public Property Settings() As ISettings
+  Public Property Settings() As PrileTix.Compare.Contracts.ISettings
     Get
       Return _settings
     End Get
-    Set(value As ISettings)
+    Set(value As PrileTix.Compare.Contracts.ISettings)
       _settings = value
     End Set
   End Property
