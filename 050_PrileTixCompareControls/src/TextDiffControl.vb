@@ -882,13 +882,6 @@ Public Class TextDiffControl
     Private _CurrentPosR_2 As Point
 
     ''' <summary>
-    ''' lParam is ByRef because EM_GETSCROLLPOS writes the position into the Point.
-    ''' System.Drawing.Point is two Int32 values, the same layout as the native POINT.
-    ''' </summary>
-    Public Declare Function SendMessage Lib "user32.dll" Alias "SendMessageW" (ByVal hWnd As IntPtr, ByVal msg As Integer, _
-    ByVal wParam As Integer, ByRef lParam As Point) As Int32
-
-    ''' <summary>
     ''' These are rich edit messages. The Point holds the pixel offset of the visible top-left
     ''' corner within the document; GET fills it and SET reads it.
     ''' </summary>
