@@ -45,14 +45,15 @@ Public Class Import
             Dim assemblyDir As String = System.IO.Path.GetDirectoryName(System.Reflection.Assembly.GetExecutingAssembly().Location)
             ' The mapping files must be loaded before the GetInstance calls below, which resolve
             ' names through the factory. Create later relies on "ISettings", "IProcSettings" and
-            ' "ITemplateSettings".
+            ' "ITemplateSettings", each a settings mapping file of its own.
             Factory.LoadMappings(New System.IO.FileInfo(System.IO.Path.Combine(assemblyDir, "Mappings.xml")))
 
-            Factory.AddMapping(Of ISettings)(assemblyDir + "\objectsettings.xml", "ISettings", String.Empty, True)
-            Factory.AddMapping(Of ISettings)(assemblyDir + "\objectsettings-proc.xml", "IProcSettings", String.Empty, True)
-            Factory.AddMapping(Of ISettings)(assemblyDir + "\objectsettings-template.xml", "ITemplateSettings", String.Empty, True)
+            Factory.LoadMappings(New System.IO.FileInfo(assemblyDir + "\objectsettings.xml"))
+            Factory.LoadMappings(New System.IO.FileInfo(assemblyDir + "\objectsettings-proc.xml"))
+            Factory.LoadMappings(New System.IO.FileInfo(assemblyDir + "\objectsettings-template.xml"))
 
-            _core = ObjectCreator.GetInstance(Of ICore)(Log, "PrileTix.Contracts.ICore")
+            ' Core is registered by the program under "Core".
+            _core = ObjectCreator.GetInstance(Of ICore)(Log, "Core")
 
             _settings = ObjectCreator.GetInstance(Of ISettings)(Log, "IImportSettings", Factory)
 
@@ -191,6 +192,12 @@ Public Class Import
                         sr.Read()
                         _encoding = sr.CurrentEncoding
                     End Using
+                Case IDocumentStructure.StructureType.isGaebOrXML
+                    ' GAEB DA XML: the XML import with its own settings, which keep the GAEB XML
+                    ' version the XML import reads its template by.
+                    settObj = ObjectCreator.GetInstance(Of ISettings)(Log, "IGAEBXMLSettings", Factory)
+                    _importObject = ObjectCreator.GetInstance(Of IImportObject)(Log, "IGAEBXMLImport", Factory, settObj, Me)
+                    _encoding = System.Text.Encoding.UTF8
                 Case IDocumentStructure.StructureType.None
                     _importObject = Nothing
                     _encoding = System.Text.Encoding.GetEncoding(850)

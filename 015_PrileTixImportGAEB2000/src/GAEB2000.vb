@@ -26,11 +26,12 @@ Public Sub New(ByVal factory As ObjectFactory.Contracts.IObjectFactory, ByVal se
         Try
             _Log = LogManager.GetLogger(GetType(GAEB2000))
 
-            ' The import engine is resolved by its registered name and is handed the same factory.
-            Me.mobjGaebImport = _factory.Resolve(Of Contracts.IImport)("PrileTix.Import.GAEB2000.Gaeb2000Import", factory)
+            ' The import engine is resolved by the name the import plug-in registers itself under
+            ' and is handed the same factory.
+            Me.mobjGaebImport = _factory.Resolve(Of Contracts.IImport)("PrileTix.Import.Contracts.IImport", factory)
                 Me.mobjPlugIn = plugIn
 
-                Me.Core = _factory.Resolve(Of PrileTix.Contracts.ICore)("PrileTix.Core")
+                Me.Core = _factory.Resolve(Of PrileTix.Contracts.ICore)("Core")
 
 
                 _Settings = settings

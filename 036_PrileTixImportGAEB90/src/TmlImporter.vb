@@ -101,12 +101,12 @@ Friend NotInheritable Class TmlImporter
             'Referenz auf Fortschritt
             m_ProgressTrigger = _objectFactory.Resolve(Of IProgressTrigger)("PrileTix.Core.ProgressTrigger")
 
-            M_Gaeb = CType(_objectFactory.Resolve(Of IImport)("PrileTix.Import.GAEB90", p_ofa), IImport)
+            M_Gaeb = CType(_objectFactory.Resolve(Of IImport)("PrileTix.Import.Contracts.IImport", p_ofa), IImport)
             m_tmlSupport = M_Gaeb.TMLSupport
 
             m_plugin = DirectCast(M_Gaeb, IPlugin)
 
-            m_core = _objectFactory.Resolve(Of ICore)("PrileTix.Core")
+            m_core = _objectFactory.Resolve(Of ICore)("Core")
 
             ' This protocol is cleared right after, so each importer starts with an empty warning
             ' list.
@@ -183,7 +183,7 @@ Friend NotInheritable Class TmlImporter
             'Verdrahtung herstellen.
             initRegelSaetze()
 
-            Dim ImportPlugin As IImport = _objectFactory.Resolve(Of IImport)("PrileTix.Import.GAEB90")
+            Dim ImportPlugin As IImport = _objectFactory.Resolve(Of IImport)("PrileTix.Import.Contracts.IImport")
 
             'Erfolgreich?
             If DirectCast(m_importObject, ImportBase).MakeStructureState = IImportObject.MakeStructureResults.Error Then

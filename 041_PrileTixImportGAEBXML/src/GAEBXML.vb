@@ -375,7 +375,7 @@ Public Class GAEBXML
             SetMakeTMLState(IImportObject.MakeTMLResults.FileNotLoaded)
             Return False
         End If
-        If MakeStructureState = IImportObject.MakeStructureResults.StructureComplete Then
+        If MakeStructureState <> IImportObject.MakeStructureResults.StructureComplete Then
             SetMakeTMLState(IImportObject.MakeTMLResults.MakeStructureIncomplete)
             Return False
         End If
