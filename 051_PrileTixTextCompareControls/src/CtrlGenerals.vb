@@ -15,7 +15,7 @@ Partial Public Class ctrlGenerals
 	Implements IActionHandler
 #Region "class variables"
 	Private m_Log As ILog = LogManager.GetLogger(GetType(ctrlGenerals))
-	Private m_Settings As ISettings = Nothing
+	Private m_Settings As PrileTix.Compare.Contracts.ISettings = Nothing
 	Private m_Bindings As Bindings = New Bindings()
 	Private m_Plugin As IPlugin = Nothing
 	Private m_RibbonGroups As IRgTextCompare = Nothing
@@ -30,7 +30,7 @@ Partial Public Class ctrlGenerals
 	''' <param name="settings">The settings</param>
 	''' <param name="plugin">The plugin</param>
 	''' <param name="ribbonGroups">The rgCompare</param>
-	Public Sub New(ByVal settings As ISettings, ByVal plugin As IPlugin, ByVal ribbonGroups As IRgTextCompare)
+	Public Sub New(ByVal settings As PrileTix.Compare.Contracts.ISettings, ByVal plugin As IPlugin, ByVal ribbonGroups As IRgTextCompare)
 		' This call is required by the Windows Form Designer.
 		InitializeComponent()
 
@@ -363,7 +363,7 @@ Partial Public Class ctrlGenerals
 	End Function
 
 
-	Public Function DoCommand(ByVal command As String, ByVal ParamArray params() As Object) As Object
+	Public Function DoCommand(ByVal command As String, ByVal ParamArray params() As Object) As Object Implements IActionHandler.DoCommand
 		' Handlers run synchronously before this returns, and the result is always Nothing.
 		RaiseEvent OnCommand(command, params)
 		Return Nothing
@@ -410,10 +410,10 @@ Partial Public Class ctrlGenerals
 
 	Public Event OnCommand As IActionHandler.OnCommandEventHandler Implements IActionHandler.OnCommand
 
-	Public Sub Selected()
+	Public Sub Selected() Implements IActionHandler.Selected
 	End Sub
 
-	Public Sub UnSelected()
+	Public Sub UnSelected() Implements IActionHandler.UnSelected
 	End Sub
 
 #End Region

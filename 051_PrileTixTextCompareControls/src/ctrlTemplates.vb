@@ -28,7 +28,7 @@ Public Class ctrlTemplates
     ''' <summary>
     ''' Required: Load returns at once when this is Nothing.
     ''' </summary>
-    Private mSettings As ISettings = Nothing
+    Private mSettings As PrileTix.Compare.Contracts.ISettings = Nothing
 
     'Bindungsmanager des Controls
     Private MyBindings As New WinForms.Binding.Bindings
@@ -85,7 +85,7 @@ Public Class ctrlTemplates
     ''' The plugin must implement INotifier and ITextCompare; DirectCast throws
     ''' InvalidCastException otherwise.
     ''' </summary>
-    Public Sub New(ByVal settings As ISettings, _
+    Public Sub New(ByVal settings As PrileTix.Compare.Contracts.ISettings, _
                    ByVal ribbonGroups As IRgTextCompare, _
                    ByVal plugin As IPlugin, _
                    ByVal factory As IObjectFactory)
@@ -145,7 +145,7 @@ Public Class ctrlTemplates
     ''' them. The loop covers every direct child, including the template list and both save
     ''' buttons.
     ''' </summary>
-    Private Sub OnSettingsLoaded(ByVal license As ISettings.enLicense)
+    Private Sub OnSettingsLoaded(ByVal license As PrileTix.Compare.Contracts.ISettings.enLicense)
 
         Dim showControl As Boolean
 
@@ -154,10 +154,10 @@ Public Class ctrlTemplates
             showControl = False
 
             Select Case license
-                Case ISettings.enLicense.Demo
+                Case PrileTix.Compare.Contracts.ISettings.enLicense.Demo
                     showControl = False
 
-                Case ISettings.enLicense.Full, ISettings.enLicense.Student
+                Case PrileTix.Compare.Contracts.ISettings.enLicense.Full, PrileTix.Compare.Contracts.ISettings.enLicense.Student
                     showControl = True
 
                 Case Else
@@ -1297,9 +1297,9 @@ Public Class ctrlTemplates
             currentTempl.WeightTextLength = Me.chkAutoconvertUnits.Checked
 
             If currentTempl.WeightTextLength Then
-                currentTempl.WeightMethod = ISettings.enWeightMethod.TextLength
+                currentTempl.WeightMethod = PrileTix.Compare.Contracts.ISettings.enWeightMethod.TextLength
             Else
-                currentTempl.WeightMethod = ISettings.enWeightMethod.None
+                currentTempl.WeightMethod = PrileTix.Compare.Contracts.ISettings.enWeightMethod.None
             End If
 
             'Gewichtsspalte sperren/freigeben
@@ -1704,7 +1704,7 @@ Public Class ctrlTemplates
             ribbonGroup.TemplateSyncChanged(template.Sync)
             ribbonGroup.MakeRGControlsEnabled(template)
 
-            If template.Sync <> ISettings.enSynchronize.differences AndAlso _
+            If template.Sync <> PrileTix.Compare.Contracts.ISettings.enSynchronize.differences AndAlso _
                 Not Me.mSettings Is Nothing AndAlso _
                     DirectCast(Me.mSettings, IChangeTracker).IsChanged Then
 

@@ -16,7 +16,7 @@ Public Class ctrlView1
     Implements IActionHandler
 
     Private ke As ILog = LogManager.GetLogger(GetType(ctrlView1))
-    Private kf As ISettings = Nothing
+    Private kf As PrileTix.Compare.Contracts.ISettings = Nothing
     Private kg As IPlugin = Nothing
     ''' <summary>
     ''' kh.DataSource stays Nothing until the Load handler has run. IsModified and saving both
@@ -57,7 +57,7 @@ Public Class ctrlView1
     ''' settings must implement INotifyPropertyChanged and IChangeTracker, and plugin must
     ''' implement INotifier. Otherwise a cast throws and the exception reaches the caller.
     ''' </summary>
-    Public Sub New(ByVal settings As ISettings, ByVal plugin As IPlugin, ByVal rgTextCompare As IRgTextCompare)
+    Public Sub New(ByVal settings As PrileTix.Compare.Contracts.ISettings, ByVal plugin As IPlugin, ByVal rgTextCompare As IRgTextCompare)
 
         ' Dieser Aufruf ist für den Designer erforderlich.
         InitializeComponent()
@@ -116,13 +116,13 @@ Public Class ctrlView1
 
     End Sub
 
-    Private Sub fillcontrols(ByVal cmb As ComboBox, ByVal settings As ISettings)
+    Private Sub fillcontrols(ByVal cmb As ComboBox, ByVal settings As PrileTix.Compare.Contracts.ISettings)
 
         Try
 
             ' One item per enRegion value 0 and 1, in that order, so the item index equals the
             ' enum value.
-            For item As ISettings.enRegion = 0 To 1
+            For item As PrileTix.Compare.Contracts.ISettings.enRegion = 0 To 1
                 cmb.Items.Add(MsgText(DiffGrid, item.ToString, item.ToString))
             Next
 
@@ -158,7 +158,7 @@ Public Class ctrlView1
 
     End Sub
 
-    Private Sub SetLicenseTraks(ByVal licence As ISettings.enLicense)
+    Private Sub SetLicenseTraks(ByVal licence As PrileTix.Compare.Contracts.ISettings.enLicense)
 
         Try
 
@@ -167,9 +167,9 @@ Public Class ctrlView1
             ' Only Read and Write enable the grid. Full and any other licence value leave it
             ' disabled.
             Select Case licence
-                Case ISettings.enLicense.Full
+                Case PrileTix.Compare.Contracts.ISettings.enLicense.Full
                     enable = False
-                Case ISettings.enLicense.Read, ISettings.enLicense.Write
+                Case PrileTix.Compare.Contracts.ISettings.enLicense.Read, PrileTix.Compare.Contracts.ISettings.enLicense.Write
                     enable = True
                 Case Else
                     enable = False
@@ -1716,7 +1716,7 @@ Public Class ctrlView1
 
 #Region "IActionHandler"
 
-    Public Function DoCommand(ByVal command As String, ByVal ParamArray params() As Object) As Object
+    Public Function DoCommand(ByVal command As String, ByVal ParamArray params() As Object) As Object Implements IActionHandler.DoCommand
         RaiseEvent OnCommand(command, params)
         Return Nothing
     End Function

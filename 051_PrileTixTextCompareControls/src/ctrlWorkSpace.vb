@@ -15,7 +15,7 @@ Public Class ctrlWorkSpace
     ''' Raised by the tree selection handlers only when sync is not Manual. It carries the protocol
     ''' object, the clicked Id and the side.
     ''' </summary>
-    Public Event ResultSelectionChanged(obj As System.Object, id As Integer, _
+    Public Event ResultSelectionChanged(protocol As UIControls.Contracts.IProtocol, id As Integer, _
                                         trigger As PrileTix.Compare.Contracts.ISettings.enTrigger) Implements PrileTix.TextCompare.Contracts.IWorkSpace.ResultSelectionChanged
 #End Region
 
@@ -591,13 +591,24 @@ Public Class ctrlWorkSpace
     ''' <param name="params">zu diesem Design zugehörige Objekte</param>
     ''' <remarks></remarks>
     Public Sub ApplyVisualStyle(ByVal style As UIControls.Contracts.Extensions.UIStyle, _
-                                ByVal ParamArray params() As Object) Implements PrileTix.Contracts.IVisualStyle.ApplyVisualStyle
+                                ByVal ParamArray params() As Object) Implements PrileTix.Compare.Contracts.IWorkSpace.ApplyVisualStyle
         Try
             Me.ApplyVisualStyleInternal(style, params)
         Catch
             '' Fehler durchreichen
             Throw
         End Try
+    End Sub
+    ''' <summary>
+    ''' The navigation bars take the style's colours: params(0) is the back colour and params(1) the
+    ''' fore colour, as the plug-in passes them.
+    ''' </summary>
+    Private Sub ApplyVisualStyleInternal(ByVal style As UIControls.Contracts.Extensions.UIStyle, ByVal params() As Object)
+        If params Is Nothing OrElse params.Length < 2 Then Exit Sub
+        For Each navPanel As Panel In {Me.LeftNavPanel, Me.RightNavPanel}
+            navPanel.BackColor = CType(params(0), Color)
+            navPanel.ForeColor = CType(params(1), Color)
+        Next
     End Sub
     ''' <summary>
     ''' setzt die Einstellungen
@@ -641,7 +652,7 @@ Public Class ctrlWorkSpace
     ''' <param name="propertyName">Eigenschaftsname</param>
     ''' <remarks></remarks>
     Public Sub ApplySettings(settings As PrileTix.Compare.Contracts.ISettings, _
-                                Optional ByVal propertyName As String = "") Implements PrileTix.Contracts.IVisualStyle.ApplySettings
+                                Optional ByVal propertyName As String = "") Implements PrileTix.Compare.Contracts.IWorkSpace.ApplySettings
         Try
             Me.ApplySettingsInternal(settings, propertyName)
         Catch
@@ -706,7 +717,7 @@ Public Class ctrlWorkSpace
     ''' <param name="propertyName">Eigenschaft Name</param>
     ''' <remarks></remarks>
     Public Sub ApplyTemplate(ByVal template As PrileTix.Compare.Contracts.ITemplate, _
-                                Optional ByVal propertyName As String = "") Implements PrileTix.Contracts.IVisualStyle.ApplyTemplate
+                                Optional ByVal propertyName As String = "") Implements PrileTix.Compare.Contracts.IWorkSpace.ApplyTemplate
         Try
             Me.ApplyTemplateInternal(template, propertyName)
         Catch
@@ -756,7 +767,7 @@ Public Class ctrlWorkSpace
     Public Sub UpdateNavList(ByRef posList As IList(Of UIControls.Contracts.IListNode), _
                              ByVal navDiffItems As Boolean, _
                              ByVal direction As PrileTix.Compare.Contracts.ISettings.enTrigger) _
-                             Implements PrileTix.Contracts.IVisualStyle.UpdateNavList
+                             Implements PrileTix.Compare.Contracts.IWorkSpace.UpdateNavList
         Try
             Me.UpdateNavListInternal(posList, navDiffItems, direction)
         Catch
@@ -2561,7 +2572,7 @@ Public Class ctrlWorkSpace
     Public Sub PartnerPosNotAvailable(ByVal LV As PrileTix.Compare.Contracts.ILV, _
                                       ByVal selectedPos As UIControls.Contracts.IListNode, _
                                       ByVal view As PrileTix.Compare.Contracts.ILV.enTextView, _
-                                      ByVal type As PrileTix.Compare.Contracts.IText.enTextType)
+                                      ByVal type As PrileTix.Compare.Contracts.IText.enTextType) Implements PrileTix.TextCompare.Contracts.IWorkSpace.PartnerPosNotAvailable
         Try
             Me.PartnerPosNotAvailableInternal(LV, selectedPos, view, type)
         Catch

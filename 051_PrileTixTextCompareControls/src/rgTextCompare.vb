@@ -201,7 +201,7 @@ Public Class rgTextCompare
         End Set
     End Property
 
-    Public Property rgViewSetting() As C1.Win.C1Ribbon.RibbonGroup
+    Public Property rgViewSetting() As C1.Win.C1Ribbon.RibbonGroup Implements PrileTix.TextCompare.Contracts.IRgTextCompare.rgViewSetting
         Get
             Return m_rgViewSetting
         End Get
@@ -212,13 +212,13 @@ Public Class rgTextCompare
 #End Region
 
 #Region "Properties"
-    Public ReadOnly Property CmbTemplate() As C1.Win.C1Ribbon.RibbonComboBox
+    Public ReadOnly Property CmbTemplate() As C1.Win.C1Ribbon.RibbonComboBox Implements PrileTix.TextCompare.Contracts.IRgTextCompare.CmbTemplate
         Get
             Return m_CmbTemplate
         End Get
     End Property
 
-    Public ReadOnly Property ChkEOFMarker() As C1.Win.C1Ribbon.RibbonCheckBox
+    Public ReadOnly Property ChkEOFMarker() As C1.Win.C1Ribbon.RibbonCheckBox Implements PrileTix.TextCompare.Contracts.IRgTextCompare.ChkEOFMarker
         Get
             Return m_ChkEOFMarker
         End Get
@@ -230,79 +230,79 @@ Public Class rgTextCompare
         End Get
     End Property
 
-    Public ReadOnly Property CmbCriteria() As C1.Win.C1Ribbon.RibbonComboBox
+    Public ReadOnly Property CmbCriteria() As C1.Win.C1Ribbon.RibbonComboBox Implements PrileTix.TextCompare.Contracts.IRgTextCompare.CmbCriteria
         Get
             Return m_CmbCriteria
         End Get
     End Property
 
-    Public ReadOnly Property CmbMethod() As C1.Win.C1Ribbon.RibbonComboBox
+    Public ReadOnly Property CmbMethod() As C1.Win.C1Ribbon.RibbonComboBox Implements PrileTix.TextCompare.Contracts.IRgTextCompare.CmbMethod
         Get
             Return m_CmbMethod
         End Get
     End Property
 
-    Public ReadOnly Property ChkOZFormat() As C1.Win.C1Ribbon.RibbonCheckBox
+    Public ReadOnly Property ChkOZFormat() As C1.Win.C1Ribbon.RibbonCheckBox Implements PrileTix.TextCompare.Contracts.IRgTextCompare.ChkOZFormat
         Get
             Return m_ChkOZFormat
         End Get
     End Property
 
-    Public ReadOnly Property ChkReplaceUnits() As C1.Win.C1Ribbon.RibbonCheckBox
+    Public ReadOnly Property ChkReplaceUnits() As C1.Win.C1Ribbon.RibbonCheckBox Implements PrileTix.TextCompare.Contracts.IRgTextCompare.ChkReplaceUnits
         Get
             Return m_ChkReplaceUnits
         End Get
     End Property
 
-    Public ReadOnly Property ChkReplaceUmlauts() As C1.Win.C1Ribbon.RibbonCheckBox
+    Public ReadOnly Property ChkReplaceUmlauts() As C1.Win.C1Ribbon.RibbonCheckBox Implements PrileTix.TextCompare.Contracts.IRgTextCompare.ChkReplaceUmlauts
         Get
             Return m_ChkReplaceUmlauts
         End Get
     End Property
 
-    Public ReadOnly Property ChkDbSpace() As C1.Win.C1Ribbon.RibbonCheckBox
+    Public ReadOnly Property ChkDbSpace() As C1.Win.C1Ribbon.RibbonCheckBox Implements PrileTix.TextCompare.Contracts.IRgTextCompare.ChkDbSpace
         Get
             Return m_ChkDbSpace
         End Get
     End Property
 
-    Public ReadOnly Property ChkCaseSensitive() As C1.Win.C1Ribbon.RibbonCheckBox
+    Public ReadOnly Property ChkCaseSensitive() As C1.Win.C1Ribbon.RibbonCheckBox Implements PrileTix.TextCompare.Contracts.IRgTextCompare.ChkCaseSensitive
         Get
             Return m_ChkCaseSensitive
         End Get
     End Property
 
-    Public ReadOnly Property ChkSpaceLine() As C1.Win.C1Ribbon.RibbonCheckBox
+    Public ReadOnly Property ChkSpaceLine() As C1.Win.C1Ribbon.RibbonCheckBox Implements PrileTix.TextCompare.Contracts.IRgTextCompare.ChkSpaceLine
         Get
             Return m_ChkSpaceLine
         End Get
     End Property
 
-    Public ReadOnly Property BtnFontDialog() As C1.Win.C1Ribbon.RibbonButton
+    Public ReadOnly Property BtnFontDialog() As C1.Win.C1Ribbon.RibbonButton Implements PrileTix.TextCompare.Contracts.IRgTextCompare.BtnFontDialog
         Get
             Return m_BtnFontDialog
         End Get
     End Property
 
-    Public ReadOnly Property CmbFont() As C1.Win.C1Ribbon.RibbonComboBox
+    Public ReadOnly Property CmbFont() As C1.Win.C1Ribbon.RibbonComboBox Implements PrileTix.TextCompare.Contracts.IRgTextCompare.CmbFont
         Get
             Return m_CmbFont
         End Get
     End Property
 
-    Public ReadOnly Property CmbFontSize() As C1.Win.C1Ribbon.RibbonComboBox
+    Public ReadOnly Property CmbFontSize() As C1.Win.C1Ribbon.RibbonComboBox Implements PrileTix.TextCompare.Contracts.IRgTextCompare.CmbFontSize
         Get
             Return m_CmbFontSize
         End Get
     End Property
 
-    Public ReadOnly Property ChkLineBreak() As C1.Win.C1Ribbon.RibbonCheckBox
+    Public ReadOnly Property ChkLineBreak() As C1.Win.C1Ribbon.RibbonCheckBox Implements PrileTix.TextCompare.Contracts.IRgTextCompare.ChkLineBreak
         Get
             Return m_ChkLineBreak
         End Get
     End Property
 
-    Public ReadOnly Property ChkSyncScroll() As C1.Win.C1Ribbon.RibbonCheckBox
+    Public ReadOnly Property ChkSyncScroll() As C1.Win.C1Ribbon.RibbonCheckBox Implements PrileTix.TextCompare.Contracts.IRgTextCompare.ChkSyncScroll
         Get
             Return m_ChkSyncScroll
         End Get
@@ -311,7 +311,7 @@ Public Class rgTextCompare
     ''' <summary>
     ''' The override keeps the value in m_font only; MyBase.Font is not changed.
     ''' </summary>
-    Public Overrides Property Font() As System.Drawing.Font
+    Public Overrides Property Font() As System.Drawing.Font Implements PrileTix.TextCompare.Contracts.IRgTextCompare.Font
         Get
             Return m_font
         End Get
@@ -322,7 +322,7 @@ Public Class rgTextCompare
 #End Region
 
 #Region "View Properties"
-    Public Property rBtnCompare() As C1.Win.C1Ribbon.RibbonButton
+    Public Property rBtnCompare() As C1.Win.C1Ribbon.RibbonButton Implements PrileTix.TextCompare.Contracts.IRgTextCompare.rBtnCompare
         Get
             Return m_rBtnCompare
         End Get
@@ -331,7 +331,7 @@ Public Class rgTextCompare
         End Set
     End Property
 
-    Public Property rBtnProtocol() As C1.Win.C1Ribbon.RibbonButton
+    Public Property rBtnProtocol() As C1.Win.C1Ribbon.RibbonButton Implements PrileTix.TextCompare.Contracts.IRgTextCompare.rBtnProtocol
         Get
             Return m_rBtnProtocol
         End Get
@@ -340,7 +340,7 @@ Public Class rgTextCompare
         End Set
     End Property
 
-    Public ReadOnly Property BtnStatistic() As C1.Win.C1Ribbon.RibbonButton
+    Public ReadOnly Property BtnStatistic() As C1.Win.C1Ribbon.RibbonButton Implements PrileTix.TextCompare.Contracts.IRgTextCompare.BtnStatistic
         Get
             Return m_BtnStatistic
         End Get
@@ -348,7 +348,7 @@ Public Class rgTextCompare
 #End Region
 
 #Region "Method Properties"
-    Public ReadOnly Property rBtnTrial() As C1.Win.C1Ribbon.RibbonButton
+    Public ReadOnly Property rBtnTrial() As C1.Win.C1Ribbon.RibbonButton Implements PrileTix.TextCompare.Contracts.IRgTextCompare.rBtnTrial
         Get
             Return m_rBtnTrial
         End Get
@@ -524,7 +524,7 @@ Public Class rgTextCompare
                         m_textCompare.WorkSpace.CompareUnit.LVRight = m_textCompare.LoadLV(m_textCompare.WorkSpace.CompareUnit.FileList(1), m_CurrentSettings)
                         Dim lvLeft As PrileTix.Compare.Contracts.ILV = m_textCompare.WorkSpace.CompareUnit.LVLeft
                         Dim lvRight As PrileTix.Compare.Contracts.ILV = m_textCompare.WorkSpace.CompareUnit.LVRight
-                        m_textCompare.WorkSpace.ShowLV(lvLeft)
+                        m_textCompare.WorkSpace.ShowLV(lvLeft, PrileTix.Compare.Contracts.ISettings.enDirection.left)
                         m_textCompare.WorkSpace.ShowLV(lvRight, PrileTix.Compare.Contracts.ISettings.enDirection.right)
                         If Not m_textCompare.WorkSpace.CompareUnit.LVLeft.TrialList Is Nothing Then
                             m_textCompare.DeselectTrialList(m_textCompare.WorkSpace.CompareUnit.LVLeft.TrialList, lvLeft)
