@@ -520,6 +520,11 @@ Public NotInheritable Class ActionBarControl
     End Sub
 
 
+    ''' <summary>Ends the dialog as its Cancel (cancel True) or OK button does.</summary>
+    Public Sub Close(ByVal cancel As Boolean)
+        HandleButtonClick(If(cancel, btnCancel, btnOK), EventArgs.Empty)
+    End Sub
+
     Public Sub OnPluginSelected(ByVal plugin As IPlugin)
 
         Try

@@ -508,7 +508,7 @@ Public Class GUINotifier
 
       ' The tab is looked up by the UIControl's name. If no tab has that name, the group is
       ' dropped without notice.
-      Dim rtab As RibbonTab = FOwner.GetRibbon().Tabs(ribbonTab.Name)
+      Dim rtab As RibbonTab = FOwner.Ribbon.Tabs(ribbonTab.Name)
 
       If rtab IsNot Nothing Then
         ' ribbonGroup.Control must hold a RibbonGroup, otherwise DirectCast throws. Name and
@@ -549,7 +549,7 @@ Public Class GUINotifier
   Public Sub ClearRibbonTabs() Implements INotifier.ClearRibbonTabs
     Try
       If FOwner Is Nothing Then Return
-      FOwner.GetRibbon().Tabs.Clear()
+      FOwner.Ribbon.Tabs.Clear()
     Catch
       Throw
     End Try
@@ -609,7 +609,7 @@ Public Class GUINotifier
       If FOwner Is Nothing Then Return
 
       ' Selection goes by the Name of the RibbonTab held in Control, not by the UIControl's name.
-      FOwner.GetRibbon().Tabs(objReturnValue.Name).Selected = True
+      FOwner.Ribbon.Tabs(objReturnValue.Name).Selected = True
     Catch
       Throw
     End Try
@@ -700,7 +700,7 @@ Public Class GUINotifier
   ''' <param name="enabled">anzuzeigender oder versteckender Zustand</param>
   Public Sub EnableAppMenuItem(item As INotifier.AppMenuItem, enabled As Boolean) Implements INotifier.EnableAppMenuItem
     Try
-      Dim ribbonApplicationMenu As RibbonApplicationMenu = FOwner.GetApplicationMenu()
+      Dim ribbonApplicationMenu As RibbonApplicationMenu = FOwner.ApplicationMenu
       Select Case item
         Case INotifier.AppMenuItem.Ribbonmimimize
           ' Items are addressed by fixed position in LeftPaneItems: 2, 3, 4, 6, 7, 8, 10 and 12.
@@ -743,7 +743,7 @@ Public Class GUINotifier
   ''' <param name="visible">darstellen oder verbergen</param>
   Public Sub ShowAppMenuItem(item As INotifier.AppMenuItem, visible As Boolean) Implements INotifier.ShowAppMenuItem
     Try
-      Dim ribbonApplicationMenu As RibbonApplicationMenu = FOwner.GetApplicationMenu()
+      Dim ribbonApplicationMenu As RibbonApplicationMenu = FOwner.ApplicationMenu
       Select Case item
         Case INotifier.AppMenuItem.Ribbonmimimize
           ribbonApplicationMenu.LeftPaneItems.Item(2).Visible = visible
@@ -832,7 +832,7 @@ Public Class GUINotifier
           ' Only protocols that are INotifications and have messages in the protocol region are
           ' added, and only those messages are counted.
           If TypeOf protocol Is INotifications AndAlso protocol.Count(IProtocol.MsgRegion.msgr_Protocol) > 0 Then
-            FOwner._optionsTree.AddProtocol(protocol)
+            FOwner._optionsTree.ShowProtocol2(protocol)
             msgCount += protocol.Count(IProtocol.MsgRegion.msgr_Protocol)
           End If
         Next
@@ -847,7 +847,7 @@ Public Class GUINotifier
 
   Public Sub ClearProtocols(sender As IPlugin) Implements INotifier.ClearProtocols
     Try
-      FOwner._optionsTree.ClearProtocols()
+      FOwner._optionsTree.ClearAllProtocols()
     Catch
       Throw
     End Try

@@ -178,9 +178,9 @@ Public NotInheritable Class LicenceInstallInfo
     Private Sub LoadLookupTables()
         Try
             ' An exception while loading one table stops the remaining tables from loading.
-            mainTable.Load(ReadDataFile("HAUPTORTE.DAT"))
-            secondaryTable.Load(ReadDataFile("NEBENORTE.DAT"))
-            transitTable.Load(ReadDataFile("OEPNV.DAT"))
+            mainTable.Exists(ReadDataFile("HAUPTORTE.DAT"))
+            secondaryTable.Exists(ReadDataFile("NEBENORTE.DAT"))
+            transitTable.Exists(ReadDataFile("OEPNV.DAT"))
 
         Catch ex As Exception
             logger.Error(ex)

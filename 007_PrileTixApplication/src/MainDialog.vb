@@ -19,7 +19,7 @@ Public NotInheritable Partial Class MainDialog
         Text = info.Title & " - Version: " & _core.InstallInfo & " " & _core.Version
         info = Nothing
 
-        ContentPanel.Init(_core.PluginController.SelectedPlugin)
+        ContentPanel.OnPluginSelected(_core.PluginController.SelectedPlugin)
 
         Try
             MyBase.Show(owner)
@@ -29,13 +29,13 @@ Public NotInheritable Partial Class MainDialog
 
         If Not _settings Is Nothing Then
             Size = _settings.User.LoadOrDefault(Me.Name & "_Size", Size)
-            Dim n As Integer = _settings.User.LoadOrDefault(UIControls.Contracts.Extensions.FullName(CType(ContentPanel.TextEditor, Control)) & "_SplitterDistance", ContentPanel.TextEditor.SplitterDistance)
+            Dim n As Integer = _settings.User.LoadOrDefault(UIControls.Contracts.Extensions.FullName(CType(ContentPanel.ElementHostSplitContainer, Control)) & "_SplitterDistance", ContentPanel.ElementHostSplitContainer.SplitterDistance)
             ' Stored splitter distances below 150 are raised to 150, so a saved 40 restores as
             ' 150.
             If n < 150 Then
                 n = 150
             End If
-            ContentPanel.TextEditor.SplitterDistance = n
+            ContentPanel.ElementHostSplitContainer.SplitterDistance = n
         End If
 
         ' Centring runs after the saved size is applied, so it uses the restored size. Example:
@@ -49,9 +49,9 @@ Public NotInheritable Partial Class MainDialog
     Private Sub MainDialog_FormClosing(sender As Object, e As FormClosingEventArgs) Handles Me.FormClosing
         If Not _settings Is Nothing Then
             _settings.User.Store(Size, UIControls.Contracts.Extensions.FullName(CType(Me, Control)) & "_Size")
-            _settings.User.Store(ContentPanel.TextEditor.SplitterDistance, UIControls.Contracts.Extensions.FullName(CType(ContentPanel.TextEditor, Control)) & "_SplitterDistance")
+            _settings.User.Store(ContentPanel.ElementHostSplitContainer.SplitterDistance, UIControls.Contracts.Extensions.FullName(CType(ContentPanel.ElementHostSplitContainer, Control)) & "_SplitterDistance")
             ' The owner's plugins button is re-enabled only when settings were loaded.
-            CType(Me.Owner, PrileTix.Application.MainForm).GetPluginsButton.Enabled = True
+            CType(Me.Owner, PrileTix.Application.MainForm).PluginsButton.Enabled = True
         End If
     End Sub
 
@@ -67,7 +67,7 @@ Public NotInheritable Partial Class MainDialog
 
     Public Sub ApplyStyle(ui As UIControls.Contracts.Extensions.UIStyle, foreColor As Color, backColor As Color)
         Try
-            ContentPanel.ApplyStyle(ui, foreColor, backColor)
+            ContentPanel.ChangeButtonLayout(ui, foreColor, backColor)
         Catch ex As Exception
             Throw
         End Try

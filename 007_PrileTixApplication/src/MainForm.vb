@@ -5,7 +5,7 @@ Imports System.IO
 Imports UIControls.Contracts
 Imports C1.Win.C1Command
 Imports System.Drawing
-Imports PrileTix.Contracts.ICore.ILicenseLegacy
+Imports ILicenseFiles = PrileTix.Contracts.ICore.ILicenseLegacy.ILicenseFiles
 Imports System.Timers
 Imports EntityStore.Contracts
 Imports PrileTix.Contracts
@@ -187,12 +187,12 @@ Partial Public Class MainForm
         Dim isSelected As Boolean
         Try
             watch = Stopwatch.StartNew()
-            ApplicationHost.GetForms().OptionsForm.Visible = False
-            ApplicationHost.GetForms().OptionsForm.SuspendLayout()
+            ApplicationHost.GetForms().MainDialog.Visible = False
+            ApplicationHost.GetForms().MainDialog.SuspendLayout()
             Me.Cursor = Cursors.WaitCursor
-            ApplicationHost.GetForms().OptionsForm.ActionBar.Initialize(Program.ObjectFactory, ApplicationHost.GetForms().OptionsForm, IActionHandler.ActionFlags.OkCancel, Ribbon.VisualStyle)
-            ApplicationHost.GetForms().OptionsForm.Text = Translate(StringResources.GetString(1793912247), StringResources.GetString(1793912193))
-            generalTopic = ApplicationHost.GetForms().OptionsForm.ActionBar.AddTopic(StringResources.GetString(1793912221), New C1TopicPage(Translate(StringResources.GetString(1793912290), StringResources.GetString(1793912319))), True)
+            ApplicationHost.GetForms().MainDialog.ContentPanel.Initialize(Program.ObjectFactory, ApplicationHost.GetForms().MainDialog, IActionHandler.ActionFlags.OkCancel, Ribbon.VisualStyle)
+            ApplicationHost.GetForms().MainDialog.Text = Translate(StringResources.GetString(1793912247), StringResources.GetString(1793912193))
+            generalTopic = ApplicationHost.GetForms().MainDialog.ContentPanel.AddElementHostGroup(StringResources.GetString(1793912221), New C1TopicPage(Translate(StringResources.GetString(1793912290), StringResources.GetString(1793912319))), True)
             settingsPage = New SettingsControl(Program.ObjectFactory, Program.Core.Notifier, Program.Core.PluginController, Ribbon.VisualStyle)
             licenceInfo = New LicenceInstallInfo()
             licenceInfo.InitializeServices(Program.ObjectFactory)
@@ -201,8 +201,8 @@ Partial Public Class MainForm
             ' file through LicenceItemSelected.
             licenceInfo.AddItemSelected(AddressOf LicenceItemSelected)
             settingsPage.HeaderPanel.Visible = False
-            ApplicationHost.GetForms().OptionsForm.ActionBar.AddLink(generalTopic, Translate(StringResources.GetString(1793912271), StringResources.GetString(1793912102)), settingsPage)
-            ApplicationHost.GetForms().OptionsForm.ActionBar.AddLink(generalTopic, Translate(StringResources.GetString(1793912118), StringResources.GetString(1793912073)), licenceInfo)
+            ApplicationHost.GetForms().MainDialog.ContentPanel.AddElementHostElement(generalTopic, Translate(StringResources.GetString(1793912271), StringResources.GetString(1793912102)), settingsPage)
+            ApplicationHost.GetForms().MainDialog.ContentPanel.AddElementHostElement(generalTopic, Translate(StringResources.GetString(1793912118), StringResources.GetString(1793912073)), licenceInfo)
             For Each plugin As KeyValuePair(Of String, IPlugin) In Program.Core.PluginController.Plugins()
                 If plugin.Value IsNot Nothing Then
                     ' Uses the same store, key and section that EnablePlugin writes. A plugin
@@ -211,7 +211,7 @@ Partial Public Class MainForm
                     If pluginEnabled Then
                         optionPages = plugin.Value.GetOptionPages()
                         optionLinks = Nothing
-                        basePath = Path.Combine(ApplicationHost.GetForms().OptionsForm.ActionBar.FullName(), ApplicationHost.GetForms().OptionsForm.ActionBar.TopicBar.Name)
+                        basePath = Path.Combine(ApplicationHost.GetForms().MainDialog.ContentPanel.FullName(), ApplicationHost.GetForms().MainDialog.ContentPanel.C1TopicBar.Name)
                         topicIndex = -1
                         linkIndex = -1
                         If optionPages IsNot Nothing Then
@@ -222,7 +222,7 @@ Partial Public Class MainForm
                                 ' with -1, and each later page with the index of the topic
                                 ' added before it. Changing this order changes the translation
                                 ' keys.
-                                topicIndex = ApplicationHost.GetForms().OptionsForm.ActionBar.AddTopic(plugin.Value.Name, New C1TopicPage(Translate(Path.Combine(basePath, StringResources.GetString(1793912132), topicIndex.ToString(), page.Key.ToString()), page.Value), String.Empty, -1, Nothing, False, Nothing), isSelected)
+                                topicIndex = ApplicationHost.GetForms().MainDialog.ContentPanel.AddElementHostGroup(plugin.Value.Name, New C1TopicPage(Translate(Path.Combine(basePath, StringResources.GetString(1793912132), topicIndex.ToString(), page.Key.ToString()), page.Value), String.Empty, -1, Nothing, False, Nothing), isSelected)
                                 ' Link numbering starts at the page key and rises by one per
                                 ' link. For example, page key 3 with two links gives keys
                                 ' containing 3 and 4.
@@ -230,7 +230,7 @@ Partial Public Class MainForm
                                 optionLinks = plugin.Value.GetOptionLinks(linkIndex)
                                 If optionLinks IsNot Nothing Then
                                     For Each link As KeyValuePair(Of String, Control) In optionLinks
-                                        ApplicationHost.GetForms().OptionsForm.ActionBar.AddLink(topicIndex, Translate(Path.Combine(basePath, StringResources.GetString(1793912143), linkIndex.ToString(), link.Value.Name), link.Key), link.Value)
+                                        ApplicationHost.GetForms().MainDialog.ContentPanel.AddElementHostElement(topicIndex, Translate(Path.Combine(basePath, StringResources.GetString(1793912143), linkIndex.ToString(), link.Value.Name), link.Key), link.Value)
                                         linkIndex += 1
                                     Next
                                 End If
@@ -242,7 +242,7 @@ Partial Public Class MainForm
                             optionLinks = plugin.Value.GetOptionLinks(generalTopic)
                             If optionLinks IsNot Nothing Then
                                 For Each link As KeyValuePair(Of String, Control) In optionLinks
-                                    ApplicationHost.GetForms().OptionsForm.ActionBar.AddLink(topicIndex, Translate(link.Key, link.Key), link.Value)
+                                    ApplicationHost.GetForms().MainDialog.ContentPanel.AddElementHostElement(topicIndex, Translate(link.Key, link.Key), link.Value)
                                     linkIndex += 1
                                 Next
                             End If
@@ -250,13 +250,13 @@ Partial Public Class MainForm
                     End If
                 End If
             Next
-            ApplicationHost.GetForms().OptionsForm.ActionBar.SelectLink(0, 0)
-            ApplicationHost.GetForms().OptionsForm.ResumeLayout()
+            ApplicationHost.GetForms().MainDialog.ContentPanel.SelectLink(0, 0)
+            ApplicationHost.GetForms().MainDialog.ResumeLayout()
             watch.Stop()
             Program.Logger.DebugFormat(StringResources.GetString(1793912146), watch.ElapsedMilliseconds)
             ' Uses the nav tab's current colours so the dialog matches the main window.
-            ApplicationHost.GetForms().OptionsForm.ApplyStyle(UIStyleMapper.FromRibbonStyle(Ribbon.VisualStyle), GetNavTab().BackColor, GetNavTab().ForeColor)
-            ApplicationHost.GetForms().OptionsForm.Display(Me, Program.Core)
+            ApplicationHost.GetForms().MainDialog.ApplyStyle(UIStyleMapper.FromRibbonStyle(Ribbon.VisualStyle), GetNavTab().BackColor, GetNavTab().ForeColor)
+            ApplicationHost.GetForms().MainDialog.ShowCentered(Me, Program.Core)
             PluginsButton.Enabled = False
         Catch ex As Exception
             Throw
@@ -1155,7 +1155,7 @@ Partial Public Class MainForm
             GetBottomTab().VisualStyle = UIStyleMapper.ToCommandStyle(style)
             navBackColor = GetNavTab().BackColor
             navForeColor = GetNavTab().ForeColor
-            ApplicationHost.GetForms().OptionsForm.ApplyStyle(style, navBackColor, navForeColor)
+            ApplicationHost.GetForms().MainDialog.ApplyStyle(style, navBackColor, navForeColor)
             For Each plugin As KeyValuePair(Of String, IPlugin) In Program.Core.PluginController.Plugins()
                 plugin.Value.ApplyVisualStyle(style, New Object() {navBackColor, navForeColor})
             Next
@@ -1659,15 +1659,15 @@ Partial Public Class MainForm
     ''' </summary>
     Private Sub ShowLogEvent(loggingEvent As LoggingEvent)
         Try
-            Dim severity As NotificationDialogs.LogSeverity = NotificationDialogs.LogSeverity.Debug
+            Dim severity As NotificationDialogs.LogSeverity = NotificationDialogs.LogSeverity.None
             If loggingEvent.Level = Level.Info Then
                 severity = NotificationDialogs.LogSeverity.Info
             ElseIf loggingEvent.Level = Level.Warn Then
-                severity = NotificationDialogs.LogSeverity.Warn
+                severity = NotificationDialogs.LogSeverity.Warning
             ElseIf loggingEvent.Level = Level.Error Then
                 severity = NotificationDialogs.LogSeverity.Error
             ElseIf loggingEvent.Level = Level.Fatal Then
-                severity = NotificationDialogs.LogSeverity.Fatal
+                severity = NotificationDialogs.LogSeverity.Fault
             End If
             Dim loggerName As String
             Dim message As String
@@ -1873,7 +1873,7 @@ Partial Public Class MainForm
             dockStyle = CType(1, C1.Win.C1Command.DockingStyle)
             With _navBar
                 .Collapsed = False
-                .Dock = DockStyle.Fill
+                .Dock = System.Windows.Forms.DockStyle.Fill
                 .Location = New Point(0, 22)
                 .Name = StringResources.GetString(1793909978)
                 .PanelHeaderFont = New Font(StringResources.GetString(1793915628), 12.0!, FontStyle.Bold)
@@ -1949,7 +1949,7 @@ Partial Public Class MainForm
             AddHandler _bottomTab.AutoHidingChanged, AddressOf BottomTabAutoHidingChanged
             maxRecentFiles = Program.Core.Settings.MaxRecentFiles
             _recentFiles = New RecentFileMenu(Me, Ribbon.ApplicationMenu, Program.Core.Settings, maxRecentFiles)
-            _recentFiles.AddFileSelectedHandler(AddressOf RecentFileSelected)
+            AddHandler _recentFiles.FileSelected, AddressOf RecentFileSelected
             _recentFiles.LoadFiles()
             ' This is LogMenu, found by its designer name. SetLogfileEnabled indexes
             ' LogMenu.Items by the names given to the buttons here, so the two sets of names
@@ -2030,8 +2030,8 @@ Partial Public Class MainForm
             ShowRegion(IPlugin.UIRegion.Top, True, True, -1)
             ' Setting Dock to None and back to Fill makes the top dock fill the space again
             ' after the regions above were shown and hidden.
-            TopDock.Dock = DockStyle.None
-            TopDock.Dock = DockStyle.Fill
+            TopDock.Dock = System.Windows.Forms.DockStyle.None
+            TopDock.Dock = System.Windows.Forms.DockStyle.Fill
             ' Overrides the nav width set from the other key earlier in this method. The
             ' result is at least 100: a stored 60 becomes 100, while a stored 220 stays 220.
             _navTab.Width = Math.Max(Program.Core.Settings.User.LoadOrDefault(Of Integer)(LeftDock.Name, MathUtil.Max(LeftDock.Width, 100)), 100)
@@ -2040,10 +2040,10 @@ Partial Public Class MainForm
             RightDock.AllowFloat = False
             BottomDock.AllowFloat = False
             _optionsTree = New NotificationsControl(Program.ObjectFactory)
-            _optionsTree.AddProtocolListener(AddressOf ProtocolAdded)
+            AddHandler _optionsTree.AfterRemoveProtocol, AddressOf ProtocolAdded
             page = New C1DockingTabPage() With {.Name = StringResources.GetString(1793911719), .Text = Translate(Me.FullName(), StringResources.GetString(1793915704))}
             page.Controls.Add(_optionsTree)
-            _optionsTree.Dock = DockStyle.Fill
+            _optionsTree.Dock = System.Windows.Forms.DockStyle.Fill
             ' This page is built with New, not CreateDockingPage, so it has none of the
             ' closing or location handlers.
             GetBottomTab().TabPages.Add(page)

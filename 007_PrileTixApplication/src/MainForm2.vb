@@ -26,6 +26,7 @@ Public Class MainForm2
       _objFactory = factory
       _core = _objFactory.Resolve(Of PrileTix.Contracts.ICore)(ObjNames.Core)
       Me.ContentPanel.InitializeServices(_objFactory)
+      Me.ContentPanel.AddItemSelected(AddressOf ContentPanel_ItemSelected)
       Me.CenterToParent()
 
       Me.enableControls()
@@ -260,7 +261,7 @@ Public Class MainForm2
     _licenseFiles = _core.LicenceLegacy.LicenceFiles
   End Sub
 
-  Private Sub ContentPanel_ItemSelected(sender As Object, e As EventArgs) Handles ContentPanel.ItemSelected
+  Private Sub ContentPanel_ItemSelected(sender As Object, e As EventArgs)
 
     If _licenseFiles Is Nothing Then
       ' This is thrown outside the Try, so it reaches the caller of the event.
@@ -332,6 +333,22 @@ Public Class MainForm2
     Dim firstRunDays As Long = -1
     Dim graceDays As Long = -1
     Dim lastCheckDays As Long = -1
+
+    ''' <summary>
+    ''' Days of the trial left on the given date: the grace days after the first run, less the
+    ''' days since. With no first run or grace period on record, none are left.
+    ''' </summary>
+    Public Function CheckDateExpired(now As DateTime) As Long
+      lastSeen = now.Ticks
+      If firstRunDays < 0 OrElse graceDays < 0 Then Return 0
+      lastCheckDays = lastSeen \ TimeSpan.TicksPerDay - firstRunDays
+      Return DaysLeft()
+    End Function
+
+    Public Function DaysLeft() As Long
+      If firstRunDays < 0 OrElse graceDays < 0 Then Return 0
+      Return Math.Max(0, graceDays - lastCheckDays)
+    End Function
   End Class
 
 End Class

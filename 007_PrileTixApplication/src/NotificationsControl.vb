@@ -130,7 +130,7 @@ Public NotInheritable Class NotificationsControl : Inherits UserControl
                 control_list.ShowProtocol(protocol, UIStyle.DockCenter, New Object() {MyBase.BackColor}, String.Empty, True)
                 ' This pumps pending messages so the view paints at once, and event handlers can
                 ' run again before it returns.
-                Application.DoEvents()
+                System.Windows.Forms.Application.DoEvents()
             End If
         Catch
             Throw

@@ -92,10 +92,10 @@ Public Class OptionsControl
   Private Sub OptionsControlLoad(ByVal sender As Object, ByVal e As System.EventArgs) Handles MyBase.Load
     Try
       Dim actionBar As ActionBarControl = GetThePrileTixMainWindow()
-      _factory = actionBar.Factory
+      _factory = actionBar.GetObjectFactory()
 
       ' _core must be set before ApplyMessageText, which reads every text through it.
-      _core = _factory.Resolve(Of PrileTix.Contracts.ICore)()
+      _core = _factory.Resolve(Of PrileTix.Contracts.ICore)(ObjNames.Core)
       ApplyMessageText(Me)
 
       'Fügt die Event Bindung ein damit der ok-Button aktiviert wird

@@ -35,8 +35,8 @@ Module Program
     Friend Cache As Hashtable = Nothing
     Friend RetryLimit As Integer = 500
     Friend EntityStore As IEntityStore = Nothing
-    Friend BrowserPrimary As IWebBrowser = Nothing
-    Friend BrowserSecondary As IWebBrowser = Nothing
+    Friend BrowserPrimary As WebBrowser.Contracts.IWebBrowser = Nothing
+    Friend BrowserSecondary As WebBrowser.Contracts.IWebBrowser = Nothing
     Private lastAction As Boolean = False
 
     Friend Sub ApplyLogConfiguration(debug As Boolean)
@@ -215,7 +215,7 @@ Module Program
                 DirectCast(InitTracer, SplashForm2).AutoScaleMode = AutoScaleMode.Inherit
                 DirectCast(InitTracer, SplashForm2).Show()
                 ' Lets the splash paint before the main form is constructed.
-                Application.DoEvents()
+                System.Windows.Forms.Application.DoEvents()
                 Notifier = New PrileTix.Application.GUINotifier(ObjectFactory)
                 ' The main form is created here so the notifier has an owner before Security and
                 ' Core are resolved.
@@ -234,13 +234,13 @@ Module Program
                 Dim frmMain As PrileTix.Application.MainForm = DirectCast(Notifier, PrileTix.Application.GUINotifier).Owner
                 frmMain.AutoScaleMode = AutoScaleMode.Font
 
-                Application.DoEvents()
+                System.Windows.Forms.Application.DoEvents()
 
 
                 ' Attached only in GUI mode, just before the message loop. Unhandled UI-thread
                 ' exceptions show their message and close the application.
-                AddHandler Application.ThreadException, AddressOf HandleException
-                Application.Run(frmMain)
+                AddHandler System.Windows.Forms.Application.ThreadException, AddressOf HandleException
+                System.Windows.Forms.Application.Run(frmMain)
 
 
             Else
@@ -321,7 +321,7 @@ Module Program
     Private Sub HandleException(sender As Object, e As Threading.ThreadExceptionEventArgs)
         Try
             MessageBox.Show(e.Exception.Message)
-            Application.Exit()
+            System.Windows.Forms.Application.Exit()
         Catch ex As Exception
             ' If reporting or exiting fails, the process ends at once without running finally
             ' blocks.

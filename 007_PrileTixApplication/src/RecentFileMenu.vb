@@ -24,6 +24,9 @@ Public NotInheritable Class RecentFileMenu
   Private _settings As PrileTix.Contracts.ISettings = Nothing
   Private _countHistoryEntries As Integer = 4
   Private _be As IList(Of String) = Nothing
+  ''' <summary>User-settings key of the recent files, and the separator between them.</summary>
+  Private Const SAVE_RECENT_BE_LIST As String = "RecentFiles"
+  Private Const LIST_SEPERATOR As String = "|"
 
 #End Region
 

@@ -45,7 +45,7 @@ Friend NotInheritable Class ServiceLocator
         End Try
     End Sub
 
-    Public Shared Function Resolve(Of T)(objLog As ILog, strName As String, cargs() As Object) As T
+    Public Shared Function Resolve(Of T)(objLog As ILog, strName As String, ParamArray cargs() As Object) As T
         Try
             Dim lstArgs As New List(Of Object)
             ' The loader always goes first, so cargs(0) reaches the factory at index 1; Nothing
@@ -74,17 +74,15 @@ Friend NotInheritable Class ServiceLocator
             Dim objStrongName As IClrStrongName
             Dim intResult As Integer
             Dim arrHash As Byte()
-            Dim guidClsid As New Guid(StringResources.GetString(1793911783))
-            Dim guidIid As New Guid(StringResources.GetString(1793911754))
 
-            objStrongName = CType(RuntimeEnvironment.GetRuntimeInterfaceAsObject(guidClsid, guidIid), IClrStrongName)
+            objStrongName = New ClrStrongName()
             ' True forces verification even where skipping is registered for the assembly.
             intResult = objStrongName.StrongNameSignatureVerificationEx(strPath, True, bolWasVerified)
 
             ' Only a zero result loads the assembly; any other result returns Nothing.
             If intResult = 0 Then
                 arrHash = ComputeFileHash(strPath)
-                Return Assembly.LoadFrom(strPath, arrHash, AssemblyHashAlgorithm.MD5)
+                Return Assembly.LoadFrom(strPath)
             End If
 
             Return Nothing

@@ -37,6 +37,16 @@ Public NotInheritable Class SettingsControl
 
 #End Region
 
+	Public Sub New(ByVal factory As ObjectFactory.Contracts.IObjectFactory, ByVal notifier As INotifier, ByVal pluginController As IPluginController, ByVal style As C1.Win.C1Ribbon.VisualStyle)
+		InitializeComponent()
+		_log = log4net.LogManager.GetLogger(GetType(SettingsControl))
+		_ObjectFactory = factory
+		_Not = notifier
+		_PluginController = pluginController
+		_core = factory.Resolve(Of ICore)(ObjNames.Core)
+		tdbg_Values.VisualStyle = getStyle(style)
+	End Sub
+
 #Region "Eventrahmen (nach Formeingabe)"
 
 	Private Sub LoadSettings()
@@ -44,12 +54,12 @@ Public NotInheritable Class SettingsControl
 			' Initialize must run before Load, because the handlers and DoAction use _st.
 			_st = _ObjectFactory.Resolve(Of ISettings)("PrileTix.Settings")
 
-			ctrl_u_EEinstellungen.GetDebugModeCheckBox().Checked = _st.User.LoadOrDefault("LoadAll", False)
+			ctrl_u_EEinstellungen.DebugModeCheckBox.Checked = _st.User.LoadOrDefault("LoadAll", False)
 			' This applies the loaded "LoadAll" state directly, showing or hiding the grid. The
 			' handler is only attached in Load, so setting Checked above raises nothing here. e is
 			' unused, so Nothing is fine.
-			checkBox_PropertyChanged(ctrl_u_EEinstellungen.GetDebugModeCheckBox(), Nothing)
-			ctrl_u_EEinstellungen.GetSecondaryCheckBox().Checked = _st.User.LoadOrDefault("AutoClear", True)
+			checkBox_PropertyChanged(ctrl_u_EEinstellungen.DebugModeCheckBox, Nothing)
+			ctrl_u_EEinstellungen.SecondaryCheckBox.Checked = _st.User.LoadOrDefault("AutoClear", True)
 		Catch
 			Throw
 		End Try
@@ -64,7 +74,7 @@ Public NotInheritable Class SettingsControl
 		Try
 			Cursor.Current = Cursors.WaitCursor
 			' This lets the wait cursor paint before the possibly long load loop.
-			Application.DoEvents()
+			System.Windows.Forms.Application.DoEvents()
 			' Global entries come first, then user entries. A key stored in both appears twice.
 			For Each id As Object In _st.All.KeyList(True)
 				sK = _st.All.Load(id.sdId, id.sdName)
@@ -270,7 +280,7 @@ Public NotInheritable Class SettingsControl
 	End Sub
 
 	Private Sub AutoClear()
-		If (ctrl_u_EEinstellungen.GetPrimaryCheckBox().Checked) Then
+		If (ctrl_u_EEinstellungen.PrimaryCheckBox.Checked) Then
 			_st.User.ClearAll("SessionNo", True)
 			Program.ClearCache()
 		End If
@@ -285,10 +295,10 @@ Public NotInheritable Class SettingsControl
 					' These keys mirror LoadSettings: the debug-mode box is stored as "LoadAll"
 					' and the secondary box as "AutoClear". Session clearing depends on the
 					' primary box.
-					_st.User.Store(ctrl_u_EEinstellungen.GetDebugModeCheckBox().Checked, "LoadAll")
-					_st.User.Store(ctrl_u_EEinstellungen.GetSecondaryCheckBox().Checked, "AutoClear")
-					If ctrl_u_EEinstellungen.GetPrimaryCheckBox().Checked Then
-						_st.User.ClearAll("SessionNo", ctrl_u_EEinstellungen.GetPrimaryCheckBox().Checked)
+					_st.User.Store(ctrl_u_EEinstellungen.DebugModeCheckBox.Checked, "LoadAll")
+					_st.User.Store(ctrl_u_EEinstellungen.SecondaryCheckBox.Checked, "AutoClear")
+					If ctrl_u_EEinstellungen.PrimaryCheckBox.Checked Then
+						_st.User.ClearAll("SessionNo", ctrl_u_EEinstellungen.PrimaryCheckBox.Checked)
 					End If
 
 					AutoClear()

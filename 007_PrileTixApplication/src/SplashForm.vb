@@ -51,7 +51,7 @@ Public NotInheritable Class SplashForm
 
             ' Pumps pending messages so the window repaints while startup work holds the UI
             ' thread.
-            Application.DoEvents()
+            System.Windows.Forms.Application.DoEvents()
         End If
     End Sub
 
@@ -65,7 +65,7 @@ Public NotInheritable Class SplashForm
             ' Must lie within Minimum..Maximum (default 0..100), or ProgressBar throws.
             Me.ProgressBar1.Value = e
 
-            Application.DoEvents()
+            System.Windows.Forms.Application.DoEvents()
         End If
     End Sub
 

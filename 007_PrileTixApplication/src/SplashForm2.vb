@@ -35,7 +35,7 @@ Public NotInheritable Class SplashForm2
             End If
 
             ' DoEvents lets the splash repaint while the UI thread is busy starting up.
-            Application.DoEvents()
+            System.Windows.Forms.Application.DoEvents()
         End If
     End Sub
 
@@ -48,7 +48,7 @@ Public NotInheritable Class SplashForm2
         Else
             ' The ProgressBar rejects a value outside Minimum..Maximum.
             Me.ProgressBar.Value = index
-            Application.DoEvents()
+            System.Windows.Forms.Application.DoEvents()
         End If
     End Sub
 
