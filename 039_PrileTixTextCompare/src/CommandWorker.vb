@@ -8,6 +8,8 @@ Imports PrileTix.TextCompare.Contracts
 Imports log4net
 Imports ObjectFactory.Contracts
 Imports UIControls.Contracts
+Imports IWorkSpace = PrileTix.TextCompare.Contracts.IWorkSpace
+Imports ISettings = PrileTix.Compare.Contracts.ISettings
 
 ''' <summary>
 ''' Batch worker that reads OldVersion, NewVersion and Template from the section "UnitTest

@@ -4,6 +4,8 @@ Imports PrileTix.Compare.Contracts
 Imports UIControls.Contracts
 Imports IProtocol = UIControls.Contracts.IProtocol
 Imports log4net
+Imports IMessage = UIControls.Contracts.IMessage
+Imports ISettings = PrileTix.Compare.Contracts.ISettings
 
 ''' <summary>
 ''' The closed flag is not serialized, so a deserialized protocol always reads IsClosed as False.
@@ -238,7 +240,7 @@ Public Class Protocol
     End Try
   End Sub
 
-  Public Function GetMessage(ByVal protocol As IProtocol, ByVal id As Integer) As ResultMessage Implements Contracts.IProtocol.GetMessage
+  Public Function GetMessage(ByVal protocol As IProtocol, ByVal id As Integer) As ResultMessage
     Try
       Return Item(protocol, id)
     Catch
@@ -479,7 +481,7 @@ Public Class Protocol
 
         leftOZ = DirectCast(posNL, ILVPos).OZ
         posComp = Nothing
-        _comparedPos = DirectCast(_Plugin, TextCompare).CalcConformity(comparedList, posNL.Id, ISettings.enDirection.Left)
+        _comparedPos = DirectCast(_Plugin, TextCompare).GetComparedPos(comparedList, posNL.Id, ISettings.enDirection.Left)
 
         If _comparedPos IsNot Nothing Then
           conf = _comparedPos.Conformity

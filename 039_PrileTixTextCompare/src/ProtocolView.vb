@@ -5,6 +5,7 @@ Imports ObjectFactory.Contracts
 Imports C1.Win.C1FlexGrid
 Imports PrileTix.TextCompare.Controls
 Imports UIControls.Contracts.Extensions
+Imports IProtocol = UIControls.Contracts.IProtocol
 
 ''' <summary>
 ''' Hosts a FlexGrid that shows a comparison protocol through a resolved protocol view, and passes

@@ -6,6 +6,7 @@ Imports PrileTix.Compare.Contracts
 Imports PrileTix.Contracts
 Imports log4net
 Imports ObjectFactory.Contracts
+Imports ISettings = PrileTix.Compare.Contracts.ISettings
 
 ''' <summary>
 ''' User settings of the text comparison, kept per name under their own part of the application
@@ -23,7 +24,7 @@ Public Class Settings
     ''' <summary>
     ''' Shared with every other settings instance of the same plugin core.
     ''' </summary>
-    Private settingsStore As nsSettingsStore.ISettingsStore = Nothing
+    Private settingsStore As EntityStore.Contracts.IEntityStore = Nothing
     ''' <summary>
     ''' Kept for resolving the change tracker and the unit replacements later.
     ''' </summary>
@@ -1201,6 +1202,23 @@ Public Class Settings
         End Get
     End Property
 
+    ''' <summary>The licence that the licence binding gives (LoadLicense); License reads it.</summary>
+    Friend WriteOnly Property CurrentVersion As ISettings.enLicense
+        Set(value As ISettings.enLicense)
+            _license = value
+        End Set
+    End Property
+
+    ''' <summary>The version that the licence binding gives (LoadLicense); Version reads it.</summary>
+    Friend WriteOnly Property CurrentDisplayVersion As ISettings.enVersion
+        Set(value As ISettings.enVersion)
+            _version = value
+        End Set
+    End Property
+
+    ''' <summary>Whether the licence binding named a full licence (LoadLicense).</summary>
+    Friend isBindingFound As Boolean
+
     ''' <summary>Regionale Protkoll Einstellungen</summary>
     Public Property ProtocolRegion As ISettings.enRegion Implements ISettings.ProtocolRegion
         Get
@@ -1653,10 +1671,19 @@ Public Class Settings
     End Sub
 
     ''' <summary>
+    ''' Sets a backing field between PropertyChanging and PropertyChanged.
+    ''' </summary>
+    Private Sub ChangeProperty(Of T)(ByRef field As T, ByVal name As String, ByVal value As T)
+        ChangingProperty(name)
+        field = value
+        PropertyChange(name)
+    End Sub
+
+    ''' <summary>
     ''' All tracker calls go through oChangeTracker, so they work even when the constructor got
     ''' no tracker.
     ''' </summary>
-    Public Sub AcceptChanges() Implements IChangeTracker.AcceptChanges
+    Public Sub AcceptChanges() Implements IChangeTracker.AcceptChanges, System.ComponentModel.IChangeTracking.AcceptChanges
         Me.oChangeTracker().AcceptChanges()
     End Sub
 
@@ -1688,7 +1715,7 @@ Public Class Settings
     ''' <summary>
     ''' Never creates a tracker; without one the settings count as unchanged.
     ''' </summary>
-    Public ReadOnly Property IsChanged As Boolean Implements IChangeTracker.IsChanged
+    Public ReadOnly Property IsChanged As Boolean Implements IChangeTracker.IsChanged, System.ComponentModel.IChangeTracking.IsChanged
         Get
             ' Checks the field directly so that reading the flag never resolves a tracker.
             If Me._changeTracker IsNot Nothing AndAlso Me._changeTracker.IsChanged Then Return True

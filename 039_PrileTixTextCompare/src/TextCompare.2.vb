@@ -262,7 +262,7 @@ Partial Public Class TextCompare
         End Try
     End Function
 
-    Public Sub ShowInfoMessage(message As String)
+    Public Sub ShowInfoMessage(message As String) Implements PrileTix.TextCompare.Contracts.ITextCompare.ShowInfoMessage
         Try
             ShowDialogMessage(message, PrileTix.Contracts.INotifier.TaskDialogButtons.OK, PrileTix.Contracts.INotifier.TaskDialogIcons.Information)
         Catch

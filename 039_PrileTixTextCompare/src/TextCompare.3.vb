@@ -8,6 +8,8 @@ Imports PrileTix.TextCompare.Controls
 Imports ObjectFactory.Contracts
 Imports UIControls.Contracts
 Imports UIControls.Contracts.Extensions
+Imports IProtocol = PrileTix.TextCompare.Contracts.IProtocol
+Imports ISettings = PrileTix.Compare.Contracts.ISettings
 
 Partial Public Class TextCompare
     Inherits PluginBase
@@ -219,7 +221,7 @@ Partial Public Class TextCompare
         End Try
     End Function
 
-    Public Function GetProgressBarCount(ByVal settings As ISettings) As Integer
+    Public Function GetProgressBarCount(ByVal settings As ISettings) As Integer Implements PrileTix.TextCompare.Contracts.ITextCompare.GetProgressBarCount
         Try
             Dim ProcessCount As Integer
 
@@ -570,7 +572,7 @@ Partial Public Class TextCompare
                                         ' no partner without a lookup.
                                         If Not RetrieveWorkSpace().SelectedPosLeft Is Nothing Then
                                             'check for paired node
-                                            Dim vPairedPos As IComparedPos = GetPartnerPos(RetrieveWorkSpace().CompareUnit.ComparedList, RetrieveWorkSpace().SelectedPosLeft.Id, ISettings.enDirection.LeftToRight)
+                                            Dim vPairedPos As IComparedPos = GetComparedPos(RetrieveWorkSpace().CompareUnit.ComparedList, RetrieveWorkSpace().SelectedPosLeft.Id, ISettings.enDirection.LeftToRight)
                                             If vPairedPos Is Nothing Then
                                                 RetrieveWorkSpace().PartnerPosNotAvailable(RetrieveWorkSpace().CompareUnit.LVLeft, RetrieveWorkSpace().SelectedPosLeft, ILV.enTextView.LV_Left, RetrieveWorkSpace().LVLeft.LVTextType)
                                             End If

@@ -510,7 +510,7 @@ Partial Public Class TextCompare
 #End Region
 
 #Region "Shell"
-    Public Sub CloseForm(form As Form)
+    Public Sub CloseForm(form As Form) Implements PrileTix.TextCompare.Contracts.ITextCompare.CloseForm
         Try
             DisposeForm(form)
         Catch ex As Exception
@@ -607,8 +607,8 @@ Partial Public Class TextCompare
 
             If lvLeft IsNot Nothing Then
                 If lvLeft.PosList.Count > 0 Then
-                    ' PosList is split on ITMTYPE. NotTrialList gets every node whose ITMTYPE is
-                    ' not "TA", and TrialList gets the "TA" nodes, both in their original order.
+                    ' PosList is split on the trial flag. NotTrialList gets every node that is not a
+                    ' trial position, and TrialList the trial positions, both in their original order.
                     ' Example: five positions, two of them "TA", give a NotTrialList of 3 and a
                     ' TrialList of 2. With an empty PosList both lists are left as they were.
                     lvLeft.NotTrialList = AverageFieldWeight(lvLeft.PosList)
@@ -629,7 +629,7 @@ Partial Public Class TextCompare
         End Try
     End Function
 
-    Public Function LoadLV(file As Compare.Contracts.FileListItem, settings As Compare.Contracts.ISettings) As ILV
+    Public Function LoadLV(file As Compare.Contracts.FileListItem, settings As Compare.Contracts.ISettings) As ILV Implements PrileTix.TextCompare.Contracts.ITextCompare.LoadLV
         Try
             Return CreateLv(file, settings)
         Catch ex As Exception
@@ -638,15 +638,13 @@ Partial Public Class TextCompare
     End Function
 
     ''' <summary>
-    ''' Returns the nodes whose ITMTYPE is not "TA". Every node must be an ILVNode(Of Item,
-    ''' SubItem); any other node type makes DirectCast throw an InvalidCastException.
+    ''' Returns the nodes that are not trial positions. Every node must be an ILVPos; any other
+    ''' node type makes DirectCast throw an InvalidCastException.
     ''' </summary>
     Private Function AverageFieldWeight(source As IList(Of IListNode)) As IList(Of IListNode)
         Try
             Dim Query As IList(Of IListNode) =
-                (From n In source Where Not DirectCast(n, ILVNode(Of UIControls.LV. _
-                                                                      Item, UIControls.LV. _
-                                                                      SubItem)).ITMTYPE = "TA"
+                (From n In source Where Not DirectCast(n, ILVPos).Trial
                                                Select n).
                                                         AsEnumerable.ToList
 
@@ -657,16 +655,13 @@ Partial Public Class TextCompare
     End Function
 
     ''' <summary>
-    ''' Returns the nodes whose ITMTYPE is "TA"; the same cast rule as in AverageFieldWeight
-    ''' applies.
+    ''' Returns the trial positions; the same cast rule as in AverageFieldWeight applies.
     ''' </summary>
     Private Function SelectTrialNodes(source As IList(Of IListNode)) As IList(Of IListNode)
         Try
 
             Dim Query As IList(Of IListNode) =
-                (From n In source Where DirectCast(n, ILVNode(Of UIControls.LV. _
-                                                               Item, UIControls.LV. _
-                                                               SubItem)).ITMTYPE = "TA"
+                (From n In source Where DirectCast(n, ILVPos).Trial
                                                Select n).
                                                         AsEnumerable.ToList
 
@@ -706,7 +701,7 @@ Partial Public Class TextCompare
         End Try
     End Sub
 
-    Public Sub ShowLV(ByRef settings As Compare.Contracts.ISettings, ByRef ws As PrileTix.TextCompare.Contracts.IWorkSpace, ByRef lvLeft As ILV, ByRef lvRight As ILV)
+    Public Sub ShowLV(ByRef settings As Compare.Contracts.ISettings, ByRef ws As PrileTix.TextCompare.Contracts.IWorkSpace, ByRef lvLeft As ILV, ByRef lvRight As ILV) Implements PrileTix.TextCompare.Contracts.ITextCompare.ShowLV
         Try
             DisplayLvs(settings, ws, lvLeft, lvRight)
         Catch ex As Exception
@@ -714,7 +709,7 @@ Partial Public Class TextCompare
         End Try
     End Sub
 
-    Public Function ShowResult(ByRef ws As PrileTix.TextCompare.Contracts.IWorkSpace, ByRef lvLeft As ILV, ByRef lvRight As ILV, ByRef comparedList As IList(Of IComparedPos)) As Boolean
+    Public Function ShowResult(ByRef ws As PrileTix.TextCompare.Contracts.IWorkSpace, ByRef lvLeft As ILV, ByRef lvRight As ILV, ByRef comparedList As IList(Of IComparedPos)) As Boolean Implements PrileTix.TextCompare.Contracts.ITextCompare.ShowResult
         Try
             Return ShowResultCore(ws, lvLeft, lvRight, comparedList)
         Catch ex As Exception
@@ -792,7 +787,7 @@ Partial Public Class TextCompare
         End Try
     End Sub
 
-    Public Sub WriteProtocol(ByRef protocol As UIControls.Contracts.IProtocol, comparedList As IList(Of IComparedPos), lvLeft As ILV, lvRight As ILV, settings As Compare.Contracts.ISettings)
+    Public Sub WriteProtocol(ByRef protocol As UIControls.Contracts.IProtocol, comparedList As IList(Of IComparedPos), lvLeft As ILV, lvRight As ILV, settings As Compare.Contracts.ISettings) Implements PrileTix.TextCompare.Contracts.ITextCompare.WriteProtocol
         Try
             WriteProtocolCore(protocol, comparedList, lvLeft, lvRight, settings)
         Catch ex As Exception
@@ -800,7 +795,7 @@ Partial Public Class TextCompare
         End Try
     End Sub
 
-    Public Function WriteNotifications(name As String, compareUnit As ICompareUnit, [type] As String, hintMessage As String, InfoMessage As String) As UIControls.Contracts.INotifications
+    Public Function WriteNotifications(name As String, compareUnit As ICompareUnit, [type] As String, hintMessage As String, InfoMessage As String) As UIControls.Contracts.INotifications Implements PrileTix.TextCompare.Contracts.ITextCompare.WriteNotifications
         Try
             Return CreateNotifications(name, compareUnit, [type], hintMessage, InfoMessage)
         Catch ex As Exception

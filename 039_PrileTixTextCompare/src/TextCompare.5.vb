@@ -20,6 +20,7 @@ Imports PrileTix.TextCompare.Controls
 Imports ChangeTracker.Contracts
 
 Imports TextDiff
+Imports ISettings = PrileTix.Compare.Contracts.ISettings
 
 #End Region
 
@@ -46,7 +47,7 @@ Partial Public Class TextCompare
         End Try
     End Function
 
-    Public Function AutoCompare(ByRef compareUnit As ICompareUnit, ByRef comparedList As IList(Of IComparedPos), template As ITemplate) As Double
+    Public Function AutoCompare(ByRef compareUnit As ICompareUnit, ByRef comparedList As IList(Of IComparedPos), template As ITemplate) As Double Implements PrileTix.TextCompare.Contracts.ITextCompare.AutoCompare
         Try
             Dim result As Double = 0
             result = ExecuteCompare(compareUnit, comparedList, template)
@@ -85,7 +86,7 @@ Partial Public Class TextCompare
         End Try
     End Function
 
-    Public Sub DeselectTrialList(trialList As IList(Of UC.Contracts.IListNode), lv As ILV)
+    Public Sub DeselectTrialList(trialList As IList(Of UC.Contracts.IListNode), lv As ILV) Implements PrileTix.TextCompare.Contracts.ITextCompare.DeselectTrialList
         Try
             DeselectPositions(trialList, lv)
         Catch ex As Exception
@@ -141,7 +142,7 @@ Partial Public Class TextCompare
                 Case ISettings.enSynchronize.ShortText
                     result = CompareByShortText(comparedList, template, leftList, rightList)
                 Case ISettings.enSynchronize.LongText
-                    result = CompareByLongText(comparedList, template, leftList, rightList)
+                    result = CompareLists(comparedList, template, leftList, rightList)
                 Case ISettings.enSynchronize.Manual
                     ' Manual synchronization passes only the first node of each list, so both
                     ' lists need at least one node here.
@@ -179,7 +180,7 @@ Partial Public Class TextCompare
         End Try
     End Sub
 
-    Public Sub ResetWorkSpaceControls(ByRef WS As Contracts.IWorkSpace)
+    Public Sub ResetWorkSpaceControls(ByRef WS As Contracts.IWorkSpace) Implements PrileTix.TextCompare.Contracts.ITextCompare.ResetWorkSpaceControls
         Try
             ClearWorkSpace(WS)
         Catch ex As Exception
@@ -202,7 +203,7 @@ Partial Public Class TextCompare
         End Try
     End Function
 
-    Public Function VisualizeResult(ByRef WS As Contracts.IWorkSpace, ByRef comparedList As IList(Of IComparedPos), ByRef lvLeft As ILV, ByRef lvRight As ILV) As Boolean
+    Public Function VisualizeResult(ByRef WS As Contracts.IWorkSpace, ByRef comparedList As IList(Of IComparedPos), ByRef lvLeft As ILV, ByRef lvRight As ILV) As Boolean Implements PrileTix.TextCompare.Contracts.ITextCompare.VisualizeResult
         Try
             Return ShowResult2(WS, comparedList, lvLeft, lvRight)
         Catch ex As Exception
@@ -210,7 +211,7 @@ Partial Public Class TextCompare
         End Try
     End Function
 
-    Friend Function GetPosWithoutPartner(posList As IList(Of UC.Contracts.IListNode), ByRef comparedList As IList(Of IComparedPos), trigger As ISettings.enTrigger) As IList(Of UC.Contracts.IListNode)
+    Friend Function GetPosWithoutPartner(posList As IList(Of UC.Contracts.IListNode), ByRef comparedList As IList(Of IComparedPos), trigger As ISettings.enTrigger) As IList(Of UC.Contracts.IListNode) Implements PrileTix.TextCompare.Contracts.ITextCompare.GetPosWithoutPartner
         Try
             Dim result As IList(Of UC.Contracts.IListNode) = New List(Of UC.Contracts.IListNode)()
             ' With an empty or Nothing compared list, the result is an empty list, not the
@@ -435,7 +436,7 @@ Partial Public Class TextCompare
         End Try
     End Sub
 
-    Public Sub PrintProtocol(workSpace As Contracts.IWorkSpace)
+    Public Sub PrintProtocol(workSpace As Contracts.IWorkSpace) Implements PrileTix.TextCompare.Contracts.ITextCompare.PrintProtocol
         Try
             UpdateProtocolButtons(workSpace)
         Catch ex As Exception
@@ -461,7 +462,7 @@ Partial Public Class TextCompare
         End Try
     End Function
 
-    Public Function GetTemplate(templateName As String, settings As ISettings) As ITemplate
+    Public Function GetTemplate(templateName As String, settings As ISettings) As ITemplate Implements PrileTix.TextCompare.Contracts.ITextCompare.GetTemplate
         Try
             Return FindTemplate(templateName, settings)
         Catch ex As Exception

@@ -375,7 +375,7 @@ Partial Public Class TextCompare
 
             Dim result As IComparedPos = Nothing
             Select Case direction
-                Case PrileTix.Compare.Contracts.ISettings.enDirection.Left
+                Case PrileTix.Compare.Contracts.ISettings.enDirection.Left, PrileTix.Compare.Contracts.ISettings.enDirection.LeftToRight
                     result = (From x In comparedList Where x.IdLeft = Id Select x).FirstOrDefault
 
 

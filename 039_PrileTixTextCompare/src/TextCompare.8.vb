@@ -6,6 +6,8 @@ Imports PrileTix.Contracts
 Imports PrileTix.TextCompare.Contracts
 Imports PrileTix.TextCompare.Controls
 Imports UIControls.Contracts
+Imports IProtocolView = PrileTix.TextCompare.Contracts.IProtocolView
+Imports ISettings = PrileTix.Compare.Contracts.ISettings
 
 Partial Public Class TextCompare
     Inherits PluginBase
@@ -28,7 +30,7 @@ Partial Public Class TextCompare
         Try
             Dim totalConformity As Double = 0
             Dim conformity As Double = 0
-            totalConformity = ComputeTotalConformity(comparedList, template, lvPositionsCustomerList, lvPositionsElementList, totalConformity)
+            totalConformity = ComparePositionPairs(comparedList, template, lvPositionsCustomerList, lvPositionsElementList, totalConformity)
 
             If IsNumeric(totalConformity) Then
                 If totalConformity > 0 Then

@@ -8,6 +8,9 @@ Imports PrileTix.TextCompare.Contracts
 Imports PrileTix.TextCompare.Controls
 Imports UIControls.Contracts
 Imports NavigationList.Contracts
+Imports IWorkSpace = PrileTix.TextCompare.Contracts.IWorkSpace
+Imports IProtocol = PrileTix.TextCompare.Contracts.IProtocol
+Imports ISettings = PrileTix.Compare.Contracts.ISettings
 
 Partial Public Class TextCompare
   Inherits PluginBase
@@ -58,6 +61,36 @@ Partial Public Class TextCompare
   End Sub
 
 #Region "Overrides"
+
+  ''' <summary>
+  ''' The form in which the plug-in controller creates the plug-in (factory, notifier). Sets what
+  ''' nothing else sets and, as the compare plug-in does, loads the mappings of the plug-in's own
+  ''' config file beside its assembly.
+  ''' </summary>
+  Public Sub New(ByVal factory As ObjectFactory.Contracts.IObjectFactory, ByVal notifier As INotifier)
+    MyBase.New(factory, notifier)
+    Try
+      Me.Log = log4net.LogManager.GetLogger(GetType(TextCompare))
+      Me._configFile = New FileInfo(Path.Combine(Me.Location.FullName, Me.AssemblyName & ".xml"))
+      Me.SessionId = Guid.NewGuid()
+      Me.SessionKey = Me.SessionId.ToString("N")
+      ' The description the plug-in's config.gplugin gives it (the mapping's tag).
+      If factory.Mappings.ContainsKey(Me.Name.ToLower) AndAlso TypeOf factory.Mappings(Me.Name.ToLower).Tag Is IMappingExtensions Then
+        Me._description = CType(factory.Mappings(Me.Name.ToLower).Tag, IMappingExtensions).Description
+      Else
+        Me._description = Me.Name
+      End If
+      Me._entries = New List(Of String)
+      Me._fileList = New List(Of FileListItem)
+      Me._workSpaces = New Dictionary(Of String, IWorkSpace)
+      Me._compareUnits = New Dictionary(Of String, ICompareUnit)
+      Me._diffEngine = New DiffMethods.diff_match_patch()
+      ServiceLocator.SetFactory(factory)
+      factory.LoadMappings(Me._configFile)
+    Catch
+      Throw
+    End Try
+  End Sub
 
   ''' <summary>
   ''' Initialisierung vor dem Anmelden des Plugin
@@ -830,32 +863,32 @@ Partial Public Class TextCompare
 
     Try
 
-      prot.View.SetStatusInfo(UIControls.Contracts.IMessage.MessageLevel.Information, Resources2.GetBitmap5(), "DefaultInfo")
+      prot.View.SetStatusInfo(Global.UIControls.Contracts.IMessage.MessageLevel.Information, Resources2.GetBitmap5(), "DefaultInfo")
 
       Try
 
-        Me.SetProtocolMessage(prot, UIControls.Contracts.IMessage.MessageLevel.Fatal, Resources2.GetBitmap3(), "FatalError")
+        Me.SetProtocolMessage(prot, Global.UIControls.Contracts.IMessage.MessageLevel.Fatal, Resources2.GetBitmap3(), "FatalError")
       Catch ex As FileNotFoundException
         Me.Log.Warn("InitNotification: " & ex.Message)
       End Try
 
       Try
 
-        Me.SetProtocolMessage(prot, UIControls.Contracts.IMessage.MessageLevel.Warning, Resources2.GetBitmap4(), "Warning")
+        Me.SetProtocolMessage(prot, Global.UIControls.Contracts.IMessage.MessageLevel.Warning, Resources2.GetBitmap4(), "Warning")
       Catch ex As FileNotFoundException
         Me.Log.Warn("InitNotification: " & ex.Message)
       End Try
 
       Try
 
-        Me.SetProtocolMessage(prot, UIControls.Contracts.IMessage.MessageLevel.Warning_Save, CType(Resources2.GetBitmap1(), Image), "Warning_Save")
+        Me.SetProtocolMessage(prot, Global.UIControls.Contracts.IMessage.MessageLevel.Warning_Save, CType(Resources2.GetBitmap1(), Image), "Warning_Save")
       Catch ex As FileNotFoundException
         Me.Log.Warn("InitNotification: " & ex.Message)
       End Try
 
       Try
 
-        Me.SetProtocolMessage(prot, UIControls.Contracts.IMessage.MessageLevel.Information, Resources2.GetBitmap2(), "Info")
+        Me.SetProtocolMessage(prot, Global.UIControls.Contracts.IMessage.MessageLevel.Information, Resources2.GetBitmap2(), "Info")
       Catch ex As FileNotFoundException
         Me.Log.Warn("InitNotification: " & ex.Message)
       End Try
@@ -887,6 +920,64 @@ Partial Public Class TextCompare
 
     End Try
 
+  End Sub
+
+#End Region
+
+#Region "Query helpers"
+
+  ' Selectors and filters of the position and pair queries (TextCompare.5).
+
+  Private Shared Function IsTrialNode(ByVal node As IListNode) As Boolean
+    Return CType(node, ILVPos).Trial
+  End Function
+
+  Private Shared Function GetNodeId(ByVal node As IListNode) As Integer
+    Return node.Id
+  End Function
+
+  Private Shared Function GetListNodeId(ByVal node As IListNode) As Integer
+    Return node.Id
+  End Function
+
+  Private Shared Function GetNodeIdValue(ByVal node As IListNode) As Integer
+    Return node.Id
+  End Function
+
+  Private Shared Function SelectListNode(ByVal node As IListNode) As IListNode
+    Return node
+  End Function
+
+  Private Shared Function SelectNode(ByVal node As IListNode) As IListNode
+    Return node
+  End Function
+
+  Private Shared Function SelectRawNode(ByVal node As IListNode) As IListNode
+    Return node
+  End Function
+
+  Private Shared Function GetLeftId(ByVal pos As IComparedPos) As Integer
+    Return pos.IdLeft
+  End Function
+
+  Private Shared Function GetRightId(ByVal pos As IComparedPos) As Integer
+    Return pos.IdRight
+  End Function
+
+  ''' <summary>
+  ''' A position was selected in a tree of the workspace: selects its line in the protocol view
+  ''' (the way back of SelectMessagePosition), without raising the view's selection events.
+  ''' </summary>
+  Private Sub ResultSelectionChanged(ByVal protocol As Global.UIControls.Contracts.IProtocol, ByVal posId As Integer, ByVal trigger As ISettings.enTrigger)
+    If protocol Is Nothing OrElse Me._protocolView Is Nothing Then Return
+    Dim body = Global.UIControls.Contracts.IProtocol.MsgRegion.Body
+    For i As Integer = 0 To protocol.Count(body) - 1
+      Dim m As ResultMessage = CType(protocol, Protocol).GetMessage(protocol, protocol.Item(body, i).Id)
+      If m IsNot Nothing AndAlso If(trigger = ISettings.enTrigger.OnLVRightChanged, m.PosRightId, m.PosLeftId) = posId Then
+        Me._protocolView.View.SelectItem(m.ID, True)
+        Exit For
+      End If
+    Next
   End Sub
 
 #End Region
@@ -968,7 +1059,7 @@ Partial Public Class TextCompare
 
   Private _uiStyle As UIControls.Contracts.Extensions.UIStyle
 
-  Public Property Style As UIControls.Contracts.Extensions.UIStyle Implements UIControls.Contracts.Extensions.IStyle.Style
+  Public Property Style As UIControls.Contracts.Extensions.UIStyle Implements ITextCompare.Style
 
     Get
       Return Me._uiStyle
@@ -982,7 +1073,7 @@ Partial Public Class TextCompare
 
   Private _backColor As Color
 
-  Public Property BackColor As Color Implements UIControls.Contracts.Extensions.IStyle.BackColor
+  Public Property BackColor As Color Implements ITextCompare.BackColor
 
     Get
       Return Me._backColor
@@ -996,7 +1087,7 @@ Partial Public Class TextCompare
 
   Private _foreColor As Color
 
-  Public Property ForeColor As Color Implements UIControls.Contracts.Extensions.IStyle.ForeColor
+  Public Property ForeColor As Color Implements ITextCompare.ForeColor
 
     Get
       Return Me._foreColor
