@@ -55,7 +55,7 @@ Module Program
 
                 ' The same file also holds the container mappings and the ConfigReader settings,
                 ' so its layout must satisfy all three readers.
-                Dim appLogElement As XmlElement = DirectCast(doc.DocumentElement.SelectSingleNode("application/logging"), XmlElement)
+                Dim appLogElement As XmlElement = DirectCast(doc.DocumentElement.SelectSingleNode("log4net"), XmlElement)
                 Dim debugLogElement As XmlElement = DirectCast(appLogElement.SelectSingleNode("root/level"), XmlElement)
 
                 If debugLogElement IsNot Nothing Then
@@ -70,7 +70,7 @@ Module Program
                 End If
             Catch
                 ' Any failure in the block above falls back to the file as it is, with its own
-                ' level. This includes a missing application/logging node, which raises a null
+                ' level. This includes a missing log4net node, which raises a null
                 ' reference.
                 log4netConfigStream = New MemoryStream(IO.File.ReadAllBytes(ConfigFile.FullName))
             End Try
