@@ -6,10 +6,10 @@ Public NotInheritable Class ParseErrorHelp
 
 #Region "private properties"
 
-    ''' <summary>heading text</summary>
-    Private heading As String
+    ''' <summary>heading text: the file argument, which selects batch mode</summary>
+    <ValueOption(0)> Public Property heading As String
     ''' <summary>command line parser state</summary>
-    Private parser_state As IParserState
+    <ParserState> Public Property parser_state As IParserState
 
 #End Region
 
@@ -39,8 +39,8 @@ Public NotInheritable Class ParseErrorHelp
     <HelpOption()> Public Function RenderHelpText() As String
         Dim help = New HelpText()
 
-        ' SetParserState must be called first, because a Nothing state fails here.
-        If Me.GetParserState().Errors.Any() = True Then
+        ' A help request comes before any parse, so there is no state then.
+        If Me.GetParserState() IsNot Nothing AndAlso Me.GetParserState().Errors.Any() = True Then
             ' The indent of 2 is applied to each error line that the library renders for this
             ' instance.
             Dim errors As String = help.RenderParsingErrorsText(Me, 2)
