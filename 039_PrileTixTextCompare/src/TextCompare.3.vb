@@ -32,9 +32,9 @@ Partial Public Class TextCompare
                 System.Windows.Forms.Cursor.Current = Cursors.WaitCursor
                 Dim NewWorkSpace As ctrlWorkSpace
 
-                ' The first guess is Name plus count + 1, e.g. two open workspaces give Name_3;
+                ' The first guess is Name plus count + 1, e.g. two open workspaces give Name_Workspace_3 (the form the tab lookups read);
                 ' the overload below replaces it from the last existing key when any exist.
-                Dim NewWorkSpaceName As String = String.Concat(Me.Name, "_", (GetWorkSpaces().Count + 1).ToString)
+                Dim NewWorkSpaceName As String = String.Concat(Me.Name, "_Workspace_", (GetWorkSpaces().Count + 1).ToString)
                 NewWorkSpaceName = GenerateUniqueUnitKey(NewWorkSpaceName, GetWorkSpaces())
 
                 ' The trailing number becomes the suffix of the tab caption; an unparsable name
@@ -50,7 +50,7 @@ Partial Public Class TextCompare
                 Dim WorkSpace As Contracts.IWorkSpace = RetrieveWorkSpace()
                 Dim WorkSpaces As IDictionary(Of String, Contracts.IWorkSpace) = GetWorkSpaces()
                 AddWorkSpaceTabPage(TabPagePrefix, WorkSpace, WorkSpaces, WorksCount, IPlugin.UIRegion.TextCompareRight)
-                CreateDefaultReplacements(WorkSpaces)
+                CreateDefaultReplacements(_leftValues)
                 ' AddWorkSpaceTabPage takes the workspace ByRef, so the local is stored back as
                 ' the current workspace.
                 SetWorkSpace(WorkSpace)
@@ -182,9 +182,9 @@ Partial Public Class TextCompare
                     Dim LastIndex As Integer
                     ' The third underscore segment of the last sorted key must be an integer; a
                     ' key with fewer segments or a non-numeric third one makes this throw, and the
-                    ' exception propagates. Example: last key "X_Workspace_2" yields Name + "_3".
+                    ' exception propagates. Example: last key "X_Workspace_2" yields Name + "_Workspace_3".
                     LastIndex = CInt(b(2))
-                    NewWorkSpaceName = String.Concat(Name, "_", (LastIndex + 1).ToString)
+                    NewWorkSpaceName = String.Concat(Name, "_Workspace_", (LastIndex + 1).ToString)
 
                     If WorkSpaces.ContainsKey(NewWorkSpaceName) Then
                         NewWorkSpaceName = GenerateUniqueUnitKey(NewWorkSpaceName, WorkSpaces)
