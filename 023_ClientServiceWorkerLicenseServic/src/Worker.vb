@@ -167,7 +167,7 @@ Public Class Worker
             ' report failures through it.
             _InfoWriter = ComponentResolver.CreateObject(Of ILog)("Writers.Info", New Object() {GetType(Worker), 6000})
             _DebugWriter = ComponentResolver.CreateObject(Of ILog)(_InfoWriter, "Writers.Info", New Object() {GetType(Worker).ToString + "Debug", 6500})
-            AddHandler _GlobalSettings.AfterReload, AddressOf WriteDebug
+            AddHandler _GlobalSettings.AfterReload, Sub() WriteDebug(True, "AfterReload", "Initialize", False)
             ' Mappings from the config file are loaded before Core, Security and Ini are
             ' created by name.
             _Factory.LoadMappings(_ConfigFile)

@@ -87,7 +87,7 @@ Friend NotInheritable Class FactoryResolver
 
             If strongNameSignatureVerified = 0 Then
                 Dim hash() As Byte = CreateHashCodeFromFile(asmPath)
-                Return System.Reflection.Assembly.LoadFrom(asmPath, hash, System.Configuration.Assemblies.AssemblyHashAlgorithm.MD5)
+                Return System.Reflection.Assembly.LoadFrom(asmPath)
             End If
             Return Nothing
         Catch

@@ -546,7 +546,7 @@ Public Class Worker
             Me._IsInit = False
             Me._Name = Name
             Me._Type = Type
-            Me._coreService = FactoryResolver.ResolveWithLoaders(Of ClientService.Contracts.ICore)(Me._logger, "Manager_CoreSystem", New Object() {})
+            Me._coreService = FactoryResolver.ResolveWithLoaders(Of ClientService.Contracts.ICore)(Me._logger, "Core", New Object() {})
             Me._initConfigFile = ConfigFile
             Me._globalSettings = GlobalSettings
             AddHandler Me._globalSettings.AfterReload, AddressOf Me.OnSettingsReloaded
