@@ -73,6 +73,8 @@ Public Class PosFieldSetting
         End Set
     End Property
 
+    Public Property Conformity As Double Implements IPosFieldSetting.Conformity
+
     Public Function Clone() As IPosFieldSetting Implements IPosFieldSetting.Clone
         Try
             Return iClone()

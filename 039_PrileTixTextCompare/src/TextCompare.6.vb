@@ -504,7 +504,7 @@ Partial Public Class TextCompare
             Dim result As Double = 0
 
             'Conformity values in List speichern
-            CompareLV = CompDiffItems.Where(Function(x) x.FieldType = IPosFieldSetting.enFieldType.Text).Select(Function(x) CDbl(CObj(x).Conformity)).AsEnumerable.ToList
+            CompareLV = CompDiffItems.Where(Function(x) x.FieldType = IPosFieldSetting.enFieldType.Text).Select(Function(x) x.Conformity).AsEnumerable.ToList
 
             Dim i As Integer
 
@@ -516,7 +516,7 @@ Partial Public Class TextCompare
                 result = (CDbl(result) / CompareLV.Count)
                 result = Math.Round(result, 2)
             Else
-                result = CompDiffItems.Where(Function(x) x.FieldType = IPosFieldSetting.enFieldType.Text).Select(Function(x) CDbl(CObj(x).Conformity)).FirstOrDefault
+                result = CompDiffItems.Where(Function(x) x.FieldType = IPosFieldSetting.enFieldType.Text).Select(Function(x) x.Conformity).FirstOrDefault
             End If
 
             functionReturnValue = CDbl(result)

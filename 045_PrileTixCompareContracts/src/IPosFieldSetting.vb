@@ -20,5 +20,6 @@ Public Interface IPosFieldSetting
   Property FieldThreshold As Double
   Property FieldType As enFieldType
   Property WeightFactor As Integer
+  Property Conformity As Double
   Function Clone() As IPosFieldSetting
 End Interface
