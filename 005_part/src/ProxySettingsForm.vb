@@ -54,15 +54,15 @@ Public NotInheritable Class ProxySettingsForm
             m_bEditable = bEditable
 
             m_oSettings = CType(oConfig, ClientService.Contracts.IProxySettings)
-            Me.Text = My.Application.Info.Description & " " & oConfig.Description
+            Me.Text = My.Application.Info.Description
 
-            HostTextBox.Text = oConfig.UserName
-            PortTextBox.Text = IIf(m_oSettings.HostName = String.Empty, String.Empty, oConfig.HostName.ToString())
-            ProxyUrlTextBox.Text = m_oSettings.ServiceUrl
+            HostTextBox.Text = oConfig.HostName
+            PortTextBox.Text = IIf(m_oSettings.HostName = String.Empty, String.Empty, oConfig.Port.ToString())
+            ProxyUrlTextBox.Text = m_oSettings.ProxyUrl
             UseProxyCredentialsCheckBox.Checked = oConfig.UseProxyCredantials
             UseDefaultCredentialsCheckBox.Checked = oConfig.UseDefaultCredentials
             UserNameTextBox.Text = oConfig.UserName
-            ServiceNameTextBox.Text = oConfig.HostName
+            ServiceNameTextBox.Text = oConfig.ServiceName
 
             ToggleValue(HostTextBox, bEditable)
             ToggleValue(PortTextBox, bEditable)

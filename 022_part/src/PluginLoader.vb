@@ -85,7 +85,7 @@ Friend NotInheritable Class PluginLoader
             ' It is expected that factory should make sure
             ' loaded assembly meet security expectations
             ' before loading.
-            Dim iStrongName As IClrStrongName = CType((RuntimeEnvironment.GetRuntimeInterfaceAsObject(New Guid("B79B0ACD-F5CD-409b-B5A5-A16244610B92"), New Guid("9FD93CCF-3280-4391-B3A9-96E1CDE77C8D"))), IClrStrongName)
+            Dim iStrongName As IClrStrongName = New ClrStrongName()
 
             'Verify The Signature Of .NET
             Dim verified As Boolean
