@@ -28,15 +28,6 @@ Namespace Extensions
         DockCenter
     End Enum
 
-    ''' <summary>
-    ''' A part that takes a visual style and its colours.
-    ''' </summary>
-    Public Interface IStyle
-        Property Style As UIStyle
-        Property BackColor As Color
-        Property ForeColor As Color
-    End Interface
-
     Public Module ControlExtension
 
         ''' <summary>
