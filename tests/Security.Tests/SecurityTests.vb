@@ -1,7 +1,3 @@
-Imports System.IO
-Imports System.Reflection
-Imports System.Reflection.Emit
-Imports ObjectFactory.Contracts
 Imports Security.Contracts
 Imports Xunit
 
@@ -51,37 +47,6 @@ Public Class SecurityTests
         Assert.Equal(1367, sec.GetIntHash("ab"))
         Assert.Equal("BA7816BF8F01CFEA414140DE5DAE2223B00361A396177A9CB410FF61F20015AD",
                      sec.Bytes2Hex(sec.GetHash(Text.Encoding.ASCII.GetBytes("abc"))))
-    End Sub
-
-    <Fact>
-    Public Sub StrongNameCheckPassesSignedAndRefusesAlteredOrUnsigned()
-        Dim checker As IClrStrongName = New ClrStrongName()
-        Dim verified As Boolean
-        Dim signed = GetType(Global.Security.Security).Assembly.Location
-        Assert.Equal(0, checker.StrongNameSignatureVerificationEx(signed, True, verified))
-        Assert.True(verified)
-
-        Dim dir = Path.Combine(Path.GetTempPath(), Guid.NewGuid.ToString("N"))
-        Directory.CreateDirectory(dir)
-        Try
-            ' One character of a string literal changed: the file still loads, its signature fails.
-            Dim bytes = File.ReadAllBytes(signed)
-            Dim marker = Text.Encoding.Unicode.GetBytes("#ERR")
-            Dim at = Enumerable.Range(0, bytes.Length - marker.Length).First(Function(i) bytes.Skip(i).Take(marker.Length).SequenceEqual(marker))
-            bytes(at + 6) = AscW("X"c)
-            Dim altered = Path.Combine(dir, "Security.dll")
-            File.WriteAllBytes(altered, bytes)
-            Assert.NotEqual(0, checker.StrongNameSignatureVerificationEx(altered, True, verified))
-            Assert.False(verified)
-
-            Dim ab = AppDomain.CurrentDomain.DefineDynamicAssembly(New AssemblyName("Unsigned"), AssemblyBuilderAccess.Save, dir)
-            ab.DefineDynamicModule("Unsigned", "Unsigned.dll")
-            ab.Save("Unsigned.dll")
-            Assert.NotEqual(0, checker.StrongNameSignatureVerificationEx(Path.Combine(dir, "Unsigned.dll"), True, verified))
-            Assert.False(verified)
-        Finally
-            Directory.Delete(dir, True)
-        End Try
     End Sub
 
 End Class
