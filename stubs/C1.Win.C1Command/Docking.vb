@@ -74,9 +74,6 @@ Namespace C1.Win.C1Command
         Public Property Id As Integer
         Public Property AllowFloat As Boolean = True
         Public Property AutoDockBottom As Boolean
-        Public Property AutoDockTop As Boolean
-        Public Property AutoDockLeft As Boolean
-        Public Property AutoDockRight As Boolean
 
         Public Sub BeginInit() Implements ISupportInitialize.BeginInit
         End Sub
@@ -99,8 +96,6 @@ Namespace C1.Win.C1Command
             MyBase.New(text)
         End Sub
 
-        Public Property CaptionText As String
-        Public Property TabVisible As Boolean = True
 
         Friend Function RaiseClosing() As Boolean
             Dim e As New CancelEventArgs()

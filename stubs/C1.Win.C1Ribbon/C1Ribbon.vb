@@ -188,7 +188,6 @@ Namespace C1.Win.C1Ribbon
         Public ReadOnly Property LeftPaneItems As RibbonItemCollection
         Public ReadOnly Property RightPaneItems As RibbonItemCollection
         Public ReadOnly Property BottomPaneItems As RibbonItemCollection
-        Public Property RightPaneWidth As Integer
 
         Protected Overrides Function CreateViewItem() As ToolStripItem
             Dim d As New ToolStripDropDownButton()
@@ -286,13 +285,6 @@ Namespace C1.Win.C1Ribbon
             End Set
         End Property
 
-        Public ReadOnly Property Qat As RibbonQat
-            Get
-                If m_Qat Is Nothing Then m_Qat = New RibbonQat()
-                Return m_Qat
-            End Get
-        End Property
-
         ''' <summary>A minimized ribbon shows only its tab headers.</summary>
         Public Property Minimized As Boolean
             Get
@@ -315,15 +307,6 @@ Namespace C1.Win.C1Ribbon
                 Dim i = m_Tabs.IndexOf(value)
                 If i >= 0 AndAlso i < m_View.TabPages.Count AndAlso Not m_Building Then m_View.SelectedIndex = i
                 RaiseEvent SelectedTabChanged(Me, EventArgs.Empty)
-            End Set
-        End Property
-
-        Public Property SelectedTabIndex As Integer
-            Get
-                Return m_Tabs.IndexOf(m_SelectedTab)
-            End Get
-            Set(value As Integer)
-                SelectedTab = m_Tabs(value)
             End Set
         End Property
 

@@ -261,19 +261,6 @@ Namespace C1.Win.C1Ribbon
         End Function
     End Class
 
-    Public Class RibbonToggleButton
-        Inherits RibbonCheckBox
-
-        Public Property Pressed As Boolean
-            Get
-                Return Checked
-            End Get
-            Set(value As Boolean)
-                Checked = value
-            End Set
-        End Property
-    End Class
-
     Public Class RibbonSeparator
         Inherits RibbonItem
 
@@ -442,15 +429,6 @@ Namespace C1.Win.C1Ribbon
                 Dim c = TryCast(m_View, ToolStripComboBox)
                 If c IsNot Nothing AndAlso Not m_Syncing Then c.SelectedIndex = value
                 RaiseEvent SelectedIndexChanged(Me, EventArgs.Empty)
-            End Set
-        End Property
-
-        Public Property SelectedItem As RibbonItem
-            Get
-                Return If(m_SelectedIndex >= 0, m_Items(m_SelectedIndex), Nothing)
-            End Get
-            Set(value As RibbonItem)
-                SelectedIndex = m_Items.IndexOf(value)
             End Set
         End Property
 

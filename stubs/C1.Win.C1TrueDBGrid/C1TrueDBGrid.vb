@@ -265,10 +265,6 @@ Namespace C1.Win.C1TrueDBGrid
             Row = m_Row + 1
         End Sub
 
-        Public Sub MovePrevious()
-            Row = m_Row - 1
-        End Sub
-
         ''' <summary>Commits the current edit; DataChanged is cleared and AfterUpdate raised.</summary>
         Public Sub UpdateData()
             m_View.EndEdit()

@@ -361,8 +361,6 @@ Namespace C1.Win.C1TrueDBGrid
 
     Public Class BandEventArgs
         Inherits Global.System.ComponentModel.CancelEventArgs
-
-        Public Property Band As Integer
     End Class
 
     Public Class FetchCellStyleEventArgs
