@@ -1856,12 +1856,12 @@ Partial Public Class MainForm
         Dim languageButton As RibbonButton
         Dim caption As String
         Try
-            Program.Core = Program.CreateCore()
             ' Created here on the UI thread, so RunWorkerCompleted later runs on the UI
-            ' thread. MainFormShown starts it.
+            ' thread. MainFormShown starts it, also when the core below fails.
             _startWorker = New BackgroundWorker() With {.WorkerReportsProgress = False, .WorkerSupportsCancellation = False}
             AddHandler _startWorker.DoWork, AddressOf StartWorkerDoWork
             AddHandler _startWorker.RunWorkerCompleted, AddressOf StartWorkerCompleted
+            Program.Core = Program.CreateCore()
             Me.SuspendLayout()
             Ribbon.ApplicationMenu.Font = Program.Core.Settings.User.LoadOrDefault(Of Font)(StringResources.GetString(1793909927), Me.Font)
             ProgressBar.Visible = False
