@@ -43,7 +43,7 @@ Public NotInheritable Class ProgramRun
 
     Private Sub Poll()
         While Not _stop
-            Thread.Sleep(250)
+            Thread.Sleep(50)
             Try
                 Look()
             Catch ex As Exception
@@ -72,7 +72,7 @@ Public NotInheritable Class ProgramRun
         Dim main As Form = forms.FirstOrDefault(Function(f) f.GetType().Name = "MainForm")
         If main Is Nothing Then Return
         _mainTicks += 1
-        If _mainTicks < 8 Then Return
+        If _mainTicks < 40 Then Return
         If Not MainWindowStayedOpen Then
             MainWindowStayedOpen = True
             main.Invoke(New MethodInvoker(Sub() MainWindowControls.AddRange(AllControls(main).Select(Function(c) c.GetType().Name))))
