@@ -1,6 +1,4 @@
 Imports System.IO
-Imports System.Net
-Imports System.Net.Sockets
 Imports System.Text
 Imports System.Threading
 Imports Xunit
@@ -85,40 +83,25 @@ Public Class WorkerTests
     End Sub
 
     ''' <summary>
-    ''' A client file for the licence module goes out as a WSHttp request to the URL of the worker's
-    ''' settings (127.0.0.1); the server that takes the call and drops it is reported with the
-    ''' worker's error prefix.
+    ''' A client file for the licence module goes over WSHttp to the licence server at the URL of the
+    ''' worker's settings (127.0.0.1): while no server answers there, the worker reports the failed
+    ''' call with its error prefix; with the project's licence server hosted there from its shipped
+    ''' settings, the request reaches DBResponder, which refuses it with the hex-coded stack of its
+    ''' failed SQL Server connection.
     ''' </summary>
     <Fact>
-    Public Sub ClientFileIsSentToTheLicenceServerAndItsFailureReported()
-        Dim url As New Uri(New ConfigReader.Reader(New FileInfo(Path.Combine(ServiceWithWorkers.OutDir, "WcfServices", "ClientService.WcfServices.xml"))).GetValue("WorkerSettings", "ServicesBaseDir", ""))
-        Assert.True(IPAddress.IsLoopback(IPAddress.Parse(url.Host)))
-        Dim listener As New TcpListener(IPAddress.Loopback, url.Port)
-        listener.Start()
-        Dim received As New StringBuilder
-        Dim server = New Thread(Sub()
-                                    Using conn = listener.AcceptTcpClient()
-                                        conn.ReceiveTimeout = 5000
-                                        Dim buffer(8191) As Byte
-                                        Try
-                                            While Not received.ToString().Contains("Envelope>")
-                                                Dim n = conn.GetStream().Read(buffer, 0, buffer.Length)
-                                                If n = 0 Then Exit While
-                                                received.Append(Encoding.UTF8.GetString(buffer, 0, n))
-                                            End While
-                                        Catch ex As IOException
-                                        End Try
-                                    End Using
-                                End Sub)
-        server.Start()
+    Public Sub ClientFileIsForwardedToTheLicenceServerWhichRefusesIt()
+        Dim request = "1$<ClientFile Id=""7""/>$LicenceModul.asmx$x$Register"
+        Assert.StartsWith(ErrorPrefix, _service.Request(2513, request))
+        Dim host = LizenzServiceHost.Program.Open(New FileInfo(Path.Combine(ServiceWithWorkers.OutDir, "ttLSConfig.xml")))
         Try
-            Dim reply = _service.Request(2513, "1$<ClientFile Id=""7""/>$" & url.GetLeftPart(UriPartial.Authority) & "/LicenceModul.asmx$x$Register")
-            Assert.True(server.Join(30000))
-            Assert.StartsWith("POST " & url.AbsolutePath, received.ToString())
-            Assert.Contains("&lt;ClientFile Id=""7""/&gt;", received.ToString())
-            Assert.StartsWith(ErrorPrefix, reply)
+            Dim reply = _service.Request(2513, request)
+            Assert.StartsWith("ERR:", reply)
+            Dim stack = Encoding.Default.GetString(Enumerable.Range(0, (reply.Length - 4) \ 2).Select(Function(i) Convert.ToByte(reply.Substring(4 + 2 * i, 2), 16)).ToArray())
+            Assert.Contains("DBResponder", stack)
+            Assert.Contains("SqlConnection.Open", stack)
         Finally
-            listener.Stop()
+            host.Close()
         End Try
     End Sub
 
