@@ -20,6 +20,7 @@ Public NotInheritable Class ProgramRun
     Public Initialized As Boolean
     Public AppenderName As String
     Public AppenderHasHandler As Boolean
+    Public StartPage As String
     Private _mainTicks As Integer
     Private _stop As Boolean
 
@@ -90,6 +91,8 @@ Public NotInheritable Class ProgramRun
         Dim notifier As Object = program.GetField("Notifier", BindingFlags.Static Or BindingFlags.NonPublic).GetValue(Nothing)
         NotifierType = If(notifier Is Nothing, Nothing, notifier.GetType().Name)
         Initialized = CBool(program.GetField("Initialized", BindingFlags.Static Or BindingFlags.NonPublic).GetValue(Nothing))
+        Dim browser As Object = program.GetField("BrowserPrimary", BindingFlags.Static Or BindingFlags.NonPublic).GetValue(Nothing)
+        If browser IsNot Nothing Then StartPage = CStr(browser.Address)
         For Each appender In log4net.LogManager.GetRepository(Assembly.GetEntryAssembly()).GetAppenders().OfType(Of Log4Net.DelegateAppender.Appender)()
             AppenderName = appender.Name
             AppenderHasHandler = appender.LogEventHandler IsNot Nothing

@@ -31,6 +31,8 @@ Public Class ProgramTests
         Assert.True(run.AppenderHasHandler)
         ' The licence check comes after Core's init; the start is not marked initialized past it.
         Assert.False(run.Initialized)
+        ' The browsers were given the start page that ships beside the program.
+        Assert.True(File.Exists(run.StartPage), run.StartPage)
     End Sub
 
     <Fact>
