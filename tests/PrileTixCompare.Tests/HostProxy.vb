@@ -3,8 +3,9 @@ Imports System.Runtime.Remoting.Proxies
 
 ''' <summary>
 ''' Stands in for the host objects these tests need and whose parts are not in the build here
-''' (the core with its settings store, the text compare settings): each getter named in the
-''' dictionary returns its value, any other call returns Nothing.
+''' (the core with its settings store, the notifier, the text compare settings): each getter
+''' named in the dictionary returns its value, any other call returns Nothing. The compare
+''' controls tests link this file.
 ''' </summary>
 Friend Class HostProxy
     Inherits RealProxy
