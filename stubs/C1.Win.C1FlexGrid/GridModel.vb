@@ -490,25 +490,16 @@ Namespace C1.Win.C1FlexGrid
         Implements IC1ColumnFilter
 
         Public ReadOnly Property Condition1 As New FilterCondition
-        Public ReadOnly Property Condition2 As New FilterCondition
+        ''' <summary>How a second condition would join the first; the callers set none.</summary>
         Public Property AndConditions As Boolean
 
         Public Function Apply(value As Object) As Boolean Implements IC1ColumnFilter.Apply
-            If Condition2.Operator = ConditionOperator.None Then Return Condition1.Apply(value)
-            If AndConditions Then Return Condition1.Apply(value) AndAlso Condition2.Apply(value)
-            Return Condition1.Apply(value) OrElse Condition2.Apply(value)
+            Return Condition1.Apply(value)
         End Function
     End Class
 
+    ''' <summary>A filter by a list of values; the callers create one and set nothing on it.</summary>
     Public Class ValueFilter
-        Implements IC1ColumnFilter
-
-        ''' <summary>The values shown; Nothing shows every value.</summary>
-        Public Property ShowValues As Object()
-
-        Public Function Apply(value As Object) As Boolean Implements IC1ColumnFilter.Apply
-            Return ShowValues Is Nothing OrElse Array.IndexOf(ShowValues, value) >= 0
-        End Function
     End Class
 
 End Namespace

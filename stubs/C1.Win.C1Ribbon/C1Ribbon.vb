@@ -1,6 +1,7 @@
 ' Stand-in for the ComponentOne ribbon control (C1.Win.C1Ribbon.C1Ribbon, tabs, groups, the
 ' application menu, tool bars and the status bar): a panel docked at the top that shows its tabs as
-' tab pages, each page a tool strip of its groups' items. Called members only.
+' tab pages, each page a tool strip of its groups' items, under a bar with the application menu's
+' drop-down at the left and the config tool bar's items at the right. Called members only.
 Imports System.Collections.ObjectModel
 Imports System.ComponentModel
 Imports System.Drawing
@@ -174,7 +175,7 @@ Namespace C1.Win.C1Ribbon
         End Sub
     End Class
 
-    ''' <summary>The application menu: a left pane of commands, a right pane (recent files) and a bottom pane.</summary>
+    ''' <summary>The application menu: a left pane of commands and a right pane (recent files).</summary>
     <DesignTimeVisible(False), ToolboxItem(False)>
     Public Class RibbonApplicationMenu
         Inherits RibbonItem
@@ -182,19 +183,14 @@ Namespace C1.Win.C1Ribbon
         Public Sub New()
             LeftPaneItems = New RibbonItemCollection(Me)
             RightPaneItems = New RibbonItemCollection(Me)
-            BottomPaneItems = New RibbonItemCollection(Me)
         End Sub
 
         Public ReadOnly Property LeftPaneItems As RibbonItemCollection
         Public ReadOnly Property RightPaneItems As RibbonItemCollection
-        Public ReadOnly Property BottomPaneItems As RibbonItemCollection
 
+        ''' <summary>A drop-down button listing the left pane's items, then the right pane's.</summary>
         Protected Overrides Function CreateViewItem() As ToolStripItem
-            Dim d As New ToolStripDropDownButton()
-            For Each it In LeftPaneItems
-                d.DropDownItems.Add(it.GetView())
-            Next
-            Return d
+            Return WithItems(New ToolStripDropDownButton(), LeftPaneItems, RightPaneItems)
         End Function
     End Class
 
@@ -210,13 +206,15 @@ Namespace C1.Win.C1Ribbon
         Inherits RibbonMenu
     End Class
 
-    ''' <summary>The ribbon: tabs of groups of items, shown as tab pages with a tool strip each.</summary>
+    ''' <summary>The ribbon: tabs of groups of items, shown as tab pages with a tool strip each, under
+    ''' a bar with the application menu and the config tool bar.</summary>
     Public Class C1Ribbon
         Inherits Panel
         Implements ISupportInitialize
 
         Private ReadOnly m_Tabs As RibbonTabCollection
         Private ReadOnly m_View As New TabControl() With {.Dock = DockStyle.Fill}
+        Private ReadOnly m_Bar As New ToolStrip() With {.Dock = DockStyle.Top, .GripStyle = ToolStripGripStyle.Hidden}
         Private m_SelectedTab As RibbonTab
         Private m_ApplicationMenu As RibbonApplicationMenu
         Private m_ConfigToolBar As RibbonConfigToolBar
@@ -225,13 +223,12 @@ Namespace C1.Win.C1Ribbon
         Private m_Building As Boolean
 
         Public Event SelectedTabChanged As EventHandler
-        Public Event MinimizedChanged As EventHandler
 
         Public Sub New()
             m_Tabs = New RibbonTabCollection(Me)
             Dock = DockStyle.Top
-            Height = 120
             Controls.Add(m_View)
+            Controls.Add(m_Bar)
             AddHandler m_View.SelectedIndexChanged, AddressOf View_SelectedIndexChanged
         End Sub
 
@@ -285,18 +282,6 @@ Namespace C1.Win.C1Ribbon
             End Set
         End Property
 
-        ''' <summary>A minimized ribbon shows only its tab headers.</summary>
-        Public Property Minimized As Boolean
-            Get
-                Return m_View.Height < 40 AndAlso Height <= 24
-            End Get
-            Set(value As Boolean)
-                If value = Minimized Then Return
-                Height = If(value, 24, 120)
-                RaiseEvent MinimizedChanged(Me, EventArgs.Empty)
-            End Set
-        End Property
-
         Public Property SelectedTab As RibbonTab
             Get
                 Return m_SelectedTab
@@ -309,6 +294,14 @@ Namespace C1.Win.C1Ribbon
                 RaiseEvent SelectedTabChanged(Me, EventArgs.Empty)
             End Set
         End Property
+
+        ''' <summary>Like the ribbon, the stand-in sets its own height (the bar, the tab headers and one
+        ''' tool strip), whatever height the designer gives.</summary>
+        Protected Overrides Sub SetBoundsCore(x As Integer, y As Integer, width As Integer, height As Integer, specified As BoundsSpecified)
+            MyBase.SetBoundsCore(x, y, width, RibbonHeight, specified)
+        End Sub
+
+        Private Const RibbonHeight As Integer = 90
 
         Public Sub BeginUpdate()
             m_UpdateCount += 1
@@ -338,10 +331,20 @@ Namespace C1.Win.C1Ribbon
             MyBase.Refresh()
         End Sub
 
-        ''' <summary>Shows every visible tab as a page; each page is a tool strip of its groups' items.</summary>
+        ''' <summary>Shows the application menu and the config tool bar's items (in their order, at the
+        ''' right) on the bar, and every visible tab as a page; each page is a tool strip of its groups' items.</summary>
         Private Sub RebuildView()
             m_Building = True
             Try
+                m_Bar.Items.Clear()
+                If m_ApplicationMenu IsNot Nothing Then m_Bar.Items.Add(m_ApplicationMenu.GetView())
+                If m_ConfigToolBar IsNot Nothing Then
+                    For k = m_ConfigToolBar.Items.Count - 1 To 0 Step -1
+                        Dim v = m_ConfigToolBar.Items(k).GetView()
+                        v.Alignment = ToolStripItemAlignment.Right
+                        m_Bar.Items.Add(v)
+                    Next
+                End If
                 m_View.TabPages.Clear()
                 For Each t In m_Tabs
                     Dim page As New TabPage(t.Text) With {.Name = t.Name, .Tag = t}

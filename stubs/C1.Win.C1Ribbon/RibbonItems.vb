@@ -130,7 +130,7 @@ Namespace C1.Win.C1Ribbon
             Return b
         End Function
 
-        Friend Function GetView() As ToolStripItem
+        Friend Overridable Function GetView() As ToolStripItem
             m_View = CreateViewItem()
             m_View.Name = Name
             m_View.Text = Text
@@ -140,6 +140,23 @@ Namespace C1.Win.C1Ribbon
             m_View.Enabled = Enabled
             AddHandler m_View.MouseEnter, Sub(s, e) RaiseEvent MouseEnter(Me, e)
             Return m_View
+        End Function
+
+        ''' <summary>Gives the drop-down the views of the panes' items, a separator between panes, and
+        ''' lists them again each time it opens, so that items added or changed later show.</summary>
+        Friend Shared Function WithItems(view As ToolStripDropDownItem, ParamArray panes As RibbonItemCollection()) As ToolStripDropDownItem
+            Dim fill = Sub()
+                           view.DropDownItems.Clear()
+                           For Each pane In panes
+                               If pane.Count > 0 AndAlso view.DropDownItems.Count > 0 Then view.DropDownItems.Add(New ToolStripSeparator())
+                               For Each it In pane
+                                   view.DropDownItems.Add(it.GetView())
+                               Next
+                           Next
+                       End Sub
+            fill()
+            AddHandler view.DropDownOpening, Sub() fill()
+            Return view
         End Function
     End Class
 
@@ -327,11 +344,7 @@ Namespace C1.Win.C1Ribbon
         End Property
 
         Protected Overrides Function CreateViewItem() As ToolStripItem
-            Dim d As New ToolStripDropDownButton()
-            For Each it In m_Items
-                d.DropDownItems.Add(it.GetView())
-            Next
-            Return d
+            Return WithItems(New ToolStripDropDownButton(), m_Items)
         End Function
     End Class
 
@@ -341,11 +354,8 @@ Namespace C1.Win.C1Ribbon
 
         Protected Overrides Function CreateViewItem() As ToolStripItem
             Dim d As New ToolStripSplitButton()
-            For Each it In Items
-                d.DropDownItems.Add(it.GetView())
-            Next
             AddHandler d.ButtonClick, Sub() PerformClick()
-            Return d
+            Return WithItems(d, Items)
         End Function
     End Class
 
@@ -366,6 +376,14 @@ Namespace C1.Win.C1Ribbon
         End Sub
 
         Public Property AllowSelection As Boolean
+
+        ''' <summary>The entry shows its first item (text, image, tool tip, MouseEnter); a click on it
+        ''' raises the entry's Click.</summary>
+        Friend Overrides Function GetView() As ToolStripItem
+            Dim v = If(Items.Count > 0, Items(0).GetView(), New ToolStripButton())
+            AddHandler v.Click, Sub() PerformClick()
+            Return v
+        End Function
     End Class
 
     ''' <summary>Hosts a WinForms control among the ribbon items.</summary>
@@ -395,7 +413,6 @@ Namespace C1.Win.C1Ribbon
         Private m_Syncing As Boolean
 
         Public Event SelectedIndexChanged As EventHandler
-        Public Event ChangeCommitted As EventHandler
         Public Event TextChanged As EventHandler
 
         Public Sub New()
@@ -466,7 +483,6 @@ Namespace C1.Win.C1Ribbon
                                                    Finally
                                                        m_Syncing = False
                                                    End Try
-                                                   RaiseEvent ChangeCommitted(Me, EventArgs.Empty)
                                                End Sub
             Return c
         End Function
