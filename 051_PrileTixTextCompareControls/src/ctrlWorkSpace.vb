@@ -604,7 +604,6 @@ Public Class ctrlWorkSpace
     ''' fore colour, as the plug-in passes them.
     ''' </summary>
     Private Sub ApplyVisualStyleInternal(ByVal style As UIControls.Contracts.Extensions.UIStyle, ByVal params() As Object)
-        If params Is Nothing OrElse params.Length < 2 Then Exit Sub
         For Each navPanel As Panel In {Me.LeftNavPanel, Me.RightNavPanel}
             navPanel.BackColor = CType(params(0), Color)
             navPanel.ForeColor = CType(params(1), Color)
