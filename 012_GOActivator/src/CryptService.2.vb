@@ -8,12 +8,4 @@ Partial Friend NotInheritable Class CryptService
     Private Declare Ansi Function CryptDestroyKey Lib "advapi32.dll" (ByVal hKey As Integer) As Integer
     Private Declare Ansi Function CryptDestroyHash Lib "advapi32.dll" (ByVal hHash As Integer) As Integer
 
-    ''' <summary>
-    ''' Stand-in for the serial routine of the maker's native library, which can't be had. It is a
-    ''' licence step (activation key from product key), so it computes nothing and always refuses.
-    ''' </summary>
-    Private Shared Function XRWSerialXOR(ByVal Key As String, ByVal KeyValue As String, ByRef Serial As String) As String
-        Throw New NotSupportedException("XRWSerialXOR: the serial library is not available; no activation key is computed.")
-    End Function
-
 End Class
