@@ -36,7 +36,8 @@ Public Class ServiceWithWorkers
         Try
             Dim client As New TCPIPConnector.Client
             client.Connect(_port, "", 0, 30000)
-            Return client.SendRequest(type, data)
+            ' The port opens before the workers are loaded; until then a request gets no answer line.
+            Return If(client.SendRequest(type, data), String.Empty)
         Catch ex As Exception
             Return String.Empty
         End Try
