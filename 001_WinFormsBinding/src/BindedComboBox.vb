@@ -75,9 +75,10 @@ Public Class BindedComboBox
 
         For i As Integer = 0 To Ctrl.Items.Count - 1
             Dim vCtrl As Object = PropertyAccess.GetPropertyValueOrDefault(Ctrl.Items(i), ValueMember, -1)
-            ' Hashtable.Add throws on a repeated value, which leaves bBind False and the Value
-            ' setter inert.
-            dic.Add("__#" & vCtrl.ToString(), i)
+            ' A repeated value keeps the index of its first item.
+            If Not dic.ContainsKey("__#" & vCtrl.ToString()) Then
+                dic.Add("__#" & vCtrl.ToString(), i)
+            End If
         Next
 
         Ctrl.SelectedIndex = -1
