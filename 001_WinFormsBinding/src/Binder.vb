@@ -44,6 +44,20 @@ Public Class Binder(Of T)
                 ' Ctrl and ControlType must be set before DataSource. Existing bindings are
                 ' cleared even when the new source is Nothing.
                 Ctrl.DataBindings.Clear()
+                If formBinding IsNot Nothing Then
+                    RemoveHandler formBinding.Format, AddressOf DoFormat
+                    RemoveHandler formBinding.Parse, AddressOf DoScroll
+                End If
+                Select Case ControlType.Name
+                    Case "CheckBox"
+                        RemoveHandler DirectCast(Ctrl, CheckBox).Click, AddressOf DoFormat
+                    Case "OptionGroup"
+                        RemoveHandler DirectCast(Ctrl, OptionGroup).ValueChanged, AddressOf DoFormat
+                    Case "TrackBar"
+                        RemoveHandler DirectCast(Ctrl, TrackBar).ValueChanged, AddressOf DoScroll
+                    Case "TextBoxWithFormatter"
+                        RemoveHandler DirectCast(Ctrl, INotifyPropertyChanged).PropertyChanged, AddressOf DoFormat
+                End Select
                 _DataSource = value
 
                 If _DataSource IsNot Nothing Then
