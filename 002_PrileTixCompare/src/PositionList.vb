@@ -166,9 +166,8 @@ Public Class PositionList
                 End While
                 strTextNeu = strTextNeu & strText & vbCrLf
             Next
-            ' Dropping one character removes only the LF of the last appended CRLF, so the result
-            ' keeps a trailing CR: "a" & CRLF & " b" becomes "a" & CRLF & "b" & CR.
-            strTextNeu = Left$(strTextNeu, Len(strTextNeu) - 1)
+            ' The last appended CRLF is dropped whole: "a" & CRLF & " b" becomes "a" & CRLF & "b".
+            strTextNeu = Left$(strTextNeu, Len(strTextNeu) - Len(vbCrLf))
             RemoveDoubleSpaceLines = strTextNeu
         Catch ex As System.Exception
             Throw
@@ -183,9 +182,8 @@ Public Class PositionList
                 text = System.Text.RegularExpressions.Regex.Replace(text, ControlChars.CrLf, " ")
             End If
             If text.Contains(vbLf) Then
-                ' A lone LF becomes CRLF here, and the next step turns it into three LF
-                ' characters: "a" & LF & "b" gives "a" & LF & LF & LF & "b".
-                text = text.Replace(vbLf, vbCrLf)
+                ' A lone LF becomes one space, like a CRLF pair above: "a" & LF & "b" gives "a b".
+                text = text.Replace(vbLf, " ")
             End If
             If text.Contains(ControlChars.Lf) OrElse text.Contains(ControlChars.Cr) Then
                 text = text.Replace(ControlChars.Lf, vbCrLf).Replace(ControlChars.Cr, ControlChars.Lf)
@@ -299,8 +297,7 @@ Public Class PositionList
                 combinedOZText = RemoveDoubleSpaceLines(combinedOZText)
                 combinedOZText = RemoveDSpacesEx(combinedOZText)
             End If
-            ' Trim removes spaces only. With CheckOZFormat, "0010" leaves this method as "0010" &
-            ' CR, because RemoveDSpacesEx finds no run of two whitespace characters to collapse.
+            ' Trim removes spaces only. With CheckOZFormat, "0010" leaves this method as "0010".
             ' That value becomes SyncFieldValue and OZ.
             Return Trim(combinedOZText)
         Catch
@@ -523,8 +520,8 @@ Public Class PositionList
                             synchronizeFieldValue = xmlNodeItem.SelectSingleNode(template.SyncFieldRight).InnerText
                             If template.SyncFieldRight.Equals("OZ") Then
                                 If template.CheckOZFormat = True And Not synchronizeFieldValue = String.Empty Then
-                                    ' Only RemoveDoubleSpaceLines runs on the OZ here, so "0010"
-                                    ' comes back as "0010" followed by a CR.
+                                    ' Only RemoveDoubleSpaceLines runs on the OZ here; runs of
+                                    ' spaces are kept.
                                     synchronizeFieldValue = RemoveDoubleSpaceLines(synchronizeFieldValue)
                                 End If
                             End If
@@ -590,11 +587,9 @@ Public Class PositionList
                                 End If
                             End If
                         End If
-                        ' DSpace runs before SpaceLines here, the reverse of CombineLVTextType,
-                        ' and the results differ. "a" & LF & "b" ends as "ab" here:
-                        ' RemoveDSpacesEx leaves the single LF, RemoveDSpaces turns it into three
-                        ' LFs, and the final step deletes them. In CombineLVTextType the same text
-                        ' ends as "a b".
+                        ' DSpace runs before SpaceLines here, the reverse of CombineLVTextType.
+                        ' "a" & LF & "b" ends as "a b" here: RemoveDSpacesEx leaves the single LF
+                        ' and RemoveDSpaces turns it into a space.
                         If _currentSettings.Templates.CurrentTemplate.DSpace Then
                             If String.IsNullOrEmpty(posField.Content) = False Then
                                 posField.Content = RemoveDSpacesEx(posField.Content)
@@ -810,7 +805,7 @@ Public Class PositionList
                     Catch ex As Exception
                         _Log.Debug("Kein OZ-Node in " & oz.ToString)
                     End Try
-                    If oz.InnerText <> String.Empty Then
+                    If oz IsNot Nothing AndAlso oz.InnerText <> String.Empty Then
                         byteLength = oz.InnerText.Length
                         If byteLengthMax < byteLength Then
                             byteLengthMax = byteLength
@@ -945,6 +940,7 @@ Public Class PositionList
                                             text = RemoveDSpacesEx(text)
                                         End If
                                         text.PadRight(20)
+                                        zusatzText = text
                                     Case "CTGY"
                                         Select Case text
                                             Case "Vorspann3"
@@ -1079,9 +1075,8 @@ Public Class PositionList
                 combinedOZText = ozFormatSample & vbLf & descriptionText & vbLf & ozidText & einheitspreisText & " " & menge & " | " & gesamtbetragText & pcText & vbLf & preisText & vbLf & zusatzText
             End If
             ' Umlaut replacement and lowercasing also reach the header line and the markers.
-            ' _umlautsDictionary is passed without a Nothing check, and ReplaceUmlauts reads it as
-            ' soon as the text holds a listed character.
-            If _currentSettings.Templates.CurrentTemplate.ReplaceUmlauts Then
+            ' Without an umlaut dictionary the replacement is skipped.
+            If _currentSettings.Templates.CurrentTemplate.ReplaceUmlauts AndAlso _umlautsDictionary IsNot Nothing Then
                 combinedOZText = ReplaceUmlauts(combinedOZText, _umlautsDictionary)
             End If
             If _currentSettings.Templates.CurrentTemplate.CaseSensitive Then
@@ -1224,8 +1219,8 @@ Public Class PositionList
                     text = text.Substring(0, length)
                     ' Line breaks are removed only when the text was cut, and only after cutting,
                     ' so the text can fall short of the width until the padding below restores it.
-                    text = text.Replace(vbLf, String.Empty)
                     text = text.Replace(vbCrLf, String.Empty)
+                    text = text.Replace(vbLf, String.Empty)
                     If alignment = ITreeNodeSetting.enAlignment.Left Then
                         text = text.PadRight(length)
                     Else
@@ -1368,6 +1363,7 @@ Public Class PositionList
                     text = xmlNodeItem.SelectSingleNode(CType(node, TreeNodeSetting).NodeLabel).InnerText
                 Catch
                     _Log.Warn("Node not found: " & CType(node, TreeNodeSetting).NodeLabel)
+                    text = String.Empty
                 End Try
                 If String.IsNullOrEmpty(text) = False Then
                     ' When the column text contains "Suchbegriff", the cleaned OZ is appended
@@ -1402,20 +1398,17 @@ Public Class PositionList
                         If Not String.IsNullOrEmpty(CType(node, TreeNodeSetting).NodeFormat) Then
                             text = FormatText(text, CType(node, TreeNodeSetting).NodeFormat, ITreeNodeSetting.enAlignment.Left)
                         Else
-                            ' An empty NodeFormat on an OZ or appText column is filled with the
-                            ' longest OZ length from GetOZFormatString. That width is written back
-                            ' into the shared tree node setting, so later positions and later
-                            ' loads with the same settings use it instead of an empty format.
+                            ' An empty NodeFormat on an OZ or appText column is formatted with the
+                            ' longest OZ length of the current file from GetOZFormatString; the
+                            ' shared tree node setting stays empty.
                             ' LoadPosList computes the length before ConvertToList; swapping the
-                            ' two calls would store an empty format and leave the column
+                            ' two calls would pass an empty format and leave the column
                             ' unformatted.
-                            CType(node, TreeNodeSetting).NodeFormat = _OZFormatLength
-                            text = FormatText(text, CType(node, TreeNodeSetting).NodeFormat, ITreeNodeSetting.enAlignment.Left)
+                            text = FormatText(text, _OZFormatLength, ITreeNodeSetting.enAlignment.Left)
                         End If
                         ' With CheckOZFormat the padding just added is collapsed again. "0010" at
-                        ' width 10 becomes "0010      ", RemoveDoubleSpaceLines appends a trailing
-                        ' CR, and RemoveDSpacesEx turns the spaces and the CR into one space,
-                        ' giving "0010 ".
+                        ' width 10 becomes "0010      ", and RemoveDSpacesEx turns the spaces into
+                        ' one space, giving "0010 ".
                         If _currentSettings.Templates.CurrentTemplate.CheckOZFormat Then
                             text = RemoveDoubleSpaceLines(text)
                             text = RemoveDSpacesEx(text)

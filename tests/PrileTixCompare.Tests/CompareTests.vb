@@ -149,4 +149,21 @@ Public Class CompareTests
         Assert.Equal({"m³", "Mauerwerk"}, first.PosFieldList.Select(Function(f) f.Content))
     End Sub
 
+    <Fact>
+    Public Sub PositionList_CheckedOZEndsWithoutALineBreak()
+        Dim templates = NewTemplates()
+        templates.CurrentTemplateName = "Standard"
+        templates.CurrentTemplate.CheckOZFormat = True
+        Dim units = New UnitReplacements()
+        Dim settings = HostProxy.Create(Of ISettings)(New Dictionary(Of String, Object) From {
+            {"Templates", templates}, {"UnitReplacements", units}, {"TreeNodeSettings", New List(Of ITreeNodeSetting)}})
+        Dim doc As New XmlDocument()
+        doc.LoadXml(GaebXml)
+
+        Dim lv = _factory.Resolve(Of ILV)("PositionList", New FileListItem With {.name = "alt.X83", .doc = doc}, settings, New Dictionary(Of String, String), units.Replacements)
+        lv.LoadPosList()
+
+        Assert.Equal("01.0010", CType(lv.PosList(0), ILVPos).OZ)
+    End Sub
+
 End Class
