@@ -128,7 +128,7 @@ Public Class Templates
     Private Sub _LoadTemplate(key As String, template As ITemplate)
         ' Hinzufügen eines Templates
         Try
-            If MyBase.ContainsKey(key.ToLower) Then
+            If MyBase.ContainsKey(key) Then
                 Throw New ArgumentException("Ein Template namens" & key & " wurde bereits in die Liste aufgenommen.")
             End If
             MyBase.Add(key, template)
@@ -182,7 +182,7 @@ Public Class Templates
         For Each name As String In KeyList
             name.ToLower()
         Next
-        Return MyBase.ContainsKey(key.ToLower())
+        Return MyBase.ContainsKey(key)
     End Function
     ' Liefert ein Element
     Shadows Function Item(key As String) As ITemplate Implements ITemplates.Item
@@ -310,53 +310,53 @@ Public Class Templates
                 .Load(_Factory)
                 '
                 b = .IsProtected
-                Boolean.TryParse(CType(item.Attribute("isProtected"), String), b)
+                If Not Boolean.TryParse(CType(item.Attribute("isProtected"), String), b) Then b = .IsProtected
                 .IsProtected = b
                 '
                 b = .CheckOZFormat
-                Boolean.TryParse(CType(item.Attribute("checkOZFormat"), String), b)
+                If Not Boolean.TryParse(CType(item.Attribute("checkOZFormat"), String), b) Then b = .CheckOZFormat
                 .CheckOZFormat = b
                 '
                 b = .CaseSensitive
-                Boolean.TryParse(CType(item.Attribute("caseSensitive"), String), b)
+                If Not Boolean.TryParse(CType(item.Attribute("caseSensitive"), String), b) Then b = .CaseSensitive
                 .CaseSensitive = b
                 'DSpace
                 b = .DSpace
-                Boolean.TryParse(CType(item.Attribute("dSpace"), String), b)
+                If Not Boolean.TryParse(CType(item.Attribute("dSpace"), String), b) Then b = .DSpace
                 .DSpace = b
                 'SpaceLines
                 b = .SpaceLines
-                Boolean.TryParse(CType(item.Attribute("eliminateSpaceLines"), String), b)
+                If Not Boolean.TryParse(CType(item.Attribute("eliminateSpaceLines"), String), b) Then b = .SpaceLines
                 .SpaceLines = b
                 'ReplaceUnits
                 b = .ReplaceUnits
-                Boolean.TryParse(CType(item.Attribute("replaceUnits"), String), b)
+                If Not Boolean.TryParse(CType(item.Attribute("replaceUnits"), String), b) Then b = .ReplaceUnits
                 .ReplaceUnits = b
                 'ReplaceUmlauts
                 b = .ReplaceUmlauts
-                Boolean.TryParse(CType(item.Attribute("replaceUmlauts"), String), b)
+                If Not Boolean.TryParse(CType(item.Attribute("replaceUmlauts"), String), b) Then b = .ReplaceUmlauts
                 .ReplaceUmlauts = b
                 'Observe threshold
                 b = .ObserveThreshold
-                Boolean.TryParse(CType(item.Attribute("observeThreshold"), String), b)
+                If Not Boolean.TryParse(CType(item.Attribute("observeThreshold"), String), b) Then b = .ObserveThreshold
                 .ObserveThreshold = b
                 'Method for comparing
                 Dim cm = .CompareMethod
                 Dim h = CType(item.Attribute("compareMethod"), String)
-                [Enum].TryParse(h, cm)
+                If Not [Enum].TryParse(h, cm) Then cm = .CompareMethod
                 .CompareMethod = cm
                 'Sync
                 Dim s = .Sync
                 h = CType(item.Attribute("synchronizeMode"), String)
-                [Enum].TryParse(h, s)
+                If Not [Enum].TryParse(h, s) Then s = .Sync
                 .Sync = s
                 ' Weight
                 b = .WeightTextLength
-                Boolean.TryParse(CType(item.Attribute("weightTextLength"), String), b)
+                If Not Boolean.TryParse(CType(item.Attribute("weightTextLength"), String), b) Then b = .WeightTextLength
                 .WeightTextLength = b
                 '
                 b = .EOF
-                Boolean.TryParse(CType(item.Attribute("strictBoundaries"), String), b)
+                If Not Boolean.TryParse(CType(item.Attribute("strictBoundaries"), String), b) Then b = .EOF
                 .EOF = b
             End With
             ' Spezielle Feldeinstellungen laden.

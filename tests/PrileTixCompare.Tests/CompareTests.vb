@@ -80,27 +80,27 @@ Public Class CompareTests
         templates.CurrentTemplateName = "Frei"
         Dim template = templates.CurrentTemplate()
         Assert.True(template.CaseSensitive)
-        Assert.False(template.ReplaceUnits)
+        Assert.True(template.ReplaceUnits)
         Assert.Equal(ISettings.enCompareMethods.ByLine, template.CompareMethod)
         Assert.Equal(ISettings.enSynchronize.Manual, template.Sync)
         Assert.Equal(ISettings.enWeightMethod.count, template.WeightMethod)
         Assert.Equal(2, template.PosFieldSettings.Count)
 
         template.BeginEdit()
-        template.ReplaceUnits = True
+        template.ReplaceUnits = False
         template.CompareMethod = ISettings.enCompareMethods.ByWord
         Assert.True(template.IsModified())
         Assert.True(template.Undo())
         Assert.Equal(ISettings.enCompareMethods.ByLine, template.CompareMethod)
         Assert.True(template.Undo())
-        Assert.False(template.ReplaceUnits)
+        Assert.True(template.ReplaceUnits)
 
-        template.ReplaceUnits = True
+        template.ReplaceUnits = False
         template.PosFieldSettings(1).WeightFactor = 60
         template.Save(templates.TemplatesPart)
         Dim again = _compare.GetObject(Of ITemplate)(CStr(_store.Load("Frei", templates.TemplatesPart)))
         Assert.Equal("Frei", again.TemplateName)
-        Assert.True(again.ReplaceUnits)
+        Assert.False(again.ReplaceUnits)
         Assert.Equal(60, again.PosFieldSettings(1).WeightFactor)
     End Sub
 
