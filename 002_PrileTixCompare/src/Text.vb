@@ -99,16 +99,15 @@ Public Class Text
                 Return
             End If
             If (value.Contains(vbTab)) Then
-                gvTxtContent = Replace(value, vbTab, String.Empty)
+                value = Replace(value, vbTab, String.Empty)
             End If
             If (value.Contains(vbCr)) Then
-                gvTxtContent = Replace(value, vbCr, vbLf)
-            Else
-                gvTxtContent = value
+                value = Replace(value, vbCr, vbLf)
             End If
             If (value.Contains(vbLf)) Then
-                gvTxtContent = Replace(value, vbLf, String.Empty)
+                value = Replace(value, vbLf, String.Empty)
             End If
+            gvTxtContent = value
 
         End Set
     End Property
