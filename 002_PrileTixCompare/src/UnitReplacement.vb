@@ -64,7 +64,7 @@ Public Class UnitReplacement
         End Get
         Set(value As String)
             _Replacements = value
-            NotifyPropertyChanged("propertyName")
+            NotifyPropertyChanged("Replacements")
         End Set
     End Property
     Private _Replacements As String = String.Empty
@@ -79,7 +79,7 @@ Public Class UnitReplacement
         End Get
         Set(value As String)
             _Separator = value
-            NotifyPropertyChanged("propertyName")
+            NotifyPropertyChanged("Separator")
         End Set
     End Property
     Private _Separator As String = String.Empty
@@ -94,7 +94,7 @@ Public Class UnitReplacement
         End Get
         Set(value As String)
             _Unit = value
-            NotifyPropertyChanged("propertyName")
+            NotifyPropertyChanged("Unit")
         End Set
     End Property
     Private _Unit As String = String.Empty
@@ -178,7 +178,9 @@ Public Class UnitReplacement
                     If Not lvTargetProperty Is Nothing AndAlso lvTargetProperty.CanWrite AndAlso lvTargetProperty.CanWrite Then
                         ' A property is copied only when the target has a writable public property
                         ' of the same name; other properties keep the target's defaults.
-                        lvTargetProperty.SetValue(target, lvProperty.GetValue(Me, Nothing), Nothing)
+                        Dim lvValue As Object = lvProperty.GetValue(Me, Nothing)
+                        If TypeOf lvValue Is IDictionary(Of String, String) Then lvValue = New Dictionary(Of String, String)(DirectCast(lvValue, IDictionary(Of String, String)))
+                        lvTargetProperty.SetValue(target, lvValue, Nothing)
                     End If
                 End If
             Next
