@@ -20,7 +20,7 @@ Public Class UnitReplacements
             Me.Add(New UnitReplacement("HY", ";") With {.Replacements = "hunderte;hy;hy;hunderter"})
             ' "hunderter" is already listed under "HY" above. Because the first unit that lists a
             ' spelling keeps it, "hunderter" resolves to "HY".
-            Me.Add(New UnitReplacement("HUN", ";") With {.Replacements = "hunderter;einhundert;hundert;short linear foot; linfts"})
+            Me.Add(New UnitReplacement("HUN", ";") With {.Replacements = "hunderter;einhundert;hundert;short linear foot;linfts"})
             Me.Add(New UnitReplacement("km/h", ";") With {.Replacements = "kmh;kmstd"})
             Me.Add(New UnitReplacement("kg", ";") With {.Replacements = "kilo;kilogramm"})
             Me.Add(New UnitReplacement("kgf", ";") With {.Replacements = "kilopond"})
