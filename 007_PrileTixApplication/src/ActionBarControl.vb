@@ -390,8 +390,8 @@ Public NotInheritable Class ActionBarControl
                         CurrentActionHandler = CType(oControl, IActionHandler)
                         CurrentActionHandler.Selected()
                         ElementHostButtonBarVisible(CurrentActionHandler.GetButtonState())
-                        ' Returning here skips the restyle below, so colors are reapplied only
-                        ' when the clicked link has no control.
+                        ' The shown control gets the current style and colors before returning.
+                        ChangeButtonLayout(UIVisualStyle, CurrentBackColor, CurrentForeColor)
                         Return
                     End If
                 End If
