@@ -567,7 +567,7 @@ Public Class GUINotifier
 
   Public Sub CloseTabPage(tabPage As UIControl) Implements INotifier.CloseTabPage
     Try
-      If FOwner Is Nothing AndAlso tabPage.Control IsNot Nothing Then Return
+      If FOwner Is Nothing OrElse tabPage.Control Is Nothing Then Return
 
       Dim tp = DirectCast(tabPage.Control, C1DockingTabPage)
       Dim dt = DirectCast(tp.Parent, C1DockingTab)
@@ -658,12 +658,14 @@ Public Class GUINotifier
       ' Window keeps the "pgProtocol" page and MainRibbon keeps the "pgPlugins" page; the context
       ' region is emptied completely.
       If region = IPlugin.UIRegion.Window Then
-        For Each tab As C1DockingTabPage In dTab.TabPages
+        For i As Integer = dTab.TabPages.Count - 1 To 0 Step -1
+          Dim tab As C1DockingTabPage = dTab.TabPages(i)
           If tab.Name = "pgProtocol" Then Continue For
           dTab.TabPages.Remove(tab)
         Next
       ElseIf region = IPlugin.UIRegion.MainRibbon Then
-        For Each tab As C1DockingTabPage In dTab.TabPages
+        For i As Integer = dTab.TabPages.Count - 1 To 0 Step -1
+          Dim tab As C1DockingTabPage = dTab.TabPages(i)
           If tab.Name = "pgPlugins" Then Continue For
           dTab.TabPages.Remove(tab)
         Next
@@ -674,7 +676,7 @@ Public Class GUINotifier
       For Each pair As KeyValuePair(Of String, UIControl) In sender.UIControls
         If pair.Value.Control IsNot Nothing Then
           If pair.Value.Control.GetType.Name = "C1DockingTabPage" Then
-            Dim pageIsRegion As IPlugin.UIRegion = CInt(pair.Value.Control.Region)
+            Dim pageIsRegion As IPlugin.UIRegion = CInt(pair.Value.Control.Tag)
 
             If pageIsRegion = region Then
               dTab.TabPages.Add(pair.Value.Control)
