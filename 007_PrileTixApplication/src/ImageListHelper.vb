@@ -63,8 +63,10 @@ Module ImageListHelper
         f = New FileInfo(String.Concat(di.FullName, "\", instance.GetSecond()))
         If f.Exists Then
           Try
-            ' Image.FromFile keeps the file locked until the image is disposed.
-            images.Images.Add(instance.GetFirst(), FromFile(f.FullName))
+            ' Image.FromFile keeps the file locked until the image is disposed, so a copy is added.
+            Using loaded As System.Drawing.Image = FromFile(f.FullName)
+              images.Images.Add(instance.GetFirst(), New System.Drawing.Bitmap(loaded))
+            End Using
             _log.Debug("Image: " + instance.GetFirst() + " was added to the images list.")
           Catch ex As Exception
             _log.Warn("File by path (" & f.FullName & ") could not be added to the images list.", ex)
