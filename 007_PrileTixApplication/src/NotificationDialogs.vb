@@ -50,8 +50,8 @@ Module NotificationDialogs
                     msgInternalText = loggingEvent.ExceptionObject.StackTrace.ToString
                 End If
             End If
-            If (msgText.Length >= 9 AndAlso msgText.Substring(0, 9) = Constants.vbTab + Constants.vbTab + Constants.vbTab) Then
-                msgText = msgText.Substring(9)
+            If (msgText.Length >= 3 AndAlso msgText.Substring(0, 3) = Constants.vbTab + Constants.vbTab + Constants.vbTab) Then
+                msgText = msgText.Substring(3)
                 ' The text must hold at least one colon, laid out as action:mode:params. Otherwise
                 ' rexArray(1) throws and the outer catch drops the event.
                 Dim rexArray As String() = msgText.Split(":")
@@ -160,6 +160,7 @@ Module NotificationDialogs
                         .CheckBoxText = String.Empty
                     End If
 
+                    .RadioButtons.Clear()
                     .CustomButtons.Clear()
                     ' The details button is offered only when there is stack trace text to show.
                     If Not String.IsNullOrEmpty(msgInternalText) Then
@@ -176,7 +177,7 @@ Module NotificationDialogs
                     Dim errReport As New TextViewerForm(m_TaskDialog.MainInstruction, msgInternalText)
                     errReport.Show()
                 End If
-                If (m_TaskDialog.CheckBoxChecked) Then
+                If (showCheckbox AndAlso Program.Security IsNot Nothing AndAlso Program.Cache IsNot Nothing AndAlso m_TaskDialog.CheckBoxChecked) Then
                     ' The key was absent when the dialog opened, because a cached key would have
                     ' hidden it.
                     Program.Cache.Add(hash, hashText)
@@ -221,6 +222,8 @@ Module NotificationDialogs
                 .FooterCommonIcon = footerCommonIcon
                 .CheckBoxText = checkBoxText
                 .SizeToContent = False
+                .RadioButtons.Clear()
+                .CustomButtons.Clear()
 
                 ' Radio Button nach Array überprüfen 
                 Dim splitList As String() = radioButtonCaptions.Split(CChar("|"))
