@@ -17,6 +17,9 @@ Public NotInheritable Class PollingTimer
     ''' <summary>the delegate gets invoked by the timer thread</summary>
     Private iticker As TickHandler = Nothing
 
+    ''' <summary>guards runThread and tick_thread between Start and the timer thread</summary>
+    Private ReadOnly syncRoot As New Object()
+
 #End Region
 
 #Region "constructor"
@@ -46,7 +49,7 @@ Public NotInheritable Class PollingTimer
     ''' <summary>the thread definition method</summary>
     Private Sub _tick()
         Dim dummy As Boolean = False
-        While (runThread)
+        While (KeepRunning())
             ' The first callback comes one interval after Start, 200 ms by default.
             Thread.Sleep(intervalMilliseconds)
             ' The callback runs on the timer thread, and the ByRef value it sets is discarded.
@@ -54,15 +57,26 @@ Public NotInheritable Class PollingTimer
         End While
     End Sub
 
+    ''' <summary>reads the flag; a thread that leaves its loop clears tick_thread</summary>
+    Private Function KeepRunning() As Boolean
+        SyncLock syncRoot
+            If runThread Then Return True
+            If tick_thread Is Thread.CurrentThread Then tick_thread = Nothing
+            Return False
+        End SyncLock
+    End Function
+
     ''' <summary>start thread</summary>
     Public Sub Start()
-        runThread = True
-        ' A live thread is reused, so Stop then Start before the old loop checks the flag keeps
-        ' one thread.
-        If Not tick_thread.IsAlive Then
-            tick_thread = New Thread(AddressOf _tick)
-            tick_thread.Start()
-        End If
+        SyncLock syncRoot
+            runThread = True
+            ' A live thread is reused, so Stop then Start before the old loop checks the flag keeps
+            ' one thread.
+            If tick_thread Is Nothing OrElse Not tick_thread.IsAlive Then
+                tick_thread = New Thread(AddressOf _tick)
+                tick_thread.Start()
+            End If
+        End SyncLock
     End Sub
 
     ''' <summary>stop thread</summary>
