@@ -67,6 +67,8 @@ Module Program
 
                     Dim ba As Byte() = Encoding.UTF8.GetBytes(doc.OuterXml)
                     log4netConfigStream = New MemoryStream(ba)
+                Else
+                    log4netConfigStream = New MemoryStream(IO.File.ReadAllBytes(ConfigFile.FullName))
                 End If
             Catch
                 ' Any failure in the block above falls back to the file as it is, with its own
@@ -359,6 +361,7 @@ Module Program
                 Catch ex As Exception
                     errorReq = Nothing
                 End Try
+                If errorResp IsNot Nothing Then errorResp.Close()
 
 
                 Dim reader As ConfigReader.Contracts.IConfigReader = ServiceLocator.Resolve(Of ConfigReader.Contracts.IConfigReader)(Logger, "ConfigReader", ConfigFile)
