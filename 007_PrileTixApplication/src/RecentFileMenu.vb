@@ -24,6 +24,7 @@ Public NotInheritable Class RecentFileMenu
   Private _settings As PrileTix.Contracts.ISettings = Nothing
   Private _countHistoryEntries As Integer = 4
   Private _be As IList(Of String) = Nothing
+  Private _toolTip As ToolTip = Nothing
   ''' <summary>User-settings key of the recent files, and the separator between them.</summary>
   Private Const SAVE_RECENT_BE_LIST As String = "RecentFiles"
   Private Const LIST_SEPERATOR As String = "|"
@@ -67,8 +68,10 @@ Public NotInheritable Class RecentFileMenu
     If TypeOf sender Is C1.Win.C1Ribbon.RibbonButton Then
       Dim b As C1.Win.C1Ribbon.RibbonButton = CType(sender, C1.Win.C1Ribbon.RibbonButton)
       Dim tooltiptext As String = b.ToolTip
-      Dim window As New ToolTip()
-      window.Show(tooltiptext, _win, 1000)
+      If _toolTip Is Nothing Then
+        _toolTip = New ToolTip()
+      End If
+      _toolTip.Show(tooltiptext, _win, 1000)
     End If
   End Sub
 
@@ -185,8 +188,8 @@ Public NotInheritable Class RecentFileMenu
       Else
         be1.Add(be)
 
-        ' Entries of the old list past index _countHistoryEntries are dropped.
-        For i As Integer = 0 To GetSmaler(_be.Count - 1, _countHistoryEntries) Step 1
+        ' Entries of the old list past index _countHistoryEntries - 2 are dropped.
+        For i As Integer = 0 To GetSmaler(_be.Count - 1, _countHistoryEntries - 2) Step 1
           be1.Add(_be(i))
         Next
         _be = be1
@@ -232,8 +235,8 @@ Public NotInheritable Class RecentFileMenu
         ' front.
         Dim tokens As String() = Split(beListRead, LIST_SEPERATOR)
 
-        For Each be As String In tokens
-          AddFile(be)
+        For i As Integer = tokens.Length - 1 To 0 Step -1
+          AddFile(tokens(i))
         Next
       End If
     Catch
