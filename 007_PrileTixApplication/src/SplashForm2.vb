@@ -29,7 +29,7 @@ Public NotInheritable Class SplashForm2
 
             ' With the default 0–100 range the value steps 0, 10 … 100 and then wraps to 0.
             If Me.ProgressBar.Value < Me.ProgressBar.Maximum Then
-                Me.ProgressBar.Value += 10
+                Me.ProgressBar.Value = Math.Min(Me.ProgressBar.Value + 10, Me.ProgressBar.Maximum)
             Else
                 Me.ProgressBar.Value = 0
             End If
