@@ -143,8 +143,10 @@ Public Class [Service]
             If Not Result Then _Log.Warn("Не удалось сконфигурировать службу")
         Catch ex As Exception
             _Log.Error(ex.Message)
-            ' After a failure only the core is disposed; the service keeps running without it.
+            ' After a failure the core is disposed and released, and the start is reported as failed.
             If _Core IsNot Nothing Then _Core.Dispose()
+            _Core = Nothing
+            Throw
         End Try
     End Sub
 
@@ -204,7 +206,7 @@ Public Class [Service]
         Try
             Dim File4StopDATA As String = System.IO.File.ReadAllText(My.Application.Info.DirectoryPath + "\Stop")
 
-            If Not File4StopDATA.Contains("STOP") Then
+            If File4StopDATA.Contains("STOP") Then
                 ' Pauses rather than stops the service, looked up by its installed name.
                 Using ServiceController As New System.ServiceProcess.ServiceController("Dataflow Universal Client Service")
                     ServiceController.Pause()
