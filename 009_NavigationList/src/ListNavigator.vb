@@ -64,6 +64,8 @@ Public Class ListNavigator(Of T)
     Public Function MoveFirst() As T Implements IListNavigator(Of T).MoveFirst
         If _List.Count > 0 Then
             _Position = 0
+        Else
+            _Position = -1
         End If
 
         Return CurrentItem()
@@ -90,6 +92,8 @@ Public Class ListNavigator(Of T)
     Public Function MoveLast() As T Implements IListNavigator(Of T).MoveLast
         If _List.Count > 0 Then
             _Position = _List.Count - 1
+        Else
+            _Position = -1
         End If
 
         Return CurrentItem()
@@ -110,10 +114,11 @@ Public Class ListNavigator(Of T)
     Public Function MoveTo(ByVal predicate As Func(Of T, Boolean)) As T Implements IListNavigator(Of T).MoveTo
         Try
             ' The predicate is tested in list order, and testing stops at the first match.
-            Dim item As T = (From p As T In _List
-                             Where predicate(p) Select p).FirstOrDefault()
+            Dim matches As List(Of T) = (From p As T In _List
+                             Where predicate(p) Select p).Take(1).ToList()
+            Dim item As T = matches.FirstOrDefault()
 
-            If item IsNot Nothing Then
+            If matches.Count > 0 Then
                 ' IndexOf compares by Equals, so the position found is the first item equal to the
                 ' match.
                 Dim foundIndex As Integer = _List.IndexOf(item)
