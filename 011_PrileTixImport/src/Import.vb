@@ -203,8 +203,9 @@ Public Class Import
                     _encoding = System.Text.Encoding.GetEncoding(850)
                     Return CreateImportResult.NoObject
                 Case Else
-                    ' Recognised types with no branch here return without touching _importObject
-                    ' or _encoding. Both keep whatever an earlier call set.
+                    ' Recognised types with no branch here clear _importObject and return without
+                    ' touching _encoding, which keeps whatever an earlier call set.
+                    _importObject = Nothing
                     Return CreateImportResult.isGaebOrXML
             End Select
 
@@ -217,6 +218,7 @@ Public Class Import
             Return CreateImportResult.OK
         Catch ex As Exception
             _log.Error(ex)
+            _importObject = Nothing
             Return CreateImportResult.ErrorCreate
         End Try
     End Function
