@@ -199,6 +199,7 @@ Public Class OZMaske
             mValid = (mValid And _intBELevelIndex > 0)
 
         Catch e As Exception
+            mValid = False
             _Log.Warn(e)
         End Try
 
@@ -253,6 +254,7 @@ Public Class OZMaske
                 ' gives two levels, with lengths 2 and 3.
                 If strCurFieldValue = strLastFieldValue Then
                     aLVGliedStruct(_intLevelCount).Laenge = aLVGliedStruct(_intLevelCount).Laenge + 1
+                    _Len += 1
                 Else
                     Select Case strCurFieldValue
 
@@ -560,7 +562,7 @@ Public Class OZMaske
                         End If
 
                         If Len(Trim(strCellValue)) <> 0 Then
-                            If Left(strCellValue, 1) = "4" Then
+                            If Left(strCellValue, 1) = " " Then
                                 aiFillCharFreq(iLevel) = aiFillCharFreq(iLevel) + 1
                             ElseIf Left(strCellValue, 1) = "0" Then
                                 aiFillCharGSFreq(iLevel) = aiFillCharGSFreq(iLevel) + 1
@@ -584,9 +586,9 @@ Public Class OZMaske
             ReDim aEnFillChars(_intLevelCount - 1)
 
             For index As Integer = 0 To _intLevelCount - 1
-                ' The result is Blank when the "4" count is at least the "0" count. Ties, and
+                ' The result is Blank when the blank count is at least the "0" count. Ties, and
                 ' levels with no data at all, therefore come out as Blank.
-                If aiFillCharFreq(index) >= aiFillCharGSFreq(index) Then
+                If aiFillCharFreq(index + 1) >= aiFillCharGSFreq(index + 1) Then
                     aEnFillChars(index) = ELevelFillChars.Blank
                 Else
                     aEnFillChars(index) = ELevelFillChars.Zero
