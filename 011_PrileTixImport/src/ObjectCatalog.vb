@@ -74,6 +74,7 @@ Public Class ObjectCatalog
 
 			Return True
 		Catch e As Exception
+			_Log.Error(e)
 			Return False
 		End Try
 	End Function
