@@ -90,6 +90,8 @@ Friend Class DocumentForm
                     ret = True
                 Case ConversionKind.DocumentFormat.Rtf
                     _TxTextControl.Load(text, StringStreamType.RichTextFormat)
+                Case Else
+                    ret = False
             End Select
             If (Not ret) Then _Log.Warn(String.Format("Can't load text '{0}' into the editor!", text))
             Return ret
@@ -122,6 +124,8 @@ Friend Class DocumentForm
                     ' any earlier content.
                     NotesBox.Rtf = buffer
                     text = NotesBox.Rtf
+                Case Else
+                    Return False
             End Select
             Return True
         Catch ex As Exception
