@@ -76,7 +76,7 @@ Module Program
         '--------------------------------------------
 
         Try
-            If String.IsNullOrEmpty(srcInp) Then srcInp = src.FullName
+            If String.IsNullOrEmpty(srcInp) Then srcInp = src.FullName.TrimEnd(Path.DirectorySeparatorChar)
             If String.IsNullOrEmpty(destInp) Then destInp = dest.FullName
 
             For Each dir As DirectoryInfo In src.GetDirectories()
@@ -354,18 +354,26 @@ Module Program
         End Try
     End Function
 
+    Private Function KillProcesses(procs As IEnumerable(Of Process)) As Boolean
+        Dim allKilled As Boolean = True
+        For Each p In procs
+            If Not KillProcess(p) Then allKilled = False
+        Next
+        Return allKilled
+    End Function
+
     Private Function CaseG(args As String()) As Integer
         Dim result As Integer = 0
 
         Try
-            ' Only the first matching process is closed. Any other matching processes keep
-            ' running.
-            Dim proc = Process.GetProcesses().Where(Function(p) p.ProcessName.ToLower().StartsWith("gaeb-konverter 9") Or _
-                                                                p.ProcessName.ToLower().StartsWith("gaeb-viewer 9")).Select(Function(p) p).FirstOrDefault
+            ' Every matching process is closed.
+            Dim procs = Process.GetProcesses().Where(Function(p) p.ProcessName.ToLower().StartsWith("gaeb-konverter 9") Or _
+                                                                p.ProcessName.ToLower().StartsWith("gaeb-viewer 9")).ToList()
+            Dim proc = procs.FirstOrDefault
 
             If proc IsNot Nothing Then
                 If hiddenMode Then
-                    KillProcess(proc)
+                    If Not KillProcesses(procs) Then Return -1
                     Return 0
                 End If
 
@@ -379,9 +387,8 @@ Module Program
                                     MsgBoxStyle.OkCancel + MsgBoxStyle.Question, proc.ProcessName)
                 End If
                 If dlgRes = MsgBoxResult.Ok Then
-                    ' Kill does not wait for the process to exit, and the result of KillProcess is
-                    ' ignored.
-                    KillProcess(proc)
+                    ' Kill does not wait for the process to exit. A failed kill returns -1.
+                    If Not KillProcesses(procs) Then Return -1
                     Return 0
                 Else
                     ' 1 means the user refused, so the application is still running.
@@ -417,8 +424,14 @@ Module Program
             ' Derived exceptions are caught before their base types (ArgumentNullException before
             ' ArgumentException, and the file and path errors before IOException), so each failure
             ' keeps its own code.
+            Dim fileEncoding As Encoding = New UTF8Encoding(False, True)
             Try
-                content = File.ReadAllText(args(3))
+                Try
+                    content = File.ReadAllText(args(3), fileEncoding)
+                Catch ex As DecoderFallbackException
+                    fileEncoding = Encoding.Default
+                    content = File.ReadAllText(args(3), fileEncoding)
+                End Try
             Catch ex As ArgumentNullException
                 Return -113
             Catch ex As PathTooLongException
@@ -454,7 +467,7 @@ Module Program
                 bakFile = GenerateBackupPath(args(3))
 
                 Try
-                    File.WriteAllText(newFile, content)
+                    File.WriteAllText(newFile, content, fileEncoding)
                 Catch ex As ArgumentNullException
                     Return -213
                 Catch ex As PathTooLongException

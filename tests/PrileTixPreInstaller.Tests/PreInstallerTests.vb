@@ -54,7 +54,8 @@ Public Class PreInstallerTests
         Directory.CreateDirectory(PathOf("setup/res/img"))
         File.WriteAllText(PathOf("setup/a.txt"), "a")
         File.WriteAllText(PathOf("setup/res/img/b.txt"), "b")
-        Assert.Equal(0, Run("/I", PathOf("setup"), PathOf("target")))
+        ' The source folder as typed with a closing separator.
+        Assert.Equal(0, Run("/I", PathOf("setup") & Path.DirectorySeparatorChar, PathOf("target")))
         Assert.Equal("a", File.ReadAllText(PathOf("target/a.txt")))
         Assert.Equal("b", File.ReadAllText(PathOf("target/res/img/b.txt")))
     End Sub
