@@ -772,7 +772,7 @@ Partial Public Class Core
             StopInstance("")
             DirectCast(_projDb, IDisposable).Dispose()
             StopInstance("")
-            IPClient.Dispose()
+            If IPClient IsNot Nothing Then IPClient.Dispose()
         Catch ex As Exception
             Throw
         End Try
