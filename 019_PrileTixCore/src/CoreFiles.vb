@@ -69,8 +69,7 @@ Partial Public Class Core
                 sPath = Base64Encode(file.FullName)
                 ErgList = NodeClient.SendRequest(5520, sPath)
                 If ErgList.StartsWith("TCPIP_ERROR") = False Then
-                    Ergebnis = ReadEncodedFilePriv(ErgList)
-                    aOriginalValue = System.Text.Encoding.Default.GetBytes(Ergebnis)
+                    aOriginalValue = Convert.FromBase64String(ErgList)
                     BinErgebnis = sc.DecryptData(aOriginalValue, sFunktionsname)
                     Return sc.GetString(BinErgebnis)
                 End If
