@@ -26,7 +26,7 @@ Partial Public Class Core
 
         Public Function FindControlAtPoint(ByVal ctrl As Control, ByVal p As Point) As Control Implements PrileTix.Contracts.ICore.IForms.FindControlAtPoint
             Try
-                If ctrl.Bounds.Contains(p) = False Then Return Nothing
+                If New Rectangle(Point.Empty, ctrl.Size).Contains(p) = False Then Return Nothing
                 ' Children are checked in Controls order, and the first visible one containing the
                 ' point wins. The result is the deepest match found below that child.
                 For Each childCtrl As Control In ctrl.Controls
