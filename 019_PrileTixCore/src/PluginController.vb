@@ -86,17 +86,17 @@ Public Class PluginController
                         Dim configFile As IConfigReader = Me._factory.Resolve(Of IConfigReader)("ConfigReader", pluginFile)
                         Dim name As String = configFile.GetValue(ConfigReader, ConfigName, String.Empty)
 
-                        ' Boolean.Parse accepts only True or False, in any case. Any other value
-                        ' throws outside the per-plugin Try, so the rethrow aborts every remaining
-                        ' plugin. A missing entry counts as not optional, and HasGUI defaults to
-                        ' True.
-                        Dim plugIn_Optional As Boolean = Boolean.Parse(configFile.GetValue(ConfigReader, ConfigIsOptional, Boolean.FalseString))
-                        Dim plugIn_Description As String = configFile.GetValue(ConfigReader, ConfigDescription, String.Empty)
-                        Dim plugIn_hasGUI As Boolean = Boolean.Parse(configFile.GetValue(ConfigReader, ConfigHasGUI, Boolean.TrueString))
-
                         ' Is Plugin already loaded?
                         If Not _plugins.ContainsKey(name.ToLower) Then
                             Try
+                                ' Boolean.Parse accepts only True or False, in any case. Any other value
+                                ' throws inside the per-plugin Try, so only this plugin is skipped.
+                                ' A missing entry counts as not optional, and HasGUI defaults to
+                                ' True.
+                                Dim plugIn_Optional As Boolean = Boolean.Parse(configFile.GetValue(ConfigReader, ConfigIsOptional, Boolean.FalseString))
+                                Dim plugIn_Description As String = configFile.GetValue(ConfigReader, ConfigDescription, String.Empty)
+                                Dim plugIn_hasGUI As Boolean = Boolean.Parse(configFile.GetValue(ConfigReader, ConfigHasGUI, Boolean.TrueString))
+
                                 'Loading plugin file
                                 Dim pluginfileUri As String = configFile.GetValue(ConfigReader, ConfigFileUri, String.Empty).Replace(ReplaceWith_Startup, My.Application.Info.DirectoryPath)
                                 Dim pluginfileName As String = configFile.GetValue(ConfigReader, ConfigFileName, String.Empty)
@@ -173,8 +173,8 @@ Public Class PluginController
         Set(ByVal value As Integer)
             ' Values outside 0 to Count - 1 are ignored without any error.
             If value >= 0 And value < _plugins.Count Then
+                Me.SelectedPlugin = _plugins.ElementAt(value).Value
                 _selectedIndex = value
-                Me.SelectedPlugin = _plugins.ElementAt(_selectedIndex).Value
             End If
         End Set
     End Property
@@ -248,12 +248,14 @@ Public Class PluginController
             Return Me._plugins.ElementAt(_selectedIndex).Value
         End Get
         Set(ByVal value As IPlugin)
+            Dim inUpdate As Boolean = False
             Try
                 ' We only select a new plugin if plugin isn't Nothing.
                 If value IsNot Nothing Then
 
                     ' Begin bulk update
                     Me._notifier.BeginUpdate()
+                    inUpdate = True
 
                     ' Inform current plugin it will loose the selection.
                     If _selectedIndex >= 0 And _selectedIndex < _plugins.Count Then
@@ -295,6 +297,7 @@ Public Class PluginController
                             Next item
 
                             ' End bulk update
+                            inUpdate = False
                             Me._notifier.EndUpdate()
 
                             ' Inform the plugin that update is done.
@@ -318,6 +321,8 @@ Public Class PluginController
                 ' Any exception from the notifier or a plugin callback ends the selection here. It
                 ' is logged only at Debug level and is not rethrown.
                 _log.Debug(ex)
+            Finally
+                If inUpdate Then Me._notifier.EndUpdate()
             End Try
         End Set
     End Property
