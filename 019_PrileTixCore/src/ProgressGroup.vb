@@ -127,8 +127,8 @@ Public Class ProgressGroup
 
     Public Overloads Sub Init(ByVal groupCount As Integer, ByVal progressStep As Integer, ByVal statusTextWholeProgress As String) Implements PrileTix.Contracts.IProgressGroup.Init
         Try
-            ' These exceptions are caught by the empty Catch of this same Try. The caller never
-            ' sees them, and Init returns with nothing changed.
+            ' These exceptions are logged and passed on to the caller, and Init returns with
+            ' nothing changed.
             If groupCount > 100 Then
                 Throw New ArgumentOutOfRangeException("At this time the Progress class does only support max. 100 groups." &
                                                       "In case higher values are planned, you need to extend 'Code.Controls.Containers.ProgressGroup.Init()'.")
@@ -137,10 +137,10 @@ Public Class ProgressGroup
                 Throw New ArgumentOutOfRangeException("Please adapt your progressStep between 1 and TBD")
             End If
 
+            ' Rounds down. Examples: 3 groups give 33, 6
+            ' give 16, 8 give 12. The last group later takes the remainder.
+            Me.CurrentGroupDistribution = 100 \ groupCount
             Me.TotalGroupCount = groupCount
-            ' Rounds to the nearest integer, with halves to even. Examples: 3 groups give 33, 6
-            ' give 17, 8 give 12. The last group later takes the remainder.
-            Me.CurrentGroupDistribution = CInt(100 / groupCount)
             Me.UIProgressStep = progressStep
             Me.UIStatusTextWholeProgress = statusTextWholeProgress
 
@@ -154,7 +154,19 @@ Public Class ProgressGroup
 
             'Clear all values
             Me.m_currentProgressGroup = New ProgressGroupState()
+            Me.m_groupDistribution = Nothing
+            Me.m_useStaticGroupDistribution = False
+            Me.m_uiCurrentProgressStepCount = 0
+            Me.m_currentGroupTargetPosition = 0
+            Me.CurrentInitializedCount = 0
+            Me.CurrentGroupMaxValue = 0
+            Me.CallFrequency = 0
+            Me.CounterForIncrements = 0
+            Me.AllGroupsProgressValue = 0
 
+        Catch ex As Exception When TypeOf ex Is ArgumentOutOfRangeException OrElse TypeOf ex Is DivideByZeroException
+            log.Warn(ex)
+            Throw
         Catch
         End Try
     End Sub
@@ -287,11 +299,11 @@ Public Class ProgressGroup
             'Set some variables.
             Me.CounterForIncrements = 0
             ' CallFrequency is ceil(max / share), at least 1. 500 calls over 34% give 15, so 33
-            ' steps. 10 calls over 34% give 1, so the group stops at 10%. A share of 0 makes CInt
-            ' throw, and the swallowed error skips the count below.
+            ' steps. 10 calls over 34% give 1, so the group stops at 10%. A share of 0 is
+            ' divided as 1, and the group then adds nothing.
             Me.CurrentGroupMaxValue = thisGroupMaxValue
             'Set the variable neccessary to drive the progress of the current group.
-            Me.CallFrequency = Math.Max(CInt(Math.Ceiling(Me.CurrentGroupMaxValue / Me.CurrentGroupDistribution)), 1)
+            Me.CallFrequency = Math.Max(CInt(Math.Ceiling(Me.CurrentGroupMaxValue / Math.Max(Me.CurrentGroupDistribution, 1))), 1)
 
             ' Compared with TotalGroupCount in ReportProgress to detect the last group.
             Me.CurrentInitializedCount = Me.CurrentInitializedCount + 1
