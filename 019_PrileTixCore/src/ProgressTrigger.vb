@@ -34,6 +34,7 @@ Public Class ProgressTrigger
             minValue = min
             maxValue = max
             triggerStep = triggerPercent
+            currentValue = CInt(min)
         Catch ex As Exception
             Throw
         End Try
@@ -49,7 +50,7 @@ Public Class ProgressTrigger
             If currentValue < maxValue Then currentValue += 1
             ' CInt rounds the ratio. With max 3, values 1, 2 and 3 give 33, 67 and 100, so with
             ' triggerStep 20 only 100 raises.
-            Dim PercentState As Integer = CInt(currentValue / maxValue * 100)
+            Dim PercentState As Integer = CInt((currentValue - minValue) / (maxValue - minValue) * 100)
             ' lastPercent stops a second event for the same percentage, including 0 when early
             ' steps round down.
             If PercentState Mod triggerStep = 0 AndAlso lastPercent <> PercentState Then
