@@ -90,8 +90,8 @@ Public Class Settings
                     Else
                         ' Unlike a missing folder, a missing ini file inside an existing folder
                         ' throws.
-                        Throw New ArgumentException(outerSW.FullName,
-                                                    "Der outersw.ini Konfigurationsdatei konnte nicht lokalisiert werden. Bitte wenden Siesich an Ihren Systemadminsitrator.")
+                        Throw New ArgumentException("Der outersw.ini Konfigurationsdatei konnte nicht lokalisiert werden. Bitte wenden Siesich an Ihren Systemadminsitrator.",
+                                                    outerSW.FullName)
                     End If
                 End If
             End If
