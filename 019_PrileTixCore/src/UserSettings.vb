@@ -98,7 +98,7 @@ Public Class UserSettings
 
     Public Function Load(ByVal Ident As String) As Object Implements IEntityStore.Load
         Try
-            Return innerStore.Load(Ident)
+            Return innerStore.Load(Ident, currentUserName)
         Catch ex As Exception
             Throw
         End Try
@@ -106,7 +106,7 @@ Public Class UserSettings
 
     Public Function Load(ByVal Ident As String, ByVal Partition As String) As Object Implements IEntityStore.Load
         Try
-            ' Only this Load overload and the user LoadOrDefault and Store overloads add the
+            ' Only the Load overloads and the user LoadOrDefault and Store overloads add the
             ' prefix. User U with partition P reads from partition U.P.
             Return innerStore.Load(Ident, currentUserName + "." + Partition)
         Catch ex As Exception
@@ -116,8 +116,8 @@ Public Class UserSettings
 
     Public Function LoadOrDefault(Of T)(Ident As String, [Default] As T) As T Implements IEntityStore.LoadOrDefault
         Try
-            ' Without a partition, the user name itself is the partition. Load(Ident) does not use
-            ' it.
+            ' Without a partition, the user name itself is the partition. Load(Ident) uses it as
+            ' well.
             Return innerStore.LoadOrDefault(Ident, [Default], currentUserName)
         Catch ex As Exception
             Throw
