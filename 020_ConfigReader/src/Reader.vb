@@ -100,6 +100,9 @@ Public Class Reader
             Try
                 ' The new document replaces the old one before loading. If Load throws, the
                 ' instance keeps an empty document rather than the previous content.
+                .pvtDict = Nothing
+                .pvtDictWithType = Nothing
+                If .pvtConfigFile Is Nothing Then Return
                 .pvtDocument = New XmlDocument
                 .pvtDocument.Load(.pvtConfigFile.FullName)
             Catch
@@ -219,7 +222,7 @@ Public Class Reader
                 End While
                 pvtDictSection = section.ToLower
             Else
-                Dim excp As ArgumentException = New ArgumentException(My.Resources.ExceptionMessages.SectionNotFound & section & My.Resources.ExceptionMessages.SectionInFile & pvtConfigFile.FullName & My.Resources.ExceptionMessages.SectionMPCRequired)
+                Dim excp As ArgumentException = New ArgumentException(My.Resources.ExceptionMessages.SectionNotFound & section & My.Resources.ExceptionMessages.SectionInFile & If(pvtConfigFile IsNot Nothing, pvtConfigFile.FullName, String.Empty) & My.Resources.ExceptionMessages.SectionMPCRequired)
                 If pvtexceptionHandler IsNot Nothing Then
                     pvtexceptionHandler(excp)
                 End If
@@ -276,16 +279,17 @@ Public Class Reader
                                 pvtDictWithType.Add(key, kvp)
                             Else
                                 If pvtexceptionHandler IsNot Nothing Then
-                                    pvtexceptionHandler.Invoke(New ArgumentException(String.Format(My.Resources.ExceptionMessages.ValueValidationError, key, pvtConfigFile.FullName, valueString)))
+                                    pvtexceptionHandler.Invoke(New ArgumentException(String.Format(My.Resources.ExceptionMessages.ValueValidationError, key, If(pvtConfigFile IsNot Nothing, pvtConfigFile.FullName, String.Empty), valueString)))
                                 End If
                             End If
                         End If
                     End While
                     pvtDictWithTypeSection = section.ToLower
                 Else
-                    Dim excp As ArgumentException = New ArgumentException(My.Resources.ExceptionMessages.SectionNotFound & section & My.Resources.ExceptionMessages.SectionInFile & pvtConfigFile.FullName & My.Resources.ExceptionMessages.SectionMPCRequired)
+                    Dim excp As ArgumentException = New ArgumentException(My.Resources.ExceptionMessages.SectionNotFound & section & My.Resources.ExceptionMessages.SectionInFile & If(pvtConfigFile IsNot Nothing, pvtConfigFile.FullName, String.Empty) & My.Resources.ExceptionMessages.SectionMPCRequired)
                     If pvtexceptionHandler IsNot Nothing Then
                         pvtexceptionHandler(excp)
+                        Return pvtDictWithType
                     End If
                     Throw excp
                 End If

@@ -31,4 +31,20 @@ Public Class ReaderTests
         Assert.Throws(Of FileNotFoundException)(Function() New ConfigReader.Reader(New FileInfo(SettingsFile.FullName & ".missing")))
     End Sub
 
+    <Fact>
+    Public Sub ReloadReadsTheChangedFile()
+        Dim changed As New FileInfo(Path.GetTempFileName())
+        Try
+            File.Copy(SettingsFile.FullName, changed.FullName, True)
+            Using reader As IConfigReader = New ConfigReader.Reader(changed)
+                Assert.Equal("50123", reader.GetValue("System", "ServicePort", "50000"))
+                File.WriteAllText(changed.FullName, File.ReadAllText(SettingsFile.FullName).Replace("50123", "50124"))
+                reader.Reload()
+                Assert.Equal("50124", reader.GetValue("System", "ServicePort", "50000"))
+            End Using
+        Finally
+            changed.Delete()
+        End Try
+    End Sub
+
 End Class
