@@ -44,9 +44,10 @@ Public Class Connector
             For i As Integer = 0 To dataSources.Rows.Count - 1
                 Dim row As DataRow = dataSources.Rows(i)
 
-                ' In GetDataSources, columns 0 and 1 are ServerName and InstanceName. They are
-                ' joined exactly as they stand.
-                Dim instance As New InstanceInfo(_databaseString(row(0)) + _databaseString(row(1)), New Version())
+                ' In GetDataSources, columns 0 and 1 are ServerName and InstanceName. A non-empty
+                ' instance name is joined to the server name with a backslash.
+                Dim instanceName As String = _databaseString(row(1))
+                Dim instance As New InstanceInfo(_databaseString(row(0)) + If(instanceName = String.Empty, String.Empty, "\" + instanceName), New Version())
                 Dim value As String = _databaseString(row(3))
 
                 _instancesinfo.Add(instance)
@@ -219,6 +220,7 @@ Public Class Connector
     Protected Overridable Overloads Sub Dispose(disposing As Boolean)
         If Not _disposed Then
             If disposing Then
+                If Not _connection Is Nothing Then _connection.Dispose()
                 _connection = Nothing
             End If
 
