@@ -21,7 +21,7 @@ Friend NotInheritable Class ConfigWorkerSettings : Inherits WorkerSettings
             Dim serviceSection As XmlNode = _ConfigReader.GetSection("ClientServiceManagerSection")
 
             If serviceSection IsNot Nothing Then
-                For Each element As System.Xml.XmlElement In serviceSection.ChildNodes
+                For Each element As System.Xml.XmlElement In serviceSection.SelectNodes("*")
                     'Add Setting To Dictionary
                     _sectionsDictionary.Add(element.GetAttribute("id"), element.GetAttribute("value"))
                 Next
