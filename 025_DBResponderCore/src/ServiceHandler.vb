@@ -272,7 +272,7 @@ out:
             Dim message As String
             Dim responseSTR As String
 
-            If Data.Substring(0, 2) = "#w" Then
+            If Data.StartsWith("#w", StringComparison.Ordinal) Then
             End If
 
             If targetID = String.Empty Then targetID = "none"
@@ -317,7 +317,7 @@ out:
 
             If Not String.IsNullOrEmpty(responseSTR) Then
                 If InStr(responseSTR, "#sql-error") > 0 Then
-                    responseSTR = "#sql-error" & System.Text.Encoding.Default.GetString(Convert.FromBase64String(responseSTR.Substring(4, responseSTR.Length - 4)))
+                    responseSTR = "#sql-error" & System.Text.Encoding.Default.GetString(Convert.FromBase64String(responseSTR.Substring(10, responseSTR.Length - 10)))
                     If Me.mDebugMode Then Me.mLogger.Error(responseSTR)
                     Return responseSTR
 
