@@ -313,7 +313,7 @@ Public Class Connector
                 DeleteInstance(instanceInfo.Name)
 
                 'Create new instance
-                CreateInstance(instanceInfo.Name, "v11.0")
+                CreateInstance(instanceInfo.Name, SqlLocalDbApi.LatestVersion)
 
                 'Database files in specified location
                 Dim mdf As String = location.FullName + "\" + initialCatalog + ".mdf"
@@ -326,7 +326,7 @@ Public Class Connector
 
                 'Attach MDF to localdb instance
                 Dim connection = New SqlConnectionStringBuilder With {
-                        .DataSource = "localdb",
+                        .DataSource = "(localdb)\" + instanceInfo.Name,
                         .InitialCatalog = "master",
                         .IntegratedSecurity = True
                     }
@@ -337,8 +337,9 @@ Public Class Connector
                         ' Closing brackets are doubled so the name stays one bracketed identifier;
                         ' "a]b" becomes [a]]b].
                         command.CommandText = String.Format(
-                            "DROP DATABASE [{0}]", instanceInfo.Name.Replace("]", "]]")
+                            "IF DB_ID(@name) IS NOT NULL DROP DATABASE [{0}]", instanceInfo.Name.Replace("]", "]]")
                         )
+                        command.Parameters.AddWithValue("@name", instanceInfo.Name)
                         'Deattach database
                         command.ExecuteNonQuery()
 
@@ -355,7 +356,7 @@ Public Class Connector
             Else
                 ' When no instance matches, an instance with this fixed name is created instead
                 ' and no files are touched.
-                CreateInstance("MSSQLLocalDB", "v11.0")
+                CreateInstance("MSSQLLocalDB", SqlLocalDbApi.LatestVersion)
             End If
         Catch
             Throw

@@ -29,6 +29,13 @@ Namespace System.Data.SqlLocalDb
             End Get
         End Property
 
+        ''' <summary>The newest installed LocalDB version: none is installed.</summary>
+        Public Shared ReadOnly Property LatestVersion As String
+            Get
+                Throw New InvalidOperationException(NotInstalled)
+            End Get
+        End Property
+
         Public Shared ReadOnly Property DefaultInstanceName As String
             Get
                 Throw New InvalidOperationException(NotInstalled)
