@@ -280,7 +280,7 @@ Public Class SQLLanguage
             End While
 
             'löscht alle Fragezeichen
-            While s.IndexOf("?") > 0
+            While s.IndexOf("?") >= 0
                 s = s.Replace("?", "_")
             End While
             Return s
@@ -421,7 +421,7 @@ Public Class SQLLanguage
             _connection.Open()
 
             Using sqlComm As New SqlCommand("dbo.GetMsgByLngId_KeyId", _connection)
-                sqlComm.CommandType = CommandType.Text
+                sqlComm.CommandType = CommandType.StoredProcedure
                 sqlComm.Parameters.AddWithValue("@key", key)
                 sqlComm.Parameters.AddWithValue("@lng", lng)
 
@@ -475,7 +475,7 @@ Public Class SQLLanguage
                     ElseIf String.IsNullOrWhiteSpace(rightEle.KeyList(leftIndex).Key) Then
                         Dim GuidT As Guid = GetOldKeyId(leftEle.KeyList(leftIndex).Key)
                         If Guid.Empty = GuidT Then
-                            RET.KeyList.Add(rightEle.KeyList(leftIndex))
+                            RET.KeyList.Add(leftEle.KeyList(leftIndex))
                         Else
                             left2rightKeyLst.Add(GuidT)
                         End If
@@ -628,7 +628,7 @@ Public Class SQLLanguage
             _connection.Open()
 
             Using SqlComm As New SqlCommand("InsertOrGetKeyByPath", _connection)
-                SqlComm.CommandType = CommandType.Text
+                SqlComm.CommandType = CommandType.StoredProcedure
                 SqlComm.Parameters.AddWithValue("@key", key)
 
                 Dim Result As Object
@@ -653,7 +653,7 @@ Public Class SQLLanguage
             _connection.Open()
 
             Using SqlComm As New SqlCommand("InsertOrGetLanguageByMsg", _connection)
-                SqlComm.CommandType = CommandType.Text
+                SqlComm.CommandType = CommandType.StoredProcedure
                 SqlComm.Parameters.AddWithValue("@key", key)
 
                 Dim Result As Object
@@ -675,7 +675,7 @@ Public Class SQLLanguage
             _connection.Open()
 
             Using SqlComm As New SqlCommand("GetGuidByPath", _connection)
-                SqlComm.CommandType = CommandType.Text
+                SqlComm.CommandType = CommandType.StoredProcedure
                 SqlComm.Parameters.AddWithValue("@key", key)
 
                 Dim Result As Object
@@ -697,7 +697,7 @@ Public Class SQLLanguage
             _connection.Open()
 
             Using SqlComm As New SqlCommand("GetGuidByMsgLngId", _connection)
-                SqlComm.CommandType = CommandType.Text
+                SqlComm.CommandType = CommandType.StoredProcedure
                 SqlComm.Parameters.AddWithValue("@msg", msg)
                 SqlComm.Parameters.AddWithValue("@lng", lng)
 
@@ -723,7 +723,7 @@ Public Class SQLLanguage
             _connection.Open()
 
             Using SqlComm As New SqlCommand("GetGuidByL8gIdMsgLngId", _connection)
-                SqlComm.CommandType = CommandType.Text
+                SqlComm.CommandType = CommandType.StoredProcedure
                 SqlComm.Parameters.AddWithValue("@msg", msg)
                 SqlComm.Parameters.AddWithValue("@lng", Language)
 
@@ -749,7 +749,7 @@ Public Class SQLLanguage
             _connection.Open()
 
             Using SqlComm As New SqlCommand("InsertOrGetMsgL8GByMsg", _connection)
-                SqlComm.CommandType = CommandType.Text
+                SqlComm.CommandType = CommandType.StoredProcedure
                 SqlComm.Parameters.AddWithValue("@msg", msg)
                 SqlComm.Parameters.AddWithValue("@lng", lng)
 
@@ -775,7 +775,7 @@ Public Class SQLLanguage
             _connection.Open()
 
             Using SqlComm As New SqlCommand("GetJoinKey", _connection)
-                SqlComm.CommandType = CommandType.Text
+                SqlComm.CommandType = CommandType.StoredProcedure
                 SqlComm.Parameters.AddWithValue("@keyId", keyGuid)
                 SqlComm.Parameters.AddWithValue("@key", key)
 
@@ -797,7 +797,7 @@ Public Class SQLLanguage
         Try
             _connection.Open()
             Using SqlComm As New SqlCommand("GetJoinMsgByMsgLngGuid", _connection)
-                SqlComm.CommandType = CommandType.Text
+                SqlComm.CommandType = CommandType.StoredProcedure
                 SqlComm.Parameters.AddWithValue("@keyId", msgGuid)
                 SqlComm.Parameters.AddWithValue("@msg", msg)
 
@@ -820,7 +820,7 @@ Public Class SQLLanguage
             _connection.Open()
 
             Using SqlComm As New SqlCommand("joinLeft2RightJoinKey", _connection)
-                SqlComm.CommandType = CommandType.Text
+                SqlComm.CommandType = CommandType.StoredProcedure
                 SqlComm.Parameters.AddWithValue("@key", leftGuid)
                 SqlComm.Parameters.AddWithValue("@msg", rightGuid)
 
@@ -843,7 +843,7 @@ Public Class SQLLanguage
             _connection.Open()
 
             Using SqlComm As New SqlCommand("joinLeft2RightJoinMsg", _connection)
-                SqlComm.CommandType = CommandType.Text
+                SqlComm.CommandType = CommandType.StoredProcedure
                 SqlComm.Parameters.AddWithValue("@key", leftGuid)
                 SqlComm.Parameters.AddWithValue("@msg", rightGuid)
 
