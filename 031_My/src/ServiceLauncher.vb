@@ -124,7 +124,7 @@ Module ServiceLauncher
                 If Not _options.RunConfig Then
                     While Not _exitOnNextCheck
                         Threading.Thread.Sleep(100)
-                        _exitOnNextCheck = _options.RunConfig
+                        _exitOnNextCheck = _exitOnNextCheck OrElse _options.RunConfig
                     End While
                 End If
 
