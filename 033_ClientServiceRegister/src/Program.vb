@@ -31,7 +31,7 @@ Module Program
     Sub Main(ByVal args As String())
         Try
             _Options = New Options
-            CommandLine.Parser.Default.ParseArguments(args, _Options)
+            If Not CommandLine.Parser.Default.ParseArguments(args, _Options) Then Return
             _Port = GetPort()
             If _Port > 0 Then
                 Using _Client As New TCPIPConnector.Client
