@@ -96,6 +96,7 @@ Public Class Server
     <ComVisible(True)> _
     Public Sub Stopp() Implements Contracts.IServer.Stopp
         Me._Worker.CancelAsync()
+        If Me._Listener IsNot Nothing Then Me._Listener.Stop()
     End Sub
     ''' <summary>
     ''' Lauscht unter Port auf eingehendne Anfragen
@@ -148,13 +149,19 @@ Public Class Server
 
                 Me._Client.Close()
             End While
+        Catch ex As Exception When Me._Worker.CancellationPending
+            e.Cancel = True
         Catch ex As Exception
             WriteLog("Fehler beim bearbeiten des Anfragens: " & ex.Message)
             Throw
+        Finally
+            If Me._Client IsNot Nothing Then Me._Client.Close()
+            If Me._Listener IsNot Nothing Then Me._Listener.Stop()
         End Try
     End Sub
     Private Sub Worker_RunWorkerCompleted(ByVal sender As Object, ByVal e As EventArgs)
-
+        Dim args = TryCast(e, RunWorkerCompletedEventArgs)
+        If args IsNot Nothing AndAlso args.Error IsNot Nothing Then RaiseEvent CanceledByError(args.Error)
     End Sub
 #End Region
 
