@@ -69,8 +69,8 @@ Friend NotInheritable Class DelimitedList
     '' Sets the DelimiterChar
     '' </summary>
     Public Sub Append(ByVal value As String) Implements ITextBuffer.Append
-        '' we only replace if the parameter is empty
-        If String.IsNullOrEmpty(value) Then
+        '' we only replace if the parameter is not empty
+        If Not String.IsNullOrEmpty(value) Then
             Me.m_DelimiterChar = value
         End If
 
