@@ -304,6 +304,8 @@ Public Class GAEB90
 
          ' TMP zustand
          Temp_OZMask = String.Empty
+         Temp_OZMaskType = String.Empty
+         Temp_lastBevoWord = String.Empty
          ' OZ mask state from an earlier run must not reach ReadOZMask and ApplyOZMask in this
          ' pass.
          Temp_Index = 0
@@ -754,7 +756,7 @@ Public Class GAEB90
       Try
          ' The row is found by the parent's name, then the field by its own name. On a miss the
          ' method returns False and leaves the ByRef values untouched.
-         Dim i As Integer = _MaskGAEB90FieldsText(g_objdef, OZElem.Parent.Name.ToString, 1, -1)
+         Dim i As Integer = _MaskGAEB90FieldsText(g_objdef, OZElem.Parent.Name.ToString, 0, -1)
          If i = -1 Then
             Return False
          End If
@@ -1047,8 +1049,7 @@ Public Class GAEB90
             Dim sFormat As String = String.Empty
             ' Position and length are a 1-based column and a width: position 3 with length 9
             ' takes columns 3 to 11. Mid returns "" when the row is shorter than the position.
-            GetDBTextLength(child, sFormat, iLength, iPosition)
-            If iLength > 0 Then
+            If GetDBTextLength(child, sFormat, iLength, iPosition) AndAlso iLength > 0 Then
                ' sLine is ByRef, so the cleaned text also replaces the caller's row string.
                sLine = CleanXmlText(sLine)
                child.SetValue(Mid(sLine, iPosition, iLength))
@@ -1076,9 +1077,9 @@ Public Class GAEB90
             sb = New StringBuilder()
             For Each ch As Char In sText.ToCharArray()
                Select Case Asc(ch)
-                  ' Control characters 0-8, 11, 12 and 14-20 become spaces, while tab, LF and
+                  ' Control characters 0-8, 11, 12 and 14-31 become spaces, while tab, LF and
                   ' CR are kept.
-                  Case 0 To 8, 11, 12, 14 To 20
+                  Case 0 To 8, 11, 12, 14 To 31
                      sb.Append(" "c)
                   Case Else
                      sb.Append(ch)
@@ -1202,9 +1203,9 @@ Public Class GAEB90
                   End If
                Next
                newNode = parentNode
-               ' Adds CountOZLevels(sOZ) - levels new Bereich nodes. When that number is not
+               ' Adds CountOZLevels(sOZ) - idx + 1 new Bereich nodes. When that number is not
                ' positive, the Position goes straight under the node the climb reached.
-               For i = levels + 1 To CountOZLevels(sOZ)
+               For i = idx To CountOZLevels(sOZ)
                   newNode = MyBase.Structure.Catalog.GetTemplateObject("Bereich")
                   newNode.SetAttributeValue("ID", MyBase.Structure.NextID)
                   parentNode.Add(newNode)
