@@ -756,7 +756,7 @@ Friend NotInheritable Class GaebRuleProcessor
     ''' <summary>
     ''' Expands the first repeat marker that is followed only by digits into that many copies of the
     ''' character before the marker. With the marker at index 4 and the digits 3, the result is the
-    ''' first 2 characters followed by three copies of the character at index 3.
+    ''' first 3 characters followed by three copies of the character at index 3.
     ''' </summary>
     Public Function ExpandRepeat(ByRef value As String) As String
         Dim result As String
@@ -773,8 +773,8 @@ Friend NotInheritable Class GaebRuleProcessor
                 If Me.IsDigitsOnly(value.Substring(pos + 1)) Then
                     count = NumberParsing.ParseLong(count, value.Substring(pos + 1))
                     repeated = value.Substring(pos - 1, 1)
-                    If pos - 2 >= 0 Then
-                        expanded = Left(value, pos - 2)
+                    If pos - 1 >= 0 Then
+                        expanded = Left(value, pos - 1)
                     End If
                     ' A count too large for Integer throws, and the catch then returns the value
                     ' unchanged.
@@ -1035,13 +1035,13 @@ Friend NotInheritable Class GaebRuleProcessor
                     uLast = StringDecoder.Decode(-2040203067)
                 End If
 
-                ' Closing markup is written only when the KNr differs from both neighbours.
+                ' Closing markup is written on the last piece of a run of equal KNr.
                 If (element.KNr = kNrNext) Then
                     oNext = String.Empty
                     aoText = String.Empty
                 Else
 
-                    If (element.KNr = kNrBefore) Then
+                    If (element.KNr = kNrBefore AndAlso element.TextElement.Length = 0) Then
                         oNext = String.Empty
                         aoText = String.Empty
                     Else
