@@ -53,6 +53,8 @@ Public Class Rule
 
                 'leerer String, einfach eine ableitung
                 If sTerm = String.Empty Then
+                    _local = False
+                    _relativ = False
                     Exit Sub
                 End If
 
