@@ -327,7 +327,7 @@ Friend NotInheritable Class TmlImporter
                                             stackVorlageElementKnotenElement.Pop()
                                         Case "Versions"
                                             'Ende stack verwalten
-                                            While (getLongValue(gaebElement.Parent.Attribute(XName.Get("ID")).Value, 0) < stackVorlageElementKnotenElement.Peek.GetSecondValue)
+                                            While (getOponAttributeValue(gaebElement.Parent) < stackVorlageElementKnotenElement.Peek.GetSecondValue)
 
                                                 stackVorlageElementKnotenElement.Pop()
 
@@ -339,7 +339,7 @@ Friend NotInheritable Class TmlImporter
 
                                                 ' Kurz-LangText der Gruppe kann Einrückungsflag enthalten incl. TxtBlock.
                                                 'Daher o.k. so
-                                                While getLongValue(gaebElement.Parent.Attribute(XName.Get("ID")).Value, 0) < stackVorlageElementKnotenElement.Peek.GetSecondValue _
+                                                While getOponAttributeValue(gaebElement.Parent) < stackVorlageElementKnotenElement.Peek.GetSecondValue _
                                                            AndAlso stackVorlageElementKnotenElement.Peek.GetFirstElement.Name.ToString <> "Vorlage"
 
 
@@ -436,7 +436,7 @@ Friend NotInheritable Class TmlImporter
                                                 ' with code 4011 and the GAEB element's ID.
                                                 m_notifier.Error(4011,
                                                                  m_plugin.Core.MsgText(msgD, msgD, New Object() {aktRule.Term(aktRule.deep, 1)}),
-                                                                 gaebElement.Attribute(CType("ID", XName)).Value)
+                                                                 If(gaebElement.Attribute(CType("ID", XName)) Is Nothing, String.Empty, gaebElement.Attribute(CType("ID", XName)).Value))
 
 
                                                 M_Log.Debug(String.Format(msgD, aktRule.Term(aktRule.deep, 1)))
