@@ -41,6 +41,7 @@ Public Class Entities
             ' An empty root means partition names are used without a root prefix or separator.
             Me._rootPartition = String.Empty
         Catch
+            If Me._innerConnection IsNot Nothing Then Me._innerConnection.Close()
             Throw
         End Try
     End Sub
@@ -54,6 +55,7 @@ Public Class Entities
             Me._innerConnection.Close()
             Me._rootPartition = rootPartition
         Catch
+            If Me._innerConnection IsNot Nothing Then Me._innerConnection.Close()
             Throw
         End Try
     End Sub
@@ -81,6 +83,7 @@ Public Class Entities
             Me._innerConnection.Close()
             Me._rootPartition = rootPartition
         Catch
+            If Me._innerConnection IsNot Nothing Then Me._innerConnection.Close()
             Throw
         End Try
     End Sub
@@ -185,8 +188,10 @@ Public Class Entities
         Dim setting As Settings
 
         Try
+            Dim dp = BuildPartitionName(partition)
+
             Dim block = Me._innerContext.Settings.Where(Function(item) _
-                                                        item.Partition = String.Concat(_rootPartition, partitionSeparator, partition) _
+                                                        item.Partition = dp _
                                                         And item.Key = id)
 
             ' FirstOrDefault, unlike the other lookups, does not throw on duplicates; it
@@ -219,14 +224,16 @@ Public Class Entities
 
             settingList = Nothing
 
-            ' Recursive removes every row whose partition name begins with the built name.
-            ' With an empty root and an empty partition, that prefix is "", which matches
-            ' every row that has a partition name.
+            ' Recursive removes the rows of the built name itself and of every name that begins
+            ' with it plus the separator, so "App" does not take "App2". With an empty root and an
+            ' empty partition the prefix is "", which matches every row that has a partition name.
             If recursive Then
                 ' ToList loads the rows before any delete is queued. All deletes are then sent
                 ' in a single SubmitChanges.
+                Dim subPrefix = If(String.IsNullOrEmpty(partition), String.Empty, partition & partitionSeparator)
                 settingList = Me._innerContext.Settings.Where(Function(item) _
-                                                                   item.Partition.ToLower().StartsWith(partition.ToLower())).ToList()
+                                                                   item.Partition.ToLower() = partition.ToLower() _
+                                                                   OrElse item.Partition.ToLower().StartsWith(subPrefix.ToLower())).ToList()
             Else
                 settingList = Me._innerContext.Settings.Where(Function(item) _
                                                                       item.Partition.ToLower() = partition.ToLower()).ToList()
@@ -395,9 +402,10 @@ Public Class Entities
             Dim prefix = BuildPartitionName(partition)
 
             If recursive Then
+                Dim subPrefix = If(String.IsNullOrEmpty(prefix), String.Empty, prefix & partitionSeparator)
                 Return (From item In Me._innerContext.Settings
                         Select key = New With {.Partition = item.Partition, .Ident = item.Key}
-                        Where key.Partition.StartsWith(prefix.ToLower())).ToList()
+                        Where key.Partition.ToLower() = prefix.ToLower() OrElse key.Partition.StartsWith(subPrefix.ToLower())).ToList()
             Else
                 Return (From item In Me._innerContext.Settings
                         Select key = New With {.Partition = item.Partition, .Ident = item.Key}
@@ -473,7 +481,7 @@ Public Class Entities
                             ' k is an anonymous type reached through late binding. The member
                             ' names MainPartition, Key and Value must match those set in
                             ' GetPartitionsAsKeyValueList.
-                            If k.MainPartition.StartsWith(partition) Then
+                            If k.MainPartition.StartsWith(mPartition & partition) Then
                                 If Not value.ContainsKey(k.Key) Then
                                     value.Add(k.Key, Utility.Deserialize(CStr(k.Value)))
                                 End If
@@ -496,10 +504,11 @@ Public Class Entities
         Dim p As String
         Try
             p = BuildPartitionName(mainPartition)
+            Dim subPrefix = If(String.IsNullOrEmpty(p), String.Empty, p & partitionSeparator)
 
             Dim keyvalueList = From item In Me._innerContext.Settings
                Select key = New With {.Key = item.Key, .Value = item.Value, .MainPartition = item.Partition}
-               Where key.MainPartition.StartsWith(p.ToLower())
+               Where key.MainPartition.ToLower() = p.ToLower() OrElse key.MainPartition.StartsWith(subPrefix.ToLower())
 
             Return keyvalueList.ToList()
         Catch
@@ -523,9 +532,9 @@ Public Class Entities
                 If list.Count > 0 Then
 
                     For Each k In list
-                        ' When mainPartition is empty, String.Split has no non-empty separator
-                        ' and splits on white space instead.
-                        Dim r = k.MainPartition.ToString().Split(New String() {mainPartition}, StringSplitOptions.None)
+                        ' An empty main partition would make Split fall back to white space, so the
+                        ' whole name is then taken as the sub-partition.
+                        Dim r As String() = If(String.IsNullOrEmpty(mainPartition), New String() {String.Empty, CStr(k.MainPartition)}, k.MainPartition.ToString().Split(New String() {mainPartition}, StringSplitOptions.None))
                         If r IsNot Nothing Then
                             If r.Count > 1 Then
                                 ' Only the part after the first occurrence is kept. A name
