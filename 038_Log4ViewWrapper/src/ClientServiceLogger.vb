@@ -52,7 +52,9 @@ Public Class ClientServiceLogger
     ''' where a method calls it, so the exception and Format overloads go out without it.
     ''' </summary>
     Private Function FormatMessage(ByVal message As Object) As String
-        Return Format(_Number, _NumberFormat) & ": " & CStr(IIf(message Is Nothing, String.Empty, message.ToString()))
+        Dim text As String = String.Empty
+        If message IsNot Nothing Then text = message.ToString()
+        Return Format(_Number, _NumberFormat) & ": " & text
     End Function
 
     Public Sub Debug(ByVal message As Object) Implements log4net.ILog.Debug
