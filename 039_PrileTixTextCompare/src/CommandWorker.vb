@@ -85,15 +85,14 @@ Public Class CommandWorker
       ' that list sees it empty.
       template.PosFieldSettings.Clear()
       ' Needs m_WeigthSettings, which is assigned in Work_Compare before this is called. Any
-      ' exception here is caught below and makes the whole method return Nothing.
+      ' exception here is passed on to the caller.
       template.PosFieldSettings = m_WeigthSettings.LoadFieldSettings(template)
 
       Return template
 
     Catch
-      ' Every failure is swallowed. The caller then goes on with Nothing as the template instead
-      ' of getting an error.
-      Return Nothing
+      ' Every failure is passed on, so the caller gets the error instead of a missing template.
+      Throw
     End Try
     '' --- END of rewrite for WPF-Compare # issue 434
 
