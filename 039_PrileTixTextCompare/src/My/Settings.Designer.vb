@@ -46,6 +46,8 @@ Namespace My
   End Class
 End Namespace
 
+Namespace My
+
 <Global.Microsoft.VisualBasic.HideModuleNameAttribute(), _
  Global.System.Diagnostics.DebuggerNonUserCodeAttribute()> _
 Friend Module AppSettingsAccessor
@@ -56,3 +58,4 @@ Friend Module AppSettingsAccessor
     End Get
   End Property
 End Module
+End Namespace
