@@ -64,7 +64,7 @@ Public Class ProtocolView
 
             ' Each message level is given the bitmap and caption used for its rows.
             Me.m_protocolView.SetStatusInfo(IMessage.MessageLevel.Info, Resources2.GetBitmap5(), "Info")
-            Me.m_protocolView.SetStatusInfo(IMessage.MessageLevel.Info, Resources2.GetBitmap2(), "Warning")
+            Me.m_protocolView.SetStatusInfo(IMessage.MessageLevel.Warning, Resources2.GetBitmap2(), "Warning")
             Me.m_protocolView.SetStatusInfo(IMessage.MessageLevel.Use_Case, Resources2.GetBitmap1(), "UseCase")
             Me.m_protocolView.SetStatusInfo(IMessage.MessageLevel.Debug, Resources2.GetBitmap4(), "Debugging")
             Me.m_protocolView.SetStatusInfo(IMessage.MessageLevel.Error, Resources2.GetBitmap3(), "Error")
