@@ -219,7 +219,7 @@ Public Class Settings
         Try
             If (Me._plugin IsNot Nothing) Then
                 ' Only called when a plugin exists.
-                Msg = Me._plugin.MsgText(Me.Name, funcname, Msg, args.ToString)
+                Msg = Me._plugin.MsgText(Me.Name, funcname, Msg, args)
             End If
         Catch ex As Exception
             ' Logged, not rethrown, so a failed lookup never breaks building the defaults.
@@ -706,6 +706,7 @@ Public Class Settings
             ' Set after Initialize so that the copy points at the same template name as the
             ' source.
             Me._Templates.CurrentTemplateName = String.Copy(OldSettings.Templates.CurrentTemplateName)
+            Me._templateName = OldSettings.TemplateName
 
             'TreeNodeSettings
             _TreeNodeSettings = New List(Of ITreeNodeSetting)
@@ -1630,6 +1631,32 @@ Public Class Settings
             settingsStore.ClearAll(Me.partName, True)
             ' Debug.Print compiles only into debug builds.
             Debug.Print(settingsStore.KeyList(Me.partName, True).Count.ToString())
+            ' The fields return to their initial values, so the reload falls back to them.
+            _autoCompare = True
+            _saveCurrentSettings = True
+            _ozFormatLength = 11
+            _showStatistic = True
+            _showDiffItems = False
+            _filterIndex = 0
+            _navDiffItems = True
+            _font = New System.Drawing.Font("Courier New", 10)
+            _fontColor = System.Drawing.Color.Black
+            _backGroundColor = System.Drawing.Color.Yellow
+            _treeBackColor = System.Drawing.Color.White
+            _treeFont = New System.Drawing.Font("Courier New", 10)
+            _treeFontColor = System.Drawing.Color.Black
+            _selNodeForeColor = System.Drawing.Color.Black
+            _selNodeBackColor = System.Drawing.Color.DarkGray
+            _plainText = True
+            _wordWrap = False
+            _speed = 500
+            _startDiaShow = True
+            _textSyncScroll = True
+            _modus = ISettings.enMode.CurrentUnit
+            _showProtocol = True
+            _protocolRegion = ISettings.enRegion.DefaultRegion
+            _overWriteProtocol = True
+            _columnInfo = String.Empty
             ' The in-memory templates, tree layout and unit replacements are replaced by the
             ' reload.
             Me.Initialisation()
