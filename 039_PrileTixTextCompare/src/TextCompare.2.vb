@@ -247,7 +247,7 @@ Partial Public Class TextCompare
                 End If
             Else
                 ShowDialogMessage(StringDecoder.GetString(-41253363), PrileTix.Contracts.INotifier.TaskDialogButtons.OK, PrileTix.Contracts.INotifier.TaskDialogIcons.Error)
-                Log.DebugFormat(StringDecoder.GetString(-41253182), CInt(importObject.Buffer.LoadFromFile(filename)).ToString())
+                Log.DebugFormat(StringDecoder.GetString(-41253182), CInt(resImport).ToString())
                 Return Nothing
             End If
         Catch ex As Exception
