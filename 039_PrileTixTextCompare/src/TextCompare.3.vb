@@ -145,10 +145,10 @@ Partial Public Class TextCompare
                     LastIndex = CInt(b(1))
                     NewWorkSpaceName = "Workspace_" + (LastIndex + 1).ToString
 
-                    If CompareUnits.ContainsKey(NewWorkSpaceName) Then
-                        NewWorkSpaceName = GenerateUniqueUnitKey(NewWorkSpaceName, CompareUnits)
-
-                    End If
+                    While CompareUnits.ContainsKey(NewWorkSpaceName)
+                        LastIndex += 1
+                        NewWorkSpaceName = "Workspace_" + (LastIndex + 1).ToString
+                    End While
                 End If
 
             End If
@@ -186,9 +186,10 @@ Partial Public Class TextCompare
                     LastIndex = CInt(b(2))
                     NewWorkSpaceName = String.Concat(Name, "_Workspace_", (LastIndex + 1).ToString)
 
-                    If WorkSpaces.ContainsKey(NewWorkSpaceName) Then
-                        NewWorkSpaceName = GenerateUniqueUnitKey(NewWorkSpaceName, WorkSpaces)
-                    End If
+                    While WorkSpaces.ContainsKey(NewWorkSpaceName)
+                        LastIndex += 1
+                        NewWorkSpaceName = String.Concat(Name, "_Workspace_", (LastIndex + 1).ToString)
+                    End While
                 End If
             End If
 
