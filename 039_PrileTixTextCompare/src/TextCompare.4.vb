@@ -50,7 +50,7 @@ Partial Public Class TextCompare
                                 ' because its tab name and settings are read from
                                 ' RetrieveWorkSpace(). SetWorkSpace(Nothing) further down must
                                 ' stay after this call.
-                                If _protocolView IsNot Nothing AndAlso RetrieveWorkSpace().ProtocolView IsNot Nothing Then
+                                If _protocolView IsNot Nothing AndAlso HasWorkSpace() AndAlso RetrieveWorkSpace().ProtocolView IsNot Nothing Then
                                     CloseProtocolView(sender.Name & "_" & RetrieveWorkSpace().ProtocolView.Name, RetrieveWorkSpace().CompareUnit.Settings)
                                 End If
 
@@ -77,10 +77,10 @@ Partial Public Class TextCompare
                     End Select
                 End If
 
-                ' Before the templates page opens, the protocol is hidden. The grid's column
-                ' layout is kept in CurrentSettings only while a workspace exists.
+                ' Before the templates page opens, the protocol is hidden and the grid's column
+                ' layout kept in CurrentSettings; without a workspace nothing changes.
                 If tabPage.Contains("TabPageTemplates") Then
-                    If _protocolView IsNot Nothing AndAlso RetrieveWorkSpace().ProtocolView IsNot Nothing Then
+                    If _protocolView IsNot Nothing AndAlso HasWorkSpace() AndAlso RetrieveWorkSpace().ProtocolView IsNot Nothing Then
                         If HasWorkSpace() Then
                             CurrentSettings.ColumnInfo = RetrieveWorkSpace().ProtocolView.View.ColumnInfo
                         End If
