@@ -144,9 +144,11 @@ Partial Public Class TextCompare
                 Case ISettings.enSynchronize.LongText
                     result = CompareLists(comparedList, template, leftList, rightList)
                 Case ISettings.enSynchronize.Manual
-                    ' Manual synchronization passes only the first node of each list, so both
-                    ' lists need at least one node here.
-                    result = SyncManualCompare(comparedList, template, leftList(0), rightList(0), result)
+                    ' Manual synchronization passes only the first node of each list, so it
+                    ' runs only when both lists have at least one node.
+                    If leftList IsNot Nothing AndAlso leftList.Count > 0 AndAlso rightList IsNot Nothing AndAlso rightList.Count > 0 Then
+                        result = SyncManualCompare(comparedList, template, leftList(0), rightList(0), result)
+                    End If
                 ' An unknown synchronization mode returns 0 and skips the timing log.
                 Case Else
                     Log.Warn(StringDecoder.GetString(-41238599))
@@ -355,6 +357,13 @@ Partial Public Class TextCompare
                 End If
                 Return
             End If
+            ' A view is created only when none is passed in; its selection event is then
+            ' wired to SelectMessagePosition, and the current workspace keeps it.
+            If view Is Nothing Then
+                view = New ProtocolView(Factory, settings.ColumnInfo)
+                AddHandler view.View.AfterSelectedItemChanged, AddressOf SelectMessagePosition
+                If HasWorkSpace() AndAlso RetrieveWorkSpace().ProtocolView Is Nothing Then RetrieveWorkSpace().ProtocolView = view
+            End If
             Dim region As IPlugin.UIRegion
             Dim tabPage As UIControl = Nothing
             Dim key As String = StringDecoder.GetString(-41240232)
@@ -375,12 +384,6 @@ Partial Public Class TextCompare
             End If
             If tabPage IsNot Nothing Then
                 SelectTabPage(tabPage)
-            End If
-            ' A view is created only when none is passed in, and its selection event is then
-            ' wired to SelectMessagePosition.
-            If view Is Nothing Then
-                view = New ProtocolView(Factory, settings.ColumnInfo)
-                AddHandler view.View.AfterSelectedItemChanged, AddressOf SelectMessagePosition
             End If
             view.ShowProtocol(protocol, _uiStyle, New Object() {BackColor}, reload, settings.ColumnInfo, settings.ShowDiffItems)
         Catch ex As Exception
@@ -456,6 +459,9 @@ Partial Public Class TextCompare
             End If
             ' When no template name matches, the current template is returned instead of
             ' Nothing, so callers always get a template back from a populated settings object.
+            If settings Is Nothing OrElse settings.Templates Is Nothing Then
+                Return Nothing
+            End If
             Return settings.Templates.CurrentTemplate()
         Catch ex As Exception
             Throw
