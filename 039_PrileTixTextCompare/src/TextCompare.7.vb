@@ -36,7 +36,7 @@ Partial Public Class TextCompare
             Dim watch As Stopwatch = Stopwatch.StartNew()
 
             ' Each stage receives the running total and returns it. A cancelled or empty stage
-            ' returns 0, which then becomes the value carried into the next stage.
+            ' returns 0. The second and third stages keep the running total through their ByRef argument.
             result = CompareBestMatch(comparedList, template, sortedLeft, sortedRight, result)
 
             watch.Stop()
@@ -69,7 +69,7 @@ Partial Public Class TextCompare
 
             watch.Restart()
 
-            result = ComparePairwise(comparedList, template, sortedLeftHasNoOrderNumber, sortedNewRightHasNoOrderNumber, result)
+            ComparePairwise(comparedList, template, sortedLeftHasNoOrderNumber, sortedNewRightHasNoOrderNumber, result)
 
             watch.Stop()
             Log.DebugFormat("Matching ohne Ordnungszahl und mit Kurztext dauerte {0}ms.", watch.ElapsedMilliseconds.ToString)
@@ -92,15 +92,14 @@ Partial Public Class TextCompare
             LeftValues = (From x In fetchedRightOrderNumberList Where RightValues.Contains(x) Select x).ToList
 
             Dim sortedLeftHasNoShortTextButOrderNumber As IList(Of UIControls.Contracts.IListNode)
-            ' Filtered only by order number, so a node that has a DiffFieldList but whose
-            ' order number is in LeftValues is also taken.
-            sortedLeftHasNoShortTextButOrderNumber = (From x In sortedLeftFinishWithOrderNumber Where LeftValues.Contains(CType(x, ITextDiffNode).OrderNumber) Select x Order By CType(x, ITextDiffNode).Position).ToList
+            ' Filtered by order number, taking only nodes whose DiffFieldList is Nothing.
+            sortedLeftHasNoShortTextButOrderNumber = (From x In sortedLeftFinishWithOrderNumber Where CType(x, ITextDiffNode).DiffFieldList Is Nothing AndAlso LeftValues.Contains(CType(x, ITextDiffNode).OrderNumber) Select x Order By CType(x, ITextDiffNode).Position).ToList
             Dim sortedRightHasOrderNumber As IList(Of UIControls.Contracts.IListNode)
-            sortedRightHasOrderNumber = (From x In sortedRightFinishWithOrderNumber Where LeftValues.Contains(CType(x, ITextDiffNode).OrderNumber) Select x Order By CType(x, ITextDiffNode).Position).ToList
+            sortedRightHasOrderNumber = (From x In sortedRightFinishWithOrderNumber Where CType(x, ITextDiffNode).DiffFieldList Is Nothing AndAlso LeftValues.Contains(CType(x, ITextDiffNode).OrderNumber) Select x Order By CType(x, ITextDiffNode).Position).ToList
 
             watch.Restart()
 
-            result = ComparePairwise(comparedList, template, sortedLeftHasNoShortTextButOrderNumber, sortedRightHasOrderNumber, result)
+            ComparePairwise(comparedList, template, sortedLeftHasNoShortTextButOrderNumber, sortedRightHasOrderNumber, result)
 
             watch.Stop()
             Log.DebugFormat("Matching ohne Kurztext und mit Ordnungszahl dauerte {0}ms.", watch.ElapsedMilliseconds.ToString)
@@ -325,7 +324,6 @@ Partial Public Class TextCompare
                                 If Not actBestCompare Is Nothing Then
 
                                     If result > actBestCompare.Conformity Then
-                                        comparedList.Remove(actBestCompare)
                                         zzBestCompare = GetBetterCompare(zzBestCompare, actCompare)
                                     End If
                                 End If
@@ -341,7 +339,11 @@ Partial Public Class TextCompare
                             If zzBestCompare.IdLeft > 0 AndAlso zzBestCompare.IdRight > 0 AndAlso zzBestCompare.Conformity > 0 Then
                                 total += zzBestCompare.Conformity
                             End If
-                            If zzBestCompare.IdLeft > 0 AndAlso zzBestCompare.IdRight > 0 Then comparedList.Add(zzBestCompare)
+                            If zzBestCompare.IdLeft > 0 AndAlso zzBestCompare.IdRight > 0 Then
+                                actBestCompare = GetComparedPos(comparedList, zzBestCompare.IdRight, PrileTix.Compare.Contracts.ISettings.enDirection.Right)
+                                If Not actBestCompare Is Nothing Then comparedList.Remove(actBestCompare)
+                                comparedList.Add(zzBestCompare)
+                            End If
                         End If
 
                         SuccProgress(Me, mustExit)
