@@ -392,13 +392,12 @@ Public Class GAEBXML
         Dim mySec As ISecurity = SecureAssemblyLoader.ResolveService(Of ISecurity)(_Log, StringTable.GetString(-1602950528), New Object() {})
         Dim securedFile As ICommon.ISecuredFile = New Common.cSecuredFile()
         Dim fileContent As String = securedFile.ReadFile(mySec, path)
-        Using FileStream As New MemoryStream
+        Dim FileStream As New MemoryStream
             Dim streamWriter = New StreamWriter(FileStream)
             streamWriter.Write(fileContent)
             streamWriter.Flush()
             FileStream.Position = 0
-            Return XmlReader.Create(FileStream)
-        End Using
+            Return XmlReader.Create(FileStream, New XmlReaderSettings With {.CloseInput = True})
     End Function
 
     ''' <summary>
@@ -447,12 +446,12 @@ Public Class GAEBXML
 
             Dim aStream As New MemoryStream
             streamWriter = New StreamWriter(aStream)
-            streamWriter.Write(path)
+            streamWriter.Write(File.ReadAllText(path))
             streamWriter.Flush()
             aStream.Position = 0
 
             streamWriter.Close()
-            Return aStream
+            Return New MemoryStream(aStream.ToArray())
 
         Catch ex As Exception
 
