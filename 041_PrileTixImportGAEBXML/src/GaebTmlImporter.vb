@@ -101,6 +101,7 @@ Friend NotInheritable Class GaebTmlImporter
 
       'Eventhandler für ProgressKnopf
       Me._Step = 0
+      Me._siegerfunkton = False
       Dim xsltTrans As ICommon.IStylesheet = Me._Common.Stylesheet
       ' The handler is attached only around the transform. Removing it stops later reports from
       ' this stylesheet from advancing _Step.
@@ -148,6 +149,7 @@ Friend NotInheritable Class GaebTmlImporter
       ' Any exception becomes Fehler. The Finally block still closes the progress bar on every
       ' exit path, including the early returns.
       _Log.Warn(ex)
+      Me._TMLResult = Nothing
       Return IImportObject.MakeTMLResults.Fehler
     Finally
       'cancel and close the progress-bar
