@@ -51,7 +51,7 @@ Friend NotInheritable Class GaebXmlTransformer
 			_notifier = New MessageNotifier(_plugin, _importProtocol)
 
 		Catch ex As Exception
-			log.DebugFormat("LE_Processor create failed: {0}", ex.Message)
+			log.Error(String.Format("LE_Processor create failed: {0}", ex.Message), ex)
 		End Try
 	End Sub
 #End Region
@@ -159,22 +159,6 @@ Friend NotInheritable Class GaebXmlTransformer
 
 									Select Case strElementName
 
-										Case "orderno"
-											trgWriter.WriteString("0")
-											Exit Select
-
-										Case "pos"
-											trgWriter.WriteString("0")
-											Exit Select
-
-										Case "description"
-											trgWriter.WriteString("0815")
-											Exit Select
-
-										Case "noskonto"
-											trgWriter.WriteString("0.00")
-											Exit Select
-
 										Case "description", _
 											"treatmentoptions", _
 											"shorttext", _
@@ -199,7 +183,10 @@ Friend NotInheritable Class GaebXmlTransformer
 												' not also written inside the text block.
 												If output.Contains("qty") Then
 													For Each slquantity As XElement In xTML.Descendants(_ns + "qty")
-														lstRTFElement.Add(QUAddEmptyQt(slquantity))
+														Dim qtElement As XElement = QUAddEmptyQt(slquantity)
+														If qtElement IsNot Nothing Then
+															lstRTFElement.Add(qtElement)
+														End If
 													Next
 													xTML.Descendants(_ns + "qty").Remove()
 												End If
@@ -400,6 +387,9 @@ Friend NotInheritable Class GaebXmlTransformer
 										Case "buyercostcenter"
 
 											DirectCast(_plugin, PrileTix.Contracts.INotifier).SuccProgress(_plugin, cancel)
+											If cancel Then
+												Return New TMLOutputStream()
+											End If
 											' The CtlgAssign, short text and long text last seen
 											' are kept only to identify the position in the import
 											' log when a converted text is missing.
@@ -533,6 +523,7 @@ Friend NotInheritable Class GaebXmlTransformer
 
 					Catch
 						SetTMLProgressChanged(xmlTML, newOutput, "Fehler beim Encoding > TML Output unvollständig.")
+						Throw
 					Finally
 						newOutput.Flush()
 						newOutput.Close()
@@ -692,7 +683,7 @@ Friend NotInheritable Class GaebXmlTransformer
 				shorttext = Nothing
 				laxtext = Nothing
 
-				Dim actName As String = "leertext"
+				Dim actName As String = "<leertext />"
 
 				emptyelem = (From sub_el As XElement In elem.Descendants()
 							Where sub_el.Name.LocalName = StringTable.GetString(-1602951513)).FirstOrDefault()
