@@ -68,7 +68,7 @@ Public Class TMLOutputStream
                 MemoryStream.CopyTo(fs)
             End Using
         Catch ex As Exception
-
+            Throw
         End Try
     End Sub
 
