@@ -38,9 +38,10 @@ Public Class TextBuilderRTF
       If ProcessState = State.commitNotCalled Then
         Commit()
       End If
-      SelectNextBlock()
+      Dim hasBlock As Boolean = SelectNextBlock()
       Select Case ProcessState
         Case State.commitOK
+          If Not hasBlock Then Return String.Empty
           Return RemoveCrLf(RTB.SelectedRtf)
         Case State.commitError
           Return SelectedText
