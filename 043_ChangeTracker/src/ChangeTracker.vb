@@ -78,6 +78,10 @@ Public Class ChangeTracker
     ''' <param name="PropertyValue">The original value of the tracked property.</param>
     Friend Sub RecordChange(ByVal PropertyName As String, ByVal PropertyValue As Object)
         Try
+            ' Entries after the current index can no longer be redone once a new change is recorded.
+            Do While Me._changeBuffer.Count - 1 > Me._currentIndex
+                Me._changeBuffer.RemoveAt(Me._changeBuffer.Count - 1)
+            Loop
             Me._changeBuffer.Add(New KeyValuePair(Of String, Object)(PropertyName, PropertyValue))
             ' The index moves forward by one with each recorded change.
             Me._currentIndex += 1
@@ -239,6 +243,7 @@ Public Class ChangeTracker
                     Int32.TryParse(sIsList(1), i)
                     ' A negative position changes nothing, but the index is still moved back.
                     If i >= 0 Then
+                        Me._changeBuffer(Me._currentIndex) = New KeyValuePair(Of String, Object)(sKey, PropertyAccessor.GetPropertyValue(listTracker(i), sIsList(2)))
                         PropertyAccessor.SetPropertyValue(listTracker(i), sIsList(2), oVal)
                     End If
                 End If
@@ -250,6 +255,8 @@ Public Class ChangeTracker
             End If
         Catch
             Throw
+        Finally
+            Me._isUndoing = False
         End Try
 
     End Function
@@ -274,7 +281,18 @@ Public Class ChangeTracker
                 Me._isUndoing = True
                 Dim sKey As String = _changeBuffer(_currentIndex + 1).Key
                 Dim oVal As Object = _changeBuffer(_currentIndex + 1).Value
-                PropertyAccessor.SetPropertyValue(Me.sender, sKey, oVal)
+                If InStr(sKey, PropertyAccessor.SplitToken) = 0 Then
+                    PropertyAccessor.SetPropertyValue(Me.sender, sKey, oVal)
+                Else
+                    ' Property is a complex type IList(Of T). Locate the indexes and redo
+                    Dim sIsList() As String = sKey.Split("."c)
+                    Dim listTracker As IList = CType(Me._trackingLists(sIsList(0)), IList)
+                    Dim i As Integer = -1
+                    Int32.TryParse(sIsList(1), i)
+                    If i >= 0 Then
+                        PropertyAccessor.SetPropertyValue(listTracker(i), sIsList(2), oVal)
+                    End If
+                End If
                 Me._currentIndex += 1
                 Me._isUndoing = False
                 Return True
@@ -283,6 +301,8 @@ Public Class ChangeTracker
             End If
         Catch
             Throw
+        Finally
+            Me._isUndoing = False
         End Try
     End Function
 
@@ -306,6 +326,7 @@ Public Class ChangeTracker
             'Rollback Property Changes
             Dim item As KeyValuePair(Of String, Object)
             For Each item In Me._changeBuffer
+                If InStr(item.Key, PropertyAccessor.SplitToken) <> 0 Then Continue For
                 'rollback
                 Dim oOrig As Object = Me._origValues(item.Key)
                 Dim oCur As Object = PropertyAccessor.GetPropertyValue(Me.sender, item.Key)
@@ -321,6 +342,8 @@ Public Class ChangeTracker
             Me._isUndoing = False
         Catch
             Throw
+        Finally
+            Me._isUndoing = False
         End Try
 
     End Sub
@@ -399,6 +422,7 @@ Public Class ChangeTracker
         ' it will throw.
         If Not Me.disposedValue Then
             If disposing Then
+                RemoveHandler sender.PropertyChanging, AddressOf sender_PropertyChanging
                 Me._changeBuffer.Clear()
                 Me._changeBuffer = Nothing
             End If

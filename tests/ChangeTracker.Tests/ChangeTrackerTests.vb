@@ -51,4 +51,17 @@ Public Class ChangeTrackerTests
         Assert.Equal("y", o.Name)
     End Sub
 
+    <Fact>
+    Public Sub AChangeAfterAnUndoIsUndoneToTheValueBeforeIt()
+        Dim o As New Tracked
+        Dim t As IChangeTracker = New Global.ChangeTracker.ChangeTracker(o)
+        t.BeginEdit()
+        o.Name = "b"
+        o.Name = "c"
+        Assert.True(t.Undo())
+        o.Name = "d"
+        Assert.True(t.Undo())
+        Assert.Equal("b", o.Name)
+    End Sub
+
 End Class
