@@ -68,6 +68,7 @@ Public Class TrackingList(Of T)
             AddHandler DirectCast(e.NewItems(0), INotifyPropertyChanging).PropertyChanging, AddressOf Me.Track
             AddHandler DirectCast(e.NewItems(0), INotifyPropertyChanged).PropertyChanged, AddressOf Me.Track
         End If
+        MyBase.OnCollectionChanged(e)
     End Sub
 
     ''' <summary>
@@ -76,6 +77,10 @@ Public Class TrackingList(Of T)
     ''' </summary>
     Protected Overrides Sub ClearItems()
         Untrack(DirectCast(Me, Collections.IList))
+        For Each listItem In Items
+            RemoveHandler DirectCast(listItem, INotifyPropertyChanging).PropertyChanging, AddressOf Me.Track
+            RemoveHandler DirectCast(listItem, INotifyPropertyChanged).PropertyChanged, AddressOf Me.Track
+        Next
         MyBase.ClearItems()
     End Sub
 
@@ -96,7 +101,7 @@ Public Class TrackingList(Of T)
     ''' <summary>
     ''' Runs before the setter assigns, so the value read is the one being replaced. The first index
     ''' whose element has the same hash code is used. With T named Order, index 3 and property
-    ''' Total, the key is "Order-3-Total".
+    ''' Total, the key is "Order.3.Total".
     ''' </summary>
     Private Sub Track(e As Object, propEvent As PropertyChangingEventArgs)
         Try
@@ -104,7 +109,7 @@ Public Class TrackingList(Of T)
             For index = 0 To Items.Count - 1
                 If item.GetHashCode = Items(index).GetHashCode Then
                     Dim value = PropertyAccessor.GetProperty(e, propEvent.PropertyName)
-                    Dim key = String.Concat(GetType(T).Name, "-", index.ToString, "-", propEvent.PropertyName)
+                    Dim key = String.Concat(GetType(T).Name, PropertyAccessor.SplitToken, index.ToString, PropertyAccessor.SplitToken, propEvent.PropertyName)
                     _ChangeTracker.RecordChange(key, value)
                     Exit Sub
                 End If
