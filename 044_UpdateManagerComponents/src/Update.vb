@@ -53,8 +53,8 @@ Public Class Update
     ''' </summary>
     Public ReadOnly Property Address() As String
         Get
-            ' The first child node as XML, so an element child returns its markup.
-            Dim uri As String = _Item.FirstNode.ToString()
+            ' A text child returns its unescaped value; an element child returns its markup.
+            Dim uri As String = If(TypeOf _Item.FirstNode Is XText, DirectCast(_Item.FirstNode, XText).Value, _Item.FirstNode.ToString())
 
             Return uri
         End Get

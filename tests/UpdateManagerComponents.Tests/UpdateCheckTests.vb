@@ -44,6 +44,12 @@ Public Class UpdateCheckTests
     End Sub
 
     <Fact>
+    Public Sub UpdateAddressIsTheUnescapedText()
+        Dim item As New Update(XElement.Parse("<update version=""1.1.0.0"" release=""true"">http://127.0.0.1/get?f=setup&amp;v=1.1<changes>fixes</changes></update>"))
+        Assert.Equal("http://127.0.0.1/get?f=setup&v=1.1", item.Address)
+    End Sub
+
+    <Fact>
     Public Sub CommandRefusesAMissingUpdater()
         Assert.Throws(Of ArgumentException)(Function() New CommandBuilder(Product, New Version(1, 0), New Uri("http://127.0.0.1/"), True, Updater & ".missing"))
     End Sub
