@@ -22,11 +22,14 @@ Public Class UpdateWorker
             updaterInfo.WindowStyle = ProcessWindowStyle.Normal
 
             updater = Process.Start(updaterInfo)
-            ' Blocks the caller until the installer exits, then returns its exit code
-            ' unchanged.
-            updater.WaitForExit()
+            Using updater
+                updater.StandardOutput.ReadToEnd()
+                ' Blocks the caller until the installer exits, then returns its exit code
+                ' unchanged.
+                updater.WaitForExit()
 
-            Return updater.ExitCode
+                Return updater.ExitCode
+            End Using
 
         Catch exc As Exception
 
