@@ -29,11 +29,10 @@ Public Class Components
     Public ReadOnly Property ServiceWorkers() As IDictionary(Of String, IServiceWorker)
         Get
             Try
-                ' Built only on the first read. The dictionary is assigned before the loop, so if
-                ' a resolve fails, the partly filled one stays cached and later reads return it
-                ' without retrying.
+                ' Built on the first read. The dictionary is cached only after the loop completes,
+                ' so if a resolve fails, nothing is cached and the next read tries again.
                 If _serviceWorkers Is Nothing Then
-                    _serviceWorkers = New Dictionary(Of String, IServiceWorker)
+                    Dim workers As New Dictionary(Of String, IServiceWorker)
                     For Each e As Object In _configReader.GetSection("serviceWorkers")
                         If e.[GetType]().Name = "XmlElement" Then
                             Dim xmlEl As XmlElement = DirectCast(e, XmlElement)
@@ -43,10 +42,11 @@ Public Class Components
                                 ' A repeated enabled name makes Add throw, which is logged and
                                 ' rethrown. The state must match "enabled" exactly, including
                                 ' case.
-                                _serviceWorkers.Add(name, _factory.Resolve(Of IServiceWorker)(name, Nothing))
+                                workers.Add(name, _factory.Resolve(Of IServiceWorker)(name, Nothing))
                             End If
                         End If
                     Next
+                    _serviceWorkers = workers
                 End If
             Catch ex As Exception
                 _log.Error(ex.Message, ex)
