@@ -38,8 +38,8 @@ Public Class Core
     Private _portFinder As ClientService.Contracts.ISettings.PortFinder = Nothing
 
     ''' <summary>
-    ''' On a duplicate ID, Add throws in InitializeThread and the catch there removes the entry
-    ''' already stored under that ID, so neither worker stays registered.
+    ''' On a duplicate ID, Add throws in InitializeThread and the later worker is dropped, while the
+    ''' entry already stored under that ID stays registered.
     ''' </summary>
     Private _services As IDictionary(Of Integer, IServiceWorker) = New Dictionary(Of Integer, IServiceWorker)
     Private _commonDir As DirectoryInfo = Nothing
@@ -437,10 +437,9 @@ Public Class Core
                     Dim WorkerID As Integer = CInt(xelFirst.Attribute(XML_NODE_WORKERID))
                     Dim filename As String = SetupFile.Directory.FullName & "\" & CStr(xelFirst.Attribute(XML_NODE_DLLFILE))
 
-                    ' GetVersionInfo runs before the File.Exists check below and throws
-                    ' FileNotFoundException for a missing DLL, which ends the scan through the
-                    ' outer catch.
-                    Dim fviFile As FileVersionInfo = FileVersionInfo.GetVersionInfo(filename)
+                    ' Version info is read only for a DLL that exists. A missing DLL is handled
+                    ' by the File.Exists check below.
+                    Dim fviFile As FileVersionInfo = If(File.Exists(filename), FileVersionInfo.GetVersionInfo(filename), Nothing)
 
                     Dim NS As String = xelFirst.Attribute(XML_NODE_NAMESPACE)
                     Dim CS As String = xelFirst.Attribute(XML_NODE_CLASS)
@@ -468,7 +467,7 @@ Public Class Core
                                 Catch ex As Exception
                                     _log.Warn("Service: " & CS & "_" & ex.StackTrace.ToString())
                                     ImpC = False
-                                    _services.Remove(WorkerID)
+                                    If _services.ContainsKey(WorkerID) AndAlso _services(WorkerID) Is Worker Then _services.Remove(WorkerID)
                                     _log.Warn("Service: " & CS & " wird nicht verwendet!")
                                     Continue For
                                 End Try
@@ -476,7 +475,7 @@ Public Class Core
                             Catch ex As Exception
                                 _log.Warn("Service: " & CS & "_" & ex.StackTrace.ToString())
                                 ImpC = False
-                                _services.Remove(WorkerID)
+                                If _services.ContainsKey(WorkerID) AndAlso _services(WorkerID) Is Worker Then _services.Remove(WorkerID)
                                 _log.Warn("Service: " & CS & " wird nicht verwendet!")
                                 Continue For
                             End Try
@@ -529,6 +528,7 @@ Public Class Core
             Next
         Catch ex As Exception
             _log.Error(ex.Message)
+            hasError = True
         End Try
     End Sub
 
@@ -720,7 +720,7 @@ Public Class Core
                 If clientFile.Exists Then
                     Dim ServerReply As String = LoadClientInstanceMessage(vtcpclient, clientFile.FullName)
 
-                    If ServerReply.Substring(0, 4) = "Cannot" Then
+                    If ServerReply IsNot Nothing AndAlso ServerReply.StartsWith("Cannot", StringComparison.Ordinal) Then
 
                     End If
 
@@ -797,6 +797,12 @@ Public Class Core
 #Region "IDisposable Support"
     Protected Overridable Sub Dispose(ByVal disposing As Boolean)
         If Not Me.disposed Then
+            If disposing AndAlso _server IsNot Nothing Then
+                RemoveHandler _server.RecievedMessage, AddressOf OwServer_RecievedMobileMessage
+                RemoveHandler _server.CanceledByError, AddressOf _server_CanceledByError
+                Dim serverDisposable As IDisposable = TryCast(_server, IDisposable)
+                If serverDisposable IsNot Nothing Then serverDisposable.Dispose()
+            End If
         End If
         Me.disposed = True
     End Sub
