@@ -101,10 +101,10 @@ Public Class Factory
 				directoryTarget = New DirectoryInfo(Path.GetDirectoryName(mapFile.FullName))
 			End If
 
-			' Only the first two characters are skipped, so the prefix is expected to be "./"
-			' or ".\". For example, "./lib/A.dll" with a base folder of C:\App becomes
-			' C:\App\lib\A.dll.
-			result = Path.Combine(directoryTarget.FullName, object_location.Substring(2))
+			' The location is combined with the base folder and normalised, so "./", ".\",
+			' "../" or "." prefixes resolve against it. For example, "./lib/A.dll" with a base
+			' folder of C:\App becomes C:\App\lib\A.dll.
+			result = Path.GetFullPath(Path.Combine(directoryTarget.FullName, object_location))
 		Else
 			result = object_location
 		End If
@@ -388,14 +388,14 @@ Public Class Factory
 				Next
 
 				' Checks if the object is the AssemblyHook.
-				If params(0).GetType() Is GetType(ObjectFactory.Contracts.IObjectFactory.AssemblyLoader) Then
+				If TypeOf params(0) Is ObjectFactory.Contracts.IObjectFactory.AssemblyLoader Then
 					AssemblyLoad = CType(params(0), ObjectFactory.Contracts.IObjectFactory.AssemblyLoader)
 
 					' Remove the AssemblyHook.
 					paramsToPass.Remove(paramsToPass(0))
 
 					' Now check to see if the strongly signed key is next.
-					If params.Count > 1 AndAlso params(1).GetType() Is GetType(SecureString) Then
+					If params.Count > 1 AndAlso TypeOf params(1) Is SecureString Then
 						' The hook has already been removed, so the key is now at index 0 of
 						' paramsToPass as well.
 						keyValue = CType(params(1), SecureString)
@@ -437,30 +437,31 @@ Public Class Factory
 							Dim assemblyParts = AssemblyParse(result)
 
 
-							' Check Strong Name Key
-							If keyValue IsNot Nothing Then
-								' The key is compared with the token text parsed from the
-								' assembly's FullName, such as "b77a5c561934e089".
-								If Not UnsecureString(keyValue) = assemblyParts("PublicKeyToken") Then
-									If String.IsNullOrEmpty(assemblyParts("PublicKeyToken")) Then
-										Throw New ArgumentException("Assembly: '" & target.Location & "' is not a strongly signed assembly.")
-									Else
-										Throw New ArgumentException("The passed strongly signed key does not match the assembly.")
-									End If
-								End If
-							End If
-
-
 							' Check Assembly Version
 							If result IsNot Nothing Then
 								Version.TryParse(assemblyParts("Version"), target.Version)
 								target.PublicKeyToken = assemblyParts("PublicKeyToken")
 								' The assembly is cached on the mapping. Later resolves skip
-								' loading, so the key check runs only on the call that loads
-								' it.
+								' loading, and the key check still runs on each resolve
+								' that passes a key.
 								target.Assembly = result
 							End If
 
+						End If
+					End If
+
+					' Check Strong Name Key
+					If keyValue IsNot Nothing Then
+						' The key is compared with the token text parsed from the
+						' assembly's FullName, such as "b77a5c561934e089". An unsigned
+						' assembly reports the token as "null".
+						Dim keyParts = AssemblyParse(target.Assembly)
+						If Not UnsecureString(keyValue) = keyParts("PublicKeyToken") Then
+							If String.IsNullOrEmpty(keyParts("PublicKeyToken")) OrElse keyParts("PublicKeyToken") = "null" Then
+								Throw New ArgumentException("Assembly: '" & target.Location & "' is not a strongly signed assembly.")
+							Else
+								Throw New ArgumentException("The passed strongly signed key does not match the assembly.")
+							End If
 						End If
 					End If
 

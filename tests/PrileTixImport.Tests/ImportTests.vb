@@ -132,8 +132,9 @@ Public Class ImportTests
         ' no catalogue and the rows cannot be laid out.
         Assert.Equal(Code(IImportObject.MakeStructureResults.DoneWithError), r("structure"))
         Assert.Contains("Key: ""1275467486"" Is not defined.", r("log"))
-        ' The TML needs the catalogue file, read decrypted with the placeholder key of 058 Common.vb.
-        Assert.Equal(Code(IImportObject.MakeTMLResults.TemplateFailed), r("tml"))
+        ' The TML needs the catalogue file, read decrypted with the placeholder key of 058 Common.vb,
+        ' and a structure built without error.
+        Assert.Equal(Code(IImportObject.MakeTMLResults.StructureError), r("tml"))
         Assert.Contains("not a valid Base-64 string", r("log"))
     End Sub
 
