@@ -200,7 +200,7 @@ Partial Public Class Factory
                         End If
                         ' Here "~" locations resolve against the map file's folder, not
                         ' _rootLocation.
-                        _mapping.Add(fm.GetKey().ToLower(), New MappingEntry With {.Location = ProccessLocation(mapFile, fm.GetLocation()), .ObjectType = fm.GetObjectType(), .MapTo = fm.GetMapTo(), .Singleton = fm.GetSingleton()})
+                        _mapping.Add(fm.GetKey().ToLower(), New MappingEntry With {.Location = ProccessLocation(mapFile, fm.GetLocation()), .ObjectType = fm.GetObjectType(), .MapTo = fm.GetMapTo(), .Key = fm.GetKey(), .Singleton = fm.GetSingleton()})
                     Next
                 End If
             Else
