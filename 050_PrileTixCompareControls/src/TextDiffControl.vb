@@ -953,10 +953,10 @@ Public Class TextDiffControl
 
                 SendMessage(Me.RTBRight.Handle, EM_GETSCROLLPOS, 0, CurrentPos) 'GetWord Current position in TextBox
 
-                _CurrentPosR_2 = CurrentPos
-
                 LineJmp = 0
                 LineJmp = CurrentPos.Y - _CurrentPosR_2.Y
+
+                _CurrentPosR_2 = CurrentPos
 
 
                 If Not _Settings Is Nothing Then
