@@ -409,9 +409,7 @@ Public Class ctrlReplaceUnit
   Private Sub grdReplaceUnits_BeforeDelete(sender As Object, e As CancelEventArgs) Handles GetGrid.BeforeDelete
     Try
       ' The unit must be read before deletion, since the row is gone by AfterDelete.
-      If GetGrid.Col = 0 Then
-        unit_old_value = GetGrid(GetGrid.Row, GetGrid.Col).ToString
-      End If
+      unit_old_value = GetGrid.Columns(0).CellText(GetGrid.Row)
     Catch
       Throw
     End Try
@@ -419,9 +417,8 @@ Public Class ctrlReplaceUnit
 
   Private Sub grdReplaceUnits_AfterDelete(sender As Object, e As EventArgs) Handles GetGrid.AfterDelete
     Try
-      ' The settings entry is removed only when the delete happened with column 0 current and a
-      ' unit was captured.
-      If GetGrid.Col = 0 AndAlso Not String.IsNullOrEmpty(unit_old_value) Then
+      ' The settings entry is removed only when a unit was captured.
+      If Not String.IsNullOrEmpty(unit_old_value) Then
         Dim replacement As IUnitReplacement = ( _
           From unit_replacement As IUnitReplacement In Me._settings.UnitReplacements
           Where unit_replacement.Unit = Me.unit_old_value
