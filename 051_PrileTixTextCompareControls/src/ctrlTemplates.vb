@@ -1889,8 +1889,8 @@ Public Class ctrlTemplates
     Private Sub SaveCloneTemplate(ByVal template As ITemplate)
 
         ' The parameter is replaced by the bound template whenever one is bound. Writing
-        ' happens only when a template key equals this control's Name, case-insensitively;
-        ' otherwise nothing is saved.
+        ' happens only for an unprotected template whose name is a template key,
+        ' case-insensitively; otherwise nothing is saved.
         Try
 
             Dim sw As New Stopwatch
@@ -1901,7 +1901,7 @@ Public Class ctrlTemplates
                 'borrow template
                 template = DirectCast(MyBindings.DataSource, ITemplate)
 
-                If mSettings.Templates.KeyList().Contains(Me.Name, StringComparer.OrdinalIgnoreCase) Then
+                If Not template.IsProtected AndAlso mSettings.Templates.KeyList().Contains(template.TemplateName, StringComparer.OrdinalIgnoreCase) Then
 
                     Dim grid As C1TrueDBGrid = Me.C1TrueDBGrid1
 
@@ -2186,8 +2186,8 @@ Public Class ctrlTemplates
                                 Else
 
                                     ' Naming was cancelled. CloneTemplate has already rolled
-                                    ' the protected original back, and it goes through
-                                    ' SaveCloneTemplate in that state.
+                                    ' the protected original back; SaveCloneTemplate writes
+                                    ' nothing for a protected template.
                                     SaveCloneTemplate(template)
                                     ComposerGrid(rgTextCompare, template)
 
@@ -2197,6 +2197,11 @@ Public Class ctrlTemplates
 
                                 SaveCloneTemplate(template)
                                 ComposerGrid(rgTextCompare, template)
+
+                                ' The saved fields become the new snapshot for Undo and
+                                ' discarded changes.
+                                Me.Templates = ClonePosTemplates(Me.Templates, template)
+                                Me.PosFieldchanged = False
 
                             End If
 
@@ -2218,6 +2223,10 @@ Public Class ctrlTemplates
                         ' AcceptChanges goes to the originally bound template, even when a
                         ' copy was created above.
                         DirectCast(selectTemplate, IChangeTracker).AcceptChanges()
+                        ' SaveCloneTemplate ended the tracking edit; the template stays bound, so
+                        ' tracking starts again.
+                        DirectCast(selectTemplate, IChangeTracker).BeginEdit()
+
 
                         ' Clearing the flag lets IsModified report the bound template's state
                         ' again after an Undo.
@@ -2232,6 +2241,7 @@ Public Class ctrlTemplates
 
                         If template.IsModified() Then
                             DirectCast(template, IChangeTracker).RollbackChanges()
+                            DirectCast(template, IChangeTracker).BeginEdit()
                         End If
 
                         ' Grid edits are flagged by PosFieldchanged and restored from the
@@ -2241,9 +2251,9 @@ Public Class ctrlTemplates
                             Me.PosFieldchanged = False
                         End If
 
-                        ' While this stays True, IsModified returns False; only a Save clears
-                        ' it.
-                        mInDoAction = True
+                        ' Tracking restarts from the restored state, so later edits are
+                        ' reported by IsModified again.
+                        mInDoAction = False
 
                         sw.Stop()
 
