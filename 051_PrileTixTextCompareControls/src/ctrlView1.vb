@@ -747,7 +747,7 @@ Public Class ctrlView1
 
     ''' <summary>
     ''' Expects two whole numbers separated by "." or ",", with "." checked first. Example:
-    ''' "2,2" gives one "#", then "0", then two "0": "#000". A left count of 0 or 1 adds no "#".
+    ''' "2,2" gives one "#", then "0", then ".", then two "0": "#0.00". A left count of 0 or 1 adds no "#".
     ''' </summary>
     Private Function ReverseFormatConvert(ByVal format As String) As String
 
@@ -772,6 +772,7 @@ Public Class ctrlView1
             Next
 
             sb = sb.Append("0")
+            sb = sb.Append(".")
 
             For i As Integer = 0 To CInt(newFormat(1)) - 1
                 sb = sb.Append("0"c)
@@ -1072,7 +1073,7 @@ Public Class ctrlView1
 
                 ' dcCount appends the format column as the last one.
                 InsertColumn(DiffGrid, "txbFormat", dcCount, 30, C1.Win.C1TrueDBGrid.AlignHorzEnum.Far)
-                grid.Columns(9).Caption = MsgText(Path.Combine(grid.Name, "IsSelected"), "txbFormat")
+                grid.Columns(9).Caption = MsgText(String.Concat(grid.Name, "txbFormat"), "txbFormat")
 
                 If Not grid.Splits(0).DisplayColumns("NodeLabel") Is Nothing Then
                     grid.Splits(0).DisplayColumns("NodeLabel").Visible = False
@@ -1080,11 +1081,11 @@ Public Class ctrlView1
 
                 AutoSizeColumns(DiffGrid)
 
+                ClearPriority()
+
                 If Not kf Is Nothing Then
                     kj = GetOrderNumber(kf.TreeNodeSettings)
                 End If
-
-                ClearPriority()
 
             End If
 
@@ -1337,7 +1338,7 @@ Public Class ctrlView1
 
                             Case 6
 
-                                nst.Separator = .Columns(MsgText(Path.Combine(.Name, "clmDirection"), "Richtung")).CellText(DiffGrid.Row) 'Richtung
+                                nst.Separator = .Columns("Trennzeichen").CellText(DiffGrid.Row) 'Trennzeichen
 
                             Case 8
 
