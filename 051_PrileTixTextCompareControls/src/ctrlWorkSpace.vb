@@ -1467,7 +1467,7 @@ Public Class ctrlWorkSpace
                 ' from m_Settings. The two can differ if a caller passes another settings object.
                 Dim enumSyncMethod As PrileTix.Compare.Contracts.ISettings.enCompareMethods = settings.Templates.CurrentTemplate.CompareMethod
                 If Not blnPosesAvailable Then
-                    If Me.m_Settings.NavDiffItems Then
+                    If Not Me.m_Settings.NavDiffItems Then
                         If Not comparedList Is Nothing AndAlso comparedList.Count > 0 Then
                             ' Takes comparedList(0) as it stands, whatever its conformity, so the
                             ' first pair shown may be an equal one.
@@ -3019,7 +3019,7 @@ Public Class ctrlWorkSpace
                             If nextnode.Enabled Then
                                 nextnode = navList.MoveFirst()
                             Else
-                                Do While Not nextnode.Enabled OrElse Not nextnode.CanSelected
+                                Do While (Not nextnode.Enabled OrElse Not nextnode.CanSelected) AndAlso navList.Position > 0
                                     nextnode = navList.MovePrev()
                                 Loop
 
