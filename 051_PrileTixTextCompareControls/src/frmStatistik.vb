@@ -53,7 +53,7 @@ Public Class frmStatistik
 
     Private Sub btnOK_Click(sender As Object, e As EventArgs) Handles btnOK.Click
         Try
-            mTextCompare.Settings.StartDiaShow = True
+            If mTextCompare.Settings IsNot Nothing Then mTextCompare.Settings.StartDiaShow = True
             If Not mTextCompare.WorkSpace Is Nothing Then
                 mTextCompare.WorkSpace.CurrentSettings.StartDiaShow = True
                 ' Dispose raises Disposed, whose handler also sets FrmClosed. The form only
