@@ -445,7 +445,7 @@ Public Class rgTextCompare
             cmBX.Items.Clear()
             ' For TextCompare_tmp templates, values whose name contains "unvalid" are left out.
             ' Other templates list every value.
-            If template.TemplateName.Contains("TextCompare_tmp") Then
+            If Not template Is Nothing AndAlso template.TemplateName.Contains("TextCompare_tmp") Then
                 For Each sync As PrileTix.Compare.Contracts.ISettings.enSynchronize In m_lstSync
                     If sync.ToString = "unvalid" Then Continue For
                     If sync.ToString.Contains("unvalid") Then Continue For
@@ -608,7 +608,7 @@ Public Class rgTextCompare
                 ' are refilled regardless.
                 If m_CurrentSettings.Templates.Count > 0 Then
                     FillCmbTemplate(m_CurrentSettings, m_CmbTemplate)
-                    If Not m_CmbTemplate Is Nothing Then
+                    If Not m_CmbTemplate Is Nothing AndAlso Not m_CurrentSettings.Templates.CurrentTemplate Is Nothing Then
                         m_CmbTemplate.Text = m_CurrentSettings.Templates.CurrentTemplate.TemplateName
                     End If
                 End If
@@ -624,7 +624,7 @@ Public Class rgTextCompare
                 End Try
 
                 FillCmbCompareMethod(m_CmbMethod)
-                If Not m_CmbMethod Is Nothing Then
+                If Not m_CmbMethod Is Nothing AndAlso Not m_CurrentSettings.Templates.CurrentTemplate Is Nothing Then
                     ' CompareMethod's numeric value is used as the item index.
                     m_CmbMethod.SelectedIndex = CInt(m_CurrentSettings.Templates.CurrentTemplate.CompareMethod)
                 End If
@@ -1242,7 +1242,8 @@ Public Class rgTextCompare
                     ' exists, to the compare unit's template. That second write needs a
                     ' CompareUnit.
                     m_CurrentSettings.Templates.CurrentTemplate.EOF = m_ChkEOFMarker.Checked
-                    If Not m_textCompare.WorkSpace Is Nothing Then
+                    If Not m_textCompare.WorkSpace Is Nothing AndAlso _
+                        Not m_textCompare.WorkSpace.CompareUnit Is Nothing Then
                         m_textCompare.WorkSpace.CompareUnit.Settings.Templates.CurrentTemplate.EOF = m_ChkEOFMarker.Checked
                     End If
                 Case "CmbTemplate"
@@ -1262,6 +1263,7 @@ Public Class rgTextCompare
                     If m_CurrentSettings.Templates.CurrentTemplate.Sync = PrileTix.Compare.Contracts.ISettings.enSynchronize.ordnungszahl Then
                         ApplyFunctionSync(PrileTix.Compare.Contracts.ISettings.enSynchronize.ordnungszahl)
                     ElseIf Not m_textCompare.WorkSpace Is Nothing AndAlso _
+                         Not m_textCompare.WorkSpace.CompareUnit Is Nothing AndAlso _
                          Not m_textCompare.WorkSpace.CompareUnit.LVLeft Is Nothing AndAlso _
                          Not m_textCompare.WorkSpace.CompareUnit.LVRight Is Nothing Then
                         m_textCompare.WorkSpace.CompareUnit.Settings.FilesCompared = False
@@ -1356,7 +1358,7 @@ Public Class rgTextCompare
             ' or combobox change is therefore written at once. An Exit Sub in the Compare branch
             ' leaves before this point and skips the save.
             Dim template As PrileTix.Compare.Contracts.ITemplate = m_CurrentSettings.Templates.CurrentTemplate
-            If template.TemplateName.Contains("TextCompare_tmp") Then
+            If Not template Is Nothing AndAlso template.TemplateName.Contains("TextCompare_tmp") Then
                 template.Save(m_CurrentSettings.Templates.TemplatesPart)
                 m_CurrentSettings.Templates.Save(template.TemplateName, m_CurrentSettings.Templates.TemplatesPart)
             End If
