@@ -227,6 +227,7 @@ Partial Public Class Security
     Private Function CreateRSA() As System.Security.Cryptography.RSACryptoServiceProvider
         Try
             Dim rsa As System.Security.Cryptography.RSA = New System.Security.Cryptography.RSACryptoServiceProvider
+            rsa.Dispose()
             Dim csp As New System.Security.Cryptography.CspParameters(1)
             csp.KeyContainerName = s.skey
             csp.Flags = System.Security.Cryptography.CspProviderFlags.UseMachineKeyStore
@@ -286,7 +287,7 @@ Partial Public Class Security
 
     Private Function EncryptImpl(data() As Byte, publicKey As String) As Byte()
         Try
-            Using rsa As System.Security.Cryptography.RSACryptoServiceProvider = CreateRSA()
+            Using rsa As New System.Security.Cryptography.RSACryptoServiceProvider
                 rsa.FromXmlString(publicKey)
                 Return rsa.Encrypt(data, False)
             End Using
@@ -305,7 +306,7 @@ Partial Public Class Security
 
     Private Function DecryptImpl(data() As Byte, privateKey As String) As Byte()
         Try
-            Using rsa As System.Security.Cryptography.RSACryptoServiceProvider = CreateRSA()
+            Using rsa As New System.Security.Cryptography.RSACryptoServiceProvider
                 rsa.FromXmlString(privateKey)
                 Return rsa.Decrypt(data, False)
             End Using
@@ -318,11 +319,12 @@ Partial Public Class Security
 
 #Region "Key Generation"
     Private Function CreateKey(ByVal Data As String, ByVal ByteCount As Integer) As Byte()
-        Dim sh1 As New System.Security.Cryptography.SHA1CryptoServiceProvider
-        Dim keyNoSalt() As Byte = System.Text.Encoding.Unicode.GetBytes(Data)
-        Dim hash() As Byte = sh1.ComputeHash(keyNoSalt)
-        ReDim Preserve hash(ByteCount - 1)
-        Return hash
+        Using sh1 As New System.Security.Cryptography.SHA1CryptoServiceProvider
+            Dim keyNoSalt() As Byte = System.Text.Encoding.Unicode.GetBytes(Data)
+            Dim hash() As Byte = sh1.ComputeHash(keyNoSalt)
+            ReDim Preserve hash(ByteCount - 1)
+            Return hash
+        End Using
     End Function
     Public Function GetCryptKey() As String Implements Contracts.ISecurity.GetCryptKey
         Try
@@ -354,14 +356,15 @@ Partial Public Class Security
 
     Private Function EncryptDataImpl(data() As Byte, key As String) As Byte()
         Try
-            Dim DES As New System.Security.Cryptography.TripleDESCryptoServiceProvider
-            DES.Key = CreateKey(key, DES.KeySize \ 8)
-            DES.IV = CreateKey("", DES.BlockSize \ 8)
-            Dim ms As New System.IO.MemoryStream()
-            Dim encStream As New System.Security.Cryptography.CryptoStream(ms, DES.CreateEncryptor(), System.Security.Cryptography.CryptoStreamMode.Write)
-            encStream.Write(data, 0, data.Length)
-            encStream.FlushFinalBlock()
-            Return ms.ToArray()
+            Using DES As New System.Security.Cryptography.TripleDESCryptoServiceProvider
+                DES.Key = CreateKey(key, DES.KeySize \ 8)
+                DES.IV = CreateKey("", DES.BlockSize \ 8)
+                Using transform As System.Security.Cryptography.ICryptoTransform = DES.CreateEncryptor(), ms As New System.IO.MemoryStream(), encStream As New System.Security.Cryptography.CryptoStream(ms, transform, System.Security.Cryptography.CryptoStreamMode.Write)
+                    encStream.Write(data, 0, data.Length)
+                    encStream.FlushFinalBlock()
+                    Return ms.ToArray()
+                End Using
+            End Using
         Catch
             Throw
         End Try
@@ -378,14 +381,15 @@ Partial Public Class Security
 
     Private Function DecryptDataImpl(data() As Byte, key As String) As Byte()
         Try
-            Dim DES As New System.Security.Cryptography.TripleDESCryptoServiceProvider
-            DES.Key = CreateKey(key, DES.KeySize \ 8)
-            DES.IV = CreateKey(String.Empty, DES.BlockSize \ 8)
-            Dim ms As New System.IO.MemoryStream()
-            Dim encStream As New System.Security.Cryptography.CryptoStream(ms, DES.CreateDecryptor(), System.Security.Cryptography.CryptoStreamMode.Write)
-            encStream.Write(data, 0, data.Length)
-            encStream.FlushFinalBlock()
-            Return ms.ToArray()
+            Using DES As New System.Security.Cryptography.TripleDESCryptoServiceProvider
+                DES.Key = CreateKey(key, DES.KeySize \ 8)
+                DES.IV = CreateKey(String.Empty, DES.BlockSize \ 8)
+                Using transform As System.Security.Cryptography.ICryptoTransform = DES.CreateDecryptor(), ms As New System.IO.MemoryStream(), encStream As New System.Security.Cryptography.CryptoStream(ms, transform, System.Security.Cryptography.CryptoStreamMode.Write)
+                    encStream.Write(data, 0, data.Length)
+                    encStream.FlushFinalBlock()
+                    Return ms.ToArray()
+                End Using
+            End Using
         Catch
             Throw
         End Try
