@@ -59,6 +59,9 @@ Public MustInherit Class CommandWorkerBase
             If MyBase.WorkerReportsProgress Then AddHandler MyBase.ProgressChanged, AddressOf ProgressChangedHandler
             MyBase.RunWorkerAsync()
         Catch
+            RemoveHandler MyBase.DoWork, AddressOf Me.Work
+            RemoveHandler MyBase.RunWorkerCompleted, AddressOf CompletedChangedHandler
+            If MyBase.WorkerReportsProgress Then RemoveHandler MyBase.ProgressChanged, AddressOf ProgressChangedHandler
             Throw
         End Try
     End Sub
@@ -70,6 +73,9 @@ Public MustInherit Class CommandWorkerBase
             If MyBase.WorkerReportsProgress Then AddHandler MyBase.ProgressChanged, AddressOf ProgressChangedHandler
             MyBase.RunWorkerAsync(argument)
         Catch
+            RemoveHandler MyBase.DoWork, AddressOf Me.Work
+            RemoveHandler MyBase.RunWorkerCompleted, AddressOf CompletedChangedHandler
+            If MyBase.WorkerReportsProgress Then RemoveHandler MyBase.ProgressChanged, AddressOf ProgressChangedHandler
             Throw
         End Try
     End Sub

@@ -14,12 +14,14 @@ Public Class CommandWorkerBaseTests
         Inherits CommandWorkerBase
 
         Public Calls As Integer
+        Public ReadOnly Gate As New ManualResetEvent(True)
 
         Public Sub New()
             MyBase.New(Nothing, Nothing)
         End Sub
 
         Public Overrides Sub Work(sender As Object, e As DoWorkEventArgs)
+            Gate.WaitOne()
             e.Result = Interlocked.Increment(Calls)
         End Sub
     End Class
@@ -46,6 +48,33 @@ Public Class CommandWorkerBaseTests
 
         Assert.Equal(2, worker.Calls)
         Assert.Equal(New Object() {1, 2}, results.ToArray())
+    End Sub
+
+    <Fact>
+    Public Sub AStartWhileBusyIsRefusedAndLeavesTheNextRunSingle()
+        Dim worker As New CountingWorker()
+        Dim cmd As ICommandWorker = worker
+        Dim completed As Integer
+        Dim done As New AutoResetEvent(False)
+        AddHandler cmd.RunCompleted, Sub(s, e)
+                                         Interlocked.Increment(completed)
+                                         done.Set()
+                                     End Sub
+
+        worker.Gate.Reset()
+        cmd.RunWorkerAsync()
+        Assert.Throws(Of InvalidOperationException)(Sub() cmd.RunWorkerAsync())
+        worker.Gate.Set()
+        Assert.True(done.WaitOne(10000))
+        While cmd.IsBusy
+            Thread.Sleep(10)
+        End While
+        cmd.RunWorkerAsync()
+        Assert.True(done.WaitOne(10000))
+        Thread.Sleep(200)
+
+        Assert.Equal(2, worker.Calls)
+        Assert.Equal(2, completed)
     End Sub
 
 End Class
