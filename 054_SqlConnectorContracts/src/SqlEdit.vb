@@ -25,7 +25,7 @@ Public Class SqlEdit
             Dim password As String = GetIfAvailable(kv, "Password", String.Empty)
             ' A user ID is kept only when a password is present; with no password the result uses
             ' integrated security instead.
-            Dim userID As String = IIf(String.IsNullOrEmpty(password), String.Empty, GetIfAvailable(kv, "UserID", String.Empty))
+            Dim userID As String = IIf(String.IsNullOrEmpty(password), String.Empty, GetIfAvailable(kv, "User ID", GetIfAvailable(kv, "UserID", String.Empty)))
             Return New SqlConnectionStringBuilder With
             {
                 .DataSource = GetIfAvailable(kv, "Data Source", String.Empty),
@@ -48,6 +48,7 @@ Public Class SqlEdit
 
             If String.IsNullOrEmpty(connectionString) Then
                 conn = CType(pl.PromptNew(), ADODB.Connection)
+                If conn Is Nothing Then Return Nothing
                 connectionString = conn.ConnectionString
 
             Else
