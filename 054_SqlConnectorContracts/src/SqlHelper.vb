@@ -66,7 +66,7 @@ Public Class SqlHelper
         Catch
             Throw
         Finally
-            connection.Close()
+            If Transaction Is Nothing Then connection.Close()
         End Try
     End Function
 
