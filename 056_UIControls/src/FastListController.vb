@@ -293,7 +293,7 @@ Public Class FastListController(Of T As IListNode)
 					Case NameOf(Node.Checked)
 						NodeCheckedChanged(Node)
 					Case NameOf(Node.Text)
-						NodeBackColorChanged(Node)
+						NodeTextChanged(Node)
 					Case NameOf(Node.Selected)
 						NodeSelectedChanged(Node)
 					Case NameOf(Node.CanCheck)
@@ -503,6 +503,11 @@ Public Class FastListController(Of T As IListNode)
 					AddHandler n.PropertyChanged, AddressOf PropertyChangedHandler
 				Next
 			End If
+
+			If m_SourceControl IsNot Nothing Then
+				m_SourceControl.ItemCount = If(m_DataSource Is Nothing, 0, m_DataSource.Count)
+				m_SourceControl.Refresh()
+			End If
 		End Set
 	End Property
 
@@ -566,7 +571,9 @@ Public Class FastListController(Of T As IListNode)
 		End Get
 		Set
 			m_Font = Value
-			m_SourceControl.Font = m_Font
+			If m_SourceControl IsNot Nothing Then
+				m_SourceControl.Font = m_Font
+			End If
 		End Set
 	End Property
 
