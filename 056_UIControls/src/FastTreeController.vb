@@ -289,6 +289,10 @@ Public Class FastTreeController
                 'Строим дерево из заданного массива
                 Me.mRootNode = RootNode
 
+                ' Tree callbacks removed by Clear are attached again. Removing first keeps them
+                ' from being attached twice.
+                unbindEvents()
+                bindEvents()
                 ' Set before Build, so node changes are forwarded to the tree from the moment the
                 ' tree exists.
                 mCrtl = True
@@ -306,9 +310,8 @@ Public Class FastTreeController
             'Пустое дерево и снятие ссылок на корневой узел и на коллекцию
             Me.mTreeControl.Build(Nothing)
             Me.mRootNode = Nothing
-            Me.mDataSource = Nothing
-            ' After this the controller no longer answers tree callbacks. bindEvents runs only in
-            ' the constructor.
+            Me.DataSource = Nothing
+            ' After this the controller no longer answers tree callbacks until the next Show.
             unbindEvents()
             mCrtl = False
         Catch
@@ -453,7 +456,7 @@ Public Class FastTreeController
         Catch
             Throw
         Finally
-            Me.mCrtl = False
+            Me.mCrtl = True
         End Try
     End Sub
 
