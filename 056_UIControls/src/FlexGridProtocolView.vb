@@ -17,6 +17,7 @@ Public Class FlexGridProtocolView
     Private _GridSelectedItemEventEnable As Boolean = True
     Private GroupColumnMenuItem As ToolStripMenuItem = Nothing
     Private GrisFilledComlete As Boolean = True
+    Private pendingShows As Queue(Of Action) = New Queue(Of Action)()
 
 
     Private clipboardData As System.Collections.Hashtable = New System.Collections.Hashtable()
@@ -284,19 +285,13 @@ Public Class FlexGridProtocolView
 
             Next
 
-            ' Runs on the worker thread, so rows are added on the UI thread. Invoke blocks until
-            ' they are in, so the column settings below come after the rows.
+            ' Runs on the worker thread, so rows and column settings are applied on the UI thread.
             If gridBase.InvokeRequired Then
                 Dim callback As New PaintGridCallback(AddressOf PaintGrid)
                 gridBase.Invoke(callback, New Object() {gridBase, items})
             Else
                 PaintGrid(gridBase, items)
             End If
-            grid.Cols(Columns.LevelMessage.Name).DataType = GetType(String)
-            ' ImageMap matches the cell text, the caption stored by SetStatusInfo, to an image.
-            ' With ImageAndText False only the image is drawn.
-            grid.Cols(Columns.LevelMessage.Name).ImageMap = imageMap
-            grid.Cols(Columns.LevelMessage.Name).ImageAndText = False
         Catch
             Throw
         End Try
@@ -325,6 +320,11 @@ Public Class FlexGridProtocolView
                 row.IsNode = False
             Next
             grid.EndUpdate()
+            grid.Cols(Columns.LevelMessage.Name).DataType = GetType(String)
+            ' ImageMap matches the cell text, the caption stored by SetStatusInfo, to an image.
+            ' With ImageAndText False only the image is drawn.
+            grid.Cols(Columns.LevelMessage.Name).ImageMap = imageMap
+            grid.Cols(Columns.LevelMessage.Name).ImageAndText = False
         Catch
             Throw
         End Try
@@ -377,6 +377,7 @@ Public Class FlexGridProtocolView
             ' Runs whether loading succeeded or failed, so selection events, filter events and
             ' Clear are enabled again.
             GrisFilledComlete = False
+            If pendingShows.Count > 0 Then pendingShows.Dequeue().Invoke()
 
         End Try
 
@@ -413,8 +414,23 @@ Public Class FlexGridProtocolView
                                         ByVal columnInfo As String,
                                         Optional ByVal showGroupColumn As Boolean = True) Implements Contracts.IProtocolView.ShowProtocol
         Try
+            ' A protocol shown while another is loading waits until that load completes.
+            If dwGrid IsNot Nothing Then
+                pendingShows.Enqueue(Sub() ShowProtocol(protocol, style, StyleParams, columnInfo, showGroupColumn))
+                Return
+            End If
             Dim protocolDescriptor = FindProtocolDescriptor(protocol.Id)
-            If protocolDescriptor Is Nothing Then protocolDescriptor = New ProtocolDescriptor() With {.Protocol = protocol}
+            If protocolDescriptor IsNot Nothing Then
+                ' The protocol is shown again, so its old header and rows are replaced.
+                GrisFilledComlete = True
+                Try
+                    _FlexGrid.Rows.RemoveRange(protocolDescriptor.Root.Index, protocolDescriptor.Data.r2 - protocolDescriptor.Data.r1 + 2)
+                Catch
+                End Try
+                GrisFilledComlete = False
+                Protocols.Remove(protocolDescriptor)
+            End If
+            protocolDescriptor = New ProtocolDescriptor() With {.Protocol = protocol}
 
 
             ' обработка событий протокола
@@ -528,9 +544,9 @@ Public Class FlexGridProtocolView
                 .Tree.Show(0)
                 root.Node.Expanded = True
 
-                ' Called without a protocol, so it only empties the column submenu and
-                ' clipboardData.
-                Me.SetHeaderColumnInfo()
+                ' Fills the column submenu and clipboardData from this protocol.
+                Me.SetHeaderColumnInfo(protocol, columnInfo)
+                RemoveHandler protocol.ColumnPropertyChanged, AddressOf SetColumnProperties
                 AddHandler protocol.ColumnPropertyChanged, AddressOf SetColumnProperties
                 ' The descriptor is added only after the worker has started. WorkComplete still
                 ' finds it because the completed event is posted back to the UI thread and runs
@@ -656,10 +672,10 @@ Public Class FlexGridProtocolView
     End Sub
 
     Public Sub Clear(ByVal protocol As Contracts.IProtocol) Implements Contracts.IProtocolView.Clear
+        ' Also refuses re-entry while another Clear is running, since that Clear holds the
+        ' flag.
+        If GrisFilledComlete Then Return
         Try
-            ' Also refuses re-entry while another Clear is running, since that Clear holds the
-            ' flag.
-            If GrisFilledComlete Then Return
             Dim protocolDescriptor As ProtocolDescriptor = FindProtocolDescriptor(protocol.Id)
             If protocolDescriptor IsNot Nothing Then
                 ' Suppresses selection and filter events while rows are removed.
@@ -675,6 +691,8 @@ Public Class FlexGridProtocolView
                         End Try
                         ' Runs even if removing the rows failed.
                         Protocols.Remove(protocolDescriptor)
+                        RemoveHandler protocolDescriptor.Protocol.ColumnPropertyChanged, AddressOf SetColumnProperties
+                        RemoveHandler protocolDescriptor.Protocol.AfterProtocolClear, AddressOf ProtocolClear
                         ' Hides the grid when the last protocol is gone.
                         _FlexGrid.Visible = Protocols.Count > 0
                     End If
@@ -819,13 +837,13 @@ Public Class FlexGridProtocolView
 
                 Select Case style
                     Case UIStyle.NotUseStyle
-                        .VisualStyle = C1.Win.C1FlexGrid.VisualStyle.Office2010Black
+                        .VisualStyle = C1.Win.C1FlexGrid.VisualStyle.System
                     Case UIStyle.MSOffice2007Blue
                         .VisualStyle = C1.Win.C1FlexGrid.VisualStyle.Office2010Blue
                     Case UIStyle.MSOffice2007Black
-                        .VisualStyle = C1.Win.C1FlexGrid.VisualStyle.Office2010Silver
+                        .VisualStyle = C1.Win.C1FlexGrid.VisualStyle.Office2010Black
                     Case UIStyle.MSOffice2007Silver
-                        .VisualStyle = C1.Win.C1FlexGrid.VisualStyle.System
+                        .VisualStyle = C1.Win.C1FlexGrid.VisualStyle.Office2010Silver
                 End Select
 
                 Dim styleColor As Color = System.Drawing.Color.LightGray
