@@ -33,7 +33,7 @@ Public Class FontDialog
     ''' </summary>
     Public Property EnableEditBackColor As Boolean Implements IFontDialog.EnableEditBackColor
         Get
-            Return Me.BackColorButton.Visible
+            Return Me.BackColorButton.Available
         End Get
         Set(value As Boolean)
             Me.BackColorButton.Visible = value
@@ -42,7 +42,7 @@ Public Class FontDialog
 
     Public Property EnableEditForeColor As Boolean Implements IFontDialog.EnableEditForeColor
         Get
-            Return Me.ForeColorButton.Visible
+            Return Me.ForeColorButton.Available
         End Get
         Set(value As Boolean)
             Me.ForeColorButton.Visible = value
