@@ -8,10 +8,14 @@ Public Class FontDialog2
     Implements IFontDialog
 
     Private WithEvents _Display As New FontColorPicker
+    Private _EnableEditBackColor As Boolean
+    Private _EnableEditForeColor As Boolean
 
     Public Sub New()
         ' This call is required by the Windows Form Designer.
         InitializeComponent()
+        _EnableEditBackColor = Me.BackColorButton.Visible
+        _EnableEditForeColor = Me.ForeColorButton.Visible
 
         ' Add any initialization after the InitializeComponent() call.
         AddHandler Me.Load, AddressOf FontDialog2_Load
@@ -25,30 +29,33 @@ Public Class FontDialog2
         Me.FontSizeBox.Text = CStr(CInt(fontSize))
     End Sub
     Private Sub HandleEnableEditBackColor(ByVal value As Boolean) Handles _Display.BackColorSet
+        _EnableEditBackColor = value
         Me.BackColorButton.Visible = value
     End Sub
     Private Sub HandleEnableEditForeColor(ByVal value As Boolean) Handles _Display.ForeColorSet
+        _EnableEditForeColor = value
         Me.ForeColorButton.Visible = value
     End Sub
 
     ''' <summary>
-    ''' Reads the button's Visible, which is False while the control is not displayed, even after
-    ''' being set True.
+    ''' Returns the stored setting, which stays as set even while the control is not displayed.
     ''' </summary>
     Public Property EnableEditBackColor() As Boolean Implements IFontDialog.EnableEditBackColor
         Get
-            Return Me.BackColorButton.Visible
+            Return _EnableEditBackColor
         End Get
         Set(value As Boolean)
+            _EnableEditBackColor = value
             Me.BackColorButton.Visible = value
         End Set
     End Property
 
     Public Property EnableEditForeColor() As Boolean Implements IFontDialog.EnableEditForeColor
         Get
-            Return Me.ForeColorButton.Visible
+            Return _EnableEditForeColor
         End Get
         Set(value As Boolean)
+            _EnableEditForeColor = value
             Me.ForeColorButton.Visible = value
         End Set
     End Property
