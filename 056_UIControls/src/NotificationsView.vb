@@ -99,7 +99,7 @@ Public Class NotificationsView
                 .Items.Add(New ToolStripMenuItem(GetMenuCaption_Handler(C_CTCC, C_CTCCap), Nothing, AddressOf MenuItem_click) With {.Name = C_CTCC, .CheckOnClick = False})
                 ' The clear-all item is created hidden.
                 .Items.Add(New ToolStripMenuItem(GetMenuCaption_Handler(C_CTRAll, C_CTRAllCap), Nothing, AddressOf MenuItem_click) With {.Name = C_CTRAll, .CheckOnClick = False, .Visible = False})
-                .Items.Add(New ToolStripMenuItem(C_CTSEP, Nothing, AddressOf MenuItem_click))
+                .Items.Add(New ToolStripSeparator())
                 .Items.Add(New ToolStripMenuItem(GetMenuCaption_Handler(C_CTE_c, C_CTE_cap), Nothing, AddressOf MenuItem_click) With {.Name = C_CTE_c, .CheckOnClick = False})
                 .Items.Add(New ToolStripMenuItem(GetMenuCaption_Handler(C_CTC_c, C_CTC_cap), Nothing, AddressOf MenuItem_click) With {.Name = C_CTC_c, .CheckOnClick = False})
             End With
