@@ -100,6 +100,7 @@ Public MustInherit Class ImportBase
     Private Sub MakeDemoTML_v0(ByVal StartProgress As OnProgressStart,
                                ByVal SuccProgress As OnProgress,
                                ByVal StopProgress As OnTerminate)
+        Dim progressStarted As Boolean = False
         Try
             ' Without a TML structure none of the three callbacks is called.
             If _TMLStructure Is Nothing Then
@@ -127,19 +128,24 @@ Public MustInherit Class ImportBase
             ' StartProgress receives the step count, SuccProgress fires once per element, and
             ' StopProgress follows the loop.
             StartProgress(gesamtelemente.Count)
+            progressStarted = True
             For Each element In gesamtelemente
                 progress.NextPosition(element)
                 SuccProgress()
             Next
+            progressStarted = False
             StopProgress()
             Sw.Stop()
 
             _Log.DebugFormat("geschaetzte dauer ohne progress: {0} ms", Sw.ElapsedMilliseconds)
 
         Catch ex As Exception
-            ' Errors are logged as a warning and not rethrown. StopProgress is skipped when
-            ' the failure comes before it.
+            ' Errors are logged as a warning and not rethrown. StopProgress is still called
+            ' when the failure comes after StartProgress.
             _Log.Warn(ex)
+            If progressStarted Then
+                StopProgress()
+            End If
         End Try
     End Sub
 
