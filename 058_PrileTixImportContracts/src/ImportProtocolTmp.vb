@@ -61,7 +61,7 @@ Public Class ImportProtocolTmp
             Case IProtocol.MsgRegion.MsgLog
                 Add(msgRegion, _Source, IMessage.MessageLevel.Info, True, _Source,
                       New ProtocolItem() {
-                          New ProtocolItem(Nothing, String.Format("{0} - {1} - Importprotocol: ({2}) errors / ({3}) warnings / ({4}) infos - please refer to {0}.<br/>",
+                          New ProtocolItem(Nothing, String.Format("{0} - {1} - Importprotocol: ({3}) errors / ({4}) warnings / ({5}) infos - please refer to {0}.<br/>",
                                            _Source,
                                            Now.ToString,
                                            PrefaceFileName,
