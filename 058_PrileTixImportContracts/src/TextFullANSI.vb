@@ -30,7 +30,7 @@ Public Class TextFullANSI
         Dim currentPosition_Text = 0
         Dim newTextLength = newText.Length
         ' Stops at the end of the text; leftover characters of newText are dropped.
-        Do
+        Do While startPos < sbtext.Length AndAlso currentPosition_Text < newTextLength
             Select Case sbtext(startPos)
                 Case ControlChars.Cr, ControlChars.Lf
                 Case Else
@@ -39,7 +39,7 @@ Public Class TextFullANSI
             End Select
 
             startPos += 1
-        Loop While startPos < sbtext.Length AndAlso currentPosition_Text < newTextLength
+        Loop
 
 
         _text = sbtext.ToString()
