@@ -12,7 +12,8 @@ Public Sub New(ByVal text As String)
 End Sub
 
 Public Sub Reset(ByVal newText As String) Implements ITextFull.Reset
-   ' Errors while loading are swallowed and not reported to the caller.
+   ' Text that cannot be loaded as markup is loaded as plain text, so no earlier text is kept;
+   ' the error is not reported to the caller.
    Try
        Select Case PrileTix.Import.Contracts.TextType.GetTypeOfText(newText)
            Case PrileTix.Import.Contracts.TextType.TextTypes.RTF
@@ -23,6 +24,7 @@ Public Sub Reset(ByVal newText As String) Implements ITextFull.Reset
                _rtf.Text = newText
        End Select
    Catch
+       _rtf.Text = newText
    End Try
 End Sub
 
@@ -41,7 +43,7 @@ Public Function ChangeText(ByVal startPos As Integer, ByVal newText As String) A
    Dim currentPosition_Text = 0
    Dim newTextLength = newText.Length
 
-   Do
+   Do While currentPosition_Text < newTextLength
        _rtf.SelectionStart = startPos
        _rtf.SelectionLength = 1
        Select Case _rtf.SelectedText
