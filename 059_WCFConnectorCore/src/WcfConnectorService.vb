@@ -52,7 +52,8 @@ Friend NotInheritable Class WcfConnectorService
         ' The time is read before the ping callback runs, so it reflects arrival rather than
         ' reply.
         Dim response As String = String.Format("Pong from {0}. Time: {1}", My.Computer.Name, My.Computer.Clock.LocalTime)
-        If OnPingRecievedEvent IsNot Nothing Then OnPingRecievedEvent(Sender)
+        Dim pinged As IWcfConnector.PingRecieved = OnPingRecievedEvent
+        If pinged IsNot Nothing Then pinged(Sender)
         Return response
     End Function
 
@@ -60,8 +61,9 @@ Friend NotInheritable Class WcfConnectorService
     ''' Proceed incoming messages
     ''' </summary>
     Public Sub SendMessage(ByVal ident As Integer, ByVal Value As String) Implements IWcfConnector.SendMessage
-        If OnMessageEvent IsNot Nothing Then
-            OnMessageEvent(New Message(ident, Value.FromBase64))
+        Dim handler As IWcfConnector.MessageHandler = OnMessageEvent
+        If handler IsNot Nothing Then
+            handler(New Message(ident, Value.FromBase64))
         Else
             ' With no subscribers, RaiseEvent does nothing and the message is dropped silently.
             RaiseEvent OnUnhandled(New ArgumentException("No MessageHandler available"))
@@ -72,10 +74,15 @@ Friend NotInheritable Class WcfConnectorService
     ''' Proceed incoming requests
     ''' </summary>
     Public Function SendRequest(ByVal ident As Integer, ByVal Value As String) As Object Implements IWcfConnector.SendRequest
-        ' Unlike SendMessage, there is no null check here, so with no message handler, or after
-        ' disposal, this throws instead of raising OnUnhandled. The reply is encoded with the
+        ' As in SendMessage, with no message handler, or after disposal, OnUnhandled is raised
+        ' and Nothing is returned. The reply is encoded with the
         ' system ANSI code page before Base64.
-        Return Convert.ToBase64String(System.Text.Encoding.Default.GetBytes(OnMessageEvent.Invoke(New Request(ident, Value.FromBase64)))).ToBase64
+        Dim handler As IWcfConnector.MessageHandler = OnMessageEvent
+        If handler Is Nothing Then
+            RaiseEvent OnUnhandled(New ArgumentException("No MessageHandler available"))
+            Return Nothing
+        End If
+        Return Convert.ToBase64String(System.Text.Encoding.Default.GetBytes(handler.Invoke(New Request(ident, Value.FromBase64)))).ToBase64
     End Function
 
     ''' <summary>
