@@ -21,11 +21,9 @@ Public Class CommandWorker
 
 #Region "Member"
 
-  '' --- BEGIN of rewrite for Compare OZ-Lists # issue 64
 
   Dim m_WeigthSettings As PrileTix.Compare.Contracts.ISettings = Nothing
 
-  '' --- END of rewrite for Compare OZ-Lists # issue 64
 
 #End Region
 
@@ -52,7 +50,6 @@ Public Class CommandWorker
         Return Nothing
       End If
 
-      '' --- BEGIN of rewrite for WPF-Compare # issue 434
       '' *** Section Checklist
 
       template.TemplateName = "Prüfprofil"
@@ -94,7 +91,6 @@ Public Class CommandWorker
       ' Every failure is passed on, so the caller gets the error instead of a missing template.
       Throw
     End Try
-    '' --- END of rewrite for WPF-Compare # issue 434
 
   End Function
 
@@ -125,7 +121,6 @@ Public Class CommandWorker
       Dim plugIn As ICore = Factory.Resolve(Of ICore)("PrileTix.Common.Contracts.ICore")
       Dim settings As ISettings = Factory.Resolve(Of ISettings)("PrileTix.Compare.Settings", Factory, plugIn, configPath)
 
-      '' --- BEGIN of rewrite for Compare OZ-Lists # issue 64
 
       m_WeigthSettings = settings
       ' Without settings the worker ends quietly, with no comparison and no protocol.
@@ -140,9 +135,7 @@ Public Class CommandWorker
         _compareUnit = New CompareUnit(Factory, textComparer.Name & " - Protokoll", settings, currentProtocol)
         If Not _compareUnit Is Nothing Then
 
-          '' --- BEGIN of rewrite for Compare OZ-Lists # issue 64
           textComparer.LoadFiles(_compareUnit, New String() {oldFile.FullName, newFile.FullName})
-          '' --- END of rewrite for Compare OZ-Lists # issue 64
 
           _compareUnit.LVLeft = textComparer.LoadLV(_compareUnit.FileList.Item(0), settings)
           ' Relies on FileList keeping the order passed to LoadFiles: index 0 (old version) goes
@@ -158,13 +151,11 @@ Public Class CommandWorker
           ' protocol are then skipped with no error.
           Dim _template = textComparer.GetTemplate(templateName, settings)
           If Not _template Is Nothing Then
-            '' --- BEGIN of rewrite for WPF-Compare # issue 434
             If settings.License = ISettings.enLicense.Lizenziert_Free Then
               ' Only the Lizenziert_Free license gets this override. It replaces whatever the
               ' configured template held with the fixed check-profile values.
               _template = SetCheckProfileSettings(_template)
             End If
-            '' --- END of rewrite for WPF-Compare # issue 434
             textComparer.AutoCompare(_compareUnit, _comparedList, _template)
             ' The protocol is written only if the compare unit carries one. Here the constructor
             ' always receives the protocol built above.
@@ -175,7 +166,6 @@ Public Class CommandWorker
               If Not dirAp.Exists Then dirAp.Create()
               textComparer.WriteProtocol(_compareUnit.Protocol, _comparedList, _compareUnit.LVLeft, _compareUnit.LVRight, settings)
             End If
-            '' --- END of rewrite for Compare OZ-Lists # issue 64
           End If
         End If
       End If
@@ -227,11 +217,9 @@ Public Class CompareUnit
         Me._Factory = factory
         Me._Settings = settings
 
-        '' --- BEGIN of rewrite for Compare OZ-Lists # issue 64
 
         Me._Template = settings.Templates.CurrentTemplate
 
-        '' --- END of rewrite for Compare OZ-Lists # issue 64
 
       Catch ex As Exception
         Me._Settings = settings
