@@ -44,6 +44,11 @@ Public Class TcpTests
                 Assert.Equal(2513, receivedType)
                 Assert.Equal("<Reg>:App^1$$$$$$x", receivedData)
             End Using
+            ' Stopping releases the port at once.
+            server.Stopp()
+            Dim again As New TcpListener(IPAddress.Loopback, port)
+            again.Start()
+            again.Stop()
         End Using
     End Sub
 
