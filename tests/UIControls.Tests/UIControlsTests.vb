@@ -155,6 +155,11 @@ Public Class UIControlsTests
         Assert.Equal("differs", selected.Items()(1).Msg)
         Assert.False(view.SelectItem(3))
         Assert.Contains("differs", protocol.ToXml())
+
+        ' Shown again, the protocol keeps one header and its rows once.
+        ShowAndWait(view, protocol, UIStyle.Office2010Blue)
+        Assert.Equal(1, view.Count())
+        Assert.Equal({"01.0010", "01.0020"}, DataRows(grid).Select(Function(r) CStr(r("msg0"))))
     End Sub
 
     ''' <summary>A position node read from an XML element, as the compare part reads its positions.</summary>
