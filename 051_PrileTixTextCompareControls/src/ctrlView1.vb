@@ -15,41 +15,41 @@ Imports UIControls.Contracts.Extensions
 Public Class ctrlView1
     Implements IActionHandler
 
-    Private ke As ILog = LogManager.GetLogger(GetType(ctrlView1))
+    Private _log As ILog = LogManager.GetLogger(GetType(ctrlView1))
     Private kf As PrileTix.Compare.Contracts.ISettings = Nothing
-    Private kg As IPlugin = Nothing
+    Private _plugin As IPlugin = Nothing
     ''' <summary>
-    ''' kh.DataSource stays Nothing until the Load handler has run. IsModified and saving both
+    ''' _bindings.DataSource stays Nothing until the Load handler has run. IsModified and saving both
     ''' depend on it being set.
     ''' </summary>
-    Private kh As Bindings = New Bindings
+    Private _bindings As Bindings = New Bindings
     ''' <summary>
     ''' Set True by a cancel and back to False only by a save, so after a cancel IsModified
     ''' reports False until the next save.
     ''' </summary>
-    Private ki As Boolean = False
+    Private _cancelledSinceSave As Boolean = False
     ''' <summary>
     ''' Highest Order among the tree node settings, recomputed by GetOrderNumber. A newly
-    ''' selected entry gets kj + 1.
+    ''' selected entry gets _maxOrder + 1.
     ''' </summary>
-    Private kj As Integer = 0
+    Private _maxOrder As Integer = 0
     Private kk As Integer = 0
     Private kl As Boolean = False
-    Private km As ICore = Nothing
-    Private kn As String = String.Empty
+    Private _core As ICore = Nothing
+    Private _assemblyName As String = String.Empty
     ''' <summary>
     ''' Snapshot of the tree node settings taken on every Load. Cancel rebuilds the list from
     ''' it.
     ''' </summary>
-    Private ko As IList(Of ITreeNodeSetting) = Nothing
-    Private kp As IRgTextCompare = Nothing
+    Private _treeNodeSnapshot As IList(Of ITreeNodeSetting) = Nothing
+    Private _ribbonGroups As IRgTextCompare = Nothing
     Private kq As Integer = 0
     ''' <summary>
-    ''' kr and ks buffer ShowProtocol and ShowDiffItems; they reach the settings only on
+    ''' _pendingShowProtocol and _pendingShowDiffItems buffer ShowProtocol and ShowDiffItems; they reach the settings only on
     ''' cmdSave.
     ''' </summary>
-    Private kr As Boolean = False
-    Private ks As Boolean = False
+    Private _pendingShowProtocol As Boolean = False
+    Private _pendingShowDiffItems As Boolean = False
 
     Public Event OnCommand As IActionHandler.OnCommandEventHandler Implements IActionHandler.OnCommand
 
@@ -70,16 +70,16 @@ Public Class ctrlView1
             ' handlers fire here, and StatisticCheckBox writes into the settings.
             CType(kf, IChangeTracker).BeginEdit()
 
-            kg = plugin
-            km = CType(plugin, INotifier).Core
+            _plugin = plugin
+            _core = CType(plugin, INotifier).Core
 
-            kn = System.Reflection.Assembly.GetExecutingAssembly.GetName.Name
+            _assemblyName = System.Reflection.Assembly.GetExecutingAssembly.GetName.Name
 
-            kp = rgTextCompare
+            _ribbonGroups = rgTextCompare
 
             fillcontrols(ProtocolRegionComboBox, kf)
             ' Assigning Checked raises CheckedChanged only when it differs from the designer's
-            ' False. kr and ks therefore pick up True values here, keep False otherwise, and
+            ' False. _pendingShowProtocol and _pendingShowDiffItems therefore pick up True values here, keep False otherwise, and
             ' match the settings either way.
             ProtocolCheckBox.Checked = kf.ShowProtocol
             ProtocolRegionComboBox.Enabled = False
@@ -103,7 +103,7 @@ Public Class ctrlView1
         Try
 
             If (Not kf Is Nothing) Then
-                With kh
+                With _bindings
                     .AddCheckBox(NavDiffCheckBox, "NavDiffItems", kf.NavDiffItems)
                 End With
             End If
@@ -200,7 +200,7 @@ Public Class ctrlView1
             StatisticCheckBox.Checked = kf.ShowStatistic
 
             ' From here on IsModified can return True and a save writes the settings.
-            kh.DataSource = kf
+            _bindings.DataSource = kf
 
             ' Assigning the grid's DataSource raises DataSourceChanged, which builds the extra
             ' columns.
@@ -208,10 +208,10 @@ Public Class ctrlView1
             Dim oz As Integer = kf.OZFormatLength
 
             ' The snapshot holds the Clone of each entry, not the entries the grid edits.
-            ko = New List(Of ITreeNodeSetting)
+            _treeNodeSnapshot = New List(Of ITreeNodeSetting)
             For Each item As ITreeNodeSetting In kf.TreeNodeSettings
                 item = item.Clone
-                ko.Add(item)
+                _treeNodeSnapshot.Add(item)
             Next
 
             ' Only visible controls down to three nesting levels are translated; deeper or
@@ -255,7 +255,7 @@ Public Class ctrlView1
     End Sub
 
     ''' <summary>
-    ''' All MsgText overloads go through kg. With kg Nothing, or on any logged error, the passed
+    ''' All MsgText overloads go through _plugin. With _plugin Nothing, or on any logged error, the passed
     ''' text comes back (an empty string for this overload), so callers never get an exception
     ''' from a lookup.
     ''' </summary>
@@ -265,13 +265,13 @@ Public Class ctrlView1
 
         Try
 
-            If (Not kg Is Nothing) Then
-                text = kg.MsgText(Me.Name, ctrl, String.Empty, String.Empty, params)
+            If (Not _plugin Is Nothing) Then
+                text = _plugin.MsgText(Me.Name, ctrl, String.Empty, String.Empty, params)
             End If
 
         Catch exp As Exception
 
-            ke.Error(exp.Message, exp)
+            _log.Error(exp.Message, exp)
 
         End Try
 
@@ -283,13 +283,13 @@ Public Class ctrlView1
 
         Try
 
-            If (Not kg Is Nothing) Then
-                text = kg.MsgText(Me.Name, ctrl, text, String.Empty, params)
+            If (Not _plugin Is Nothing) Then
+                text = _plugin.MsgText(Me.Name, ctrl, text, String.Empty, params)
             End If
 
         Catch exp As Exception
 
-            ke.Error(exp.Message, exp)
+            _log.Error(exp.Message, exp)
 
         End Try
 
@@ -301,13 +301,13 @@ Public Class ctrlView1
 
         Try
 
-            If (Not kg Is Nothing) Then
-                text = kg.MsgText(Me.Name, ctrl, text, hint, params)
+            If (Not _plugin Is Nothing) Then
+                text = _plugin.MsgText(Me.Name, ctrl, text, hint, params)
             End If
 
         Catch exp As Exception
 
-            ke.Error(exp.Message, exp)
+            _log.Error(exp.Message, exp)
 
         End Try
 
@@ -323,15 +323,15 @@ Public Class ctrlView1
 
         Try
 
-            If (Not kg Is Nothing) Then
-                text = kg.MsgText(Me.Name, ctrlName, text, params)
+            If (Not _plugin Is Nothing) Then
+                text = _plugin.MsgText(Me.Name, ctrlName, text, params)
             End If
 
             Return text
 
         Catch exp As Exception
 
-            ke.Error(exp.Message, exp)
+            _log.Error(exp.Message, exp)
 
         End Try
 
@@ -397,14 +397,14 @@ Public Class ctrlView1
     End Sub
 
     ''' <summary>
-    ''' Unlike most handlers here, errors are logged and not rethrown. kg must implement
+    ''' Unlike most handlers here, errors are logged and not rethrown. _plugin must implement
     ''' ITextCompare.
     ''' </summary>
     Private Sub ControlStyle(ByVal sender As Object, ByVal e As System.EventArgs) Handles MyBase.BackColorChanged
 
         Try
 
-            Dim style As UIStyle = (CType(kg, ITextCompare)).Style
+            Dim style As UIStyle = (CType(_plugin, ITextCompare)).Style
 
             If style = UIStyle.Metro Then
                 OptionsPanel.BackColor = Color.LightGray
@@ -440,7 +440,7 @@ Public Class ctrlView1
 
         Catch exp As Exception
 
-            ke.Error(exp.Message, exp)
+            _log.Error(exp.Message, exp)
 
         End Try
 
@@ -450,7 +450,7 @@ Public Class ctrlView1
 
         Try
         Catch exp As Exception
-            ke.Error(exp.Message, exp)
+            _log.Error(exp.Message, exp)
         End Try
 
     End Sub
@@ -636,7 +636,7 @@ Public Class ctrlView1
 
         Catch exp As Exception
 
-            ke.Debug(exp)
+            _log.Debug(exp)
             Throw
 
         End Try
@@ -813,19 +813,19 @@ Public Class ctrlView1
     End Sub
 
     ''' <summary>
-    ''' Example: with kj = 3, a newly selected entry with Order 0 gets 4, while an entry that
-    ''' already has an Order keeps it. Deselecting zeroes Order and lowers kj by one.
+    ''' Example: with _maxOrder = 3, a newly selected entry with Order 0 gets 4, while an entry that
+    ''' already has an Order keeps it. Deselecting zeroes Order and lowers _maxOrder by one.
     ''' </summary>
     Private Sub SetTreeNodeSortNumber(ByVal nst As ITreeNodeSetting)
 
         Try
             If nst.IsSelected Then
                 If nst.Order = 0 Then
-                    nst.Order = kj + 1
+                    nst.Order = _maxOrder + 1
                 End If
             Else
                 nst.Order = 0
-                kj -= 1
+                _maxOrder -= 1
             End If
 
         Catch exp As Exception
@@ -837,7 +837,7 @@ Public Class ctrlView1
     ''' <summary>
     ''' Renumbers selected entries 1..n in their current sort order, closing gaps; unselected
     ''' entries get 0. Example: selected 2, 5, 7 plus one unselected become 1, 2, 3 and 0, with
-    ''' kj = 3. LINQ ordering is stable, so equal Orders keep list order. nstItems is ByVal, so
+    ''' _maxOrder = 3. LINQ ordering is stable, so equal Orders keep list order. nstItems is ByVal, so
     ''' the caller must assign the returned list.
     ''' </summary>
     Private Function ArrangeOrder(ByVal nstItems As IList(Of ITreeNodeSetting)) As IList(Of ITreeNodeSetting)
@@ -859,17 +859,17 @@ Public Class ctrlView1
 
                 ' All Orders were zeroed above, so numbering starts at 1 and each selected
                 ' entry takes the highest so far plus one.
-                kj = GetOrderNumber(nstList)
+                _maxOrder = GetOrderNumber(nstList)
 
                 If nst.IsSelected Then
-                    nst.Order = kj + 1
+                    nst.Order = _maxOrder + 1
                 Else
                     nst.Order = 0
                 End If
 
             Next
 
-            kj = GetOrderNumber(nstList)
+            _maxOrder = GetOrderNumber(nstList)
             nstList = (From x In nstList Order By -1 * (CInt(Not x.IsSelected) * 100) + x.Order Select x).ToList
 
             nstItems = nstList
@@ -964,7 +964,7 @@ Public Class ctrlView1
             Dim clm As C1.Win.C1TrueDBGrid.C1DataColumn = DiffGrid.Columns(e.ColIndex)
             Dim content As String = DiffGrid.Item(DiffGrid.Row, DiffGrid.Col).ToString
 
-            ke.Debug("BeforeColEdit (" & content & ")")
+            _log.Debug("BeforeColEdit (" & content & ")")
 
             ' Edited text is black even in columns whose cells are drawn grey.
             e.Column.EditorStyle.ForeColor = Color.Black
@@ -1084,7 +1084,7 @@ Public Class ctrlView1
                 ClearPriority()
 
                 If Not kf Is Nothing Then
-                    kj = GetOrderNumber(kf.TreeNodeSettings)
+                    _maxOrder = GetOrderNumber(kf.TreeNodeSettings)
                 End If
 
             End If
@@ -1164,7 +1164,7 @@ Public Class ctrlView1
 
         Catch exp As Exception
 
-            ke.Debug(exp)
+            _log.Debug(exp)
             Throw
 
         End Try
@@ -1173,9 +1173,9 @@ Public Class ctrlView1
 
     ''' <summary>
     ''' Shifts any other selected entry already at position down by one, cascading while below
-    ''' kj. Example: A=1, B=2, C=3, kj=3, and C is set to 1. A moves to 2 and B moves to 3; no
-    ''' other entry holds 3, so it stops at C1, A2, B3. At or past kj only the colliding entry
-    ''' moves, and kj becomes position + 1.
+    ''' _maxOrder. Example: A=1, B=2, C=3, _maxOrder=3, and C is set to 1. A moves to 2 and B moves to 3; no
+    ''' other entry holds 3, so it stops at C1, A2, B3. At or past _maxOrder only the colliding entry
+    ''' moves, and _maxOrder becomes position + 1.
     ''' </summary>
     Private Sub AddPriority(ByVal position As Integer, ByVal text As String)
 
@@ -1189,7 +1189,7 @@ Public Class ctrlView1
             If Not fnst Is Nothing Then
 
                 Select Case position
-                    Case Is < kj
+                    Case Is < _maxOrder
 
                         If Not fnst Is Nothing Then
                             fnst.Order += 1
@@ -1201,18 +1201,18 @@ Public Class ctrlView1
                             AddPriority(fnst.Order, text)
                         End If
 
-                    Case Is >= kj
+                    Case Is >= _maxOrder
 
                         If Not fnst Is Nothing Then
                             fnst.Order += 1
-                            kj = position + 1
+                            _maxOrder = position + 1
                         Else
-                            kj = position
+                            _maxOrder = position
                         End If
 
                     Case Else
 
-                        ke.Warn("Fehler add Prority")
+                        _log.Warn("Fehler add Prority")
 
                 End Select
 
@@ -1292,11 +1292,11 @@ Public Class ctrlView1
                                 Exit Select
                             Case 0
 
-                                ' Order matters: unselected entries are zeroed, kj recomputed,
+                                ' Order matters: unselected entries are zeroed, _maxOrder recomputed,
                                 ' the toggled entry numbered, then all renumbered.
                                 ClearPriority()
 
-                                kj = GetOrderNumber(kf.TreeNodeSettings)
+                                _maxOrder = GetOrderNumber(kf.TreeNodeSettings)
 
                                 SetTreeNodeSortNumber(nst)
 
@@ -1357,7 +1357,7 @@ Public Class ctrlView1
 
         Catch ex As Exception
 
-            ke.Debug(ex)
+            _log.Debug(ex)
             Throw
 
         End Try
@@ -1540,15 +1540,15 @@ Public Class ctrlView1
                 Case IActionHandler.ActionFlags.cmdSave
                     ' The buffered checkbox values are written before SaveControlTraks so that
                     ' the save includes them.
-                    kf.ShowProtocol = kr
-                    kf.ShowDiffItems = ks
-                    ki = False
+                    kf.ShowProtocol = _pendingShowProtocol
+                    kf.ShowDiffItems = _pendingShowDiffItems
+                    _cancelledSinceSave = False
                     SaveControlTraks()
 
                 Case IActionHandler.ActionFlags.cmdCancel
                     CancelControlTraks()
                 Case Else
-                    ke.Warn("Keine Option gefunden")
+                    _log.Warn("Keine Option gefunden")
             End Select
 
             Return Nothing
@@ -1576,21 +1576,21 @@ Public Class ctrlView1
 
     Private Function IsModifiedIntern() As Boolean
         ' True only after Load, with the settings modified and no cancel since the last save.
-        Return (Not kh.DataSource Is Nothing) AndAlso (kf.IsModified And (Not ki))
+        Return (Not _bindings.DataSource Is Nothing) AndAlso (kf.IsModified And (Not _cancelledSinceSave))
     End Function
 
     Private Sub SaveControlTraks()
 
         Try
 
-            If (Not kh.DataSource Is Nothing) Then
+            If (Not _bindings.DataSource Is Nothing) Then
 
                 CType(kf, IChangeTracker).AcceptChanges()
                 kf.Save()
 
-                ' kp is optional; without it the settings are saved but not applied.
-                If (Not kp Is Nothing) Then
-                    kp.ApplyCurrentSettings(kf)
+                ' _ribbonGroups is optional; without it the settings are saved but not applied.
+                If (Not _ribbonGroups Is Nothing) Then
+                    _ribbonGroups.ApplyCurrentSettings(kf)
                 End If
 
             End If
@@ -1608,10 +1608,10 @@ Public Class ctrlView1
         Try
 
             ' Set first, so IsModified reports False even if the rollback throws.
-            ki = True
+            _cancelledSinceSave = True
 
             If (Not kf Is Nothing) Then
-                ke.Debug("Cancel(): IsChanged: " & CType(kf, IChangeTracker).IsChanged.ToString)
+                _log.Debug("Cancel(): IsChanged: " & CType(kf, IChangeTracker).IsChanged.ToString)
 
                 ' The rollback runs only when something changed. The list is still replaced
                 ' from the snapshot and saved every time.
@@ -1648,9 +1648,9 @@ Public Class ctrlView1
 
                 nstList = New List(Of ITreeNodeSetting)
 
-                If (Not ko Is Nothing) Then
+                If (Not _treeNodeSnapshot Is Nothing) Then
 
-                    For Each nneu As ITreeNodeSetting In ko
+                    For Each nneu As ITreeNodeSetting In _treeNodeSnapshot
                         nst = nneu.Clone
                         nstList.Add(nst)
                     Next
@@ -1677,7 +1677,7 @@ Public Class ctrlView1
 
             ' Kept until cmdSave, unlike the statistic option, which writes to the settings at
             ' once.
-            kr = ProtocolCheckBox.Checked
+            _pendingShowProtocol = ProtocolCheckBox.Checked
 
         Catch ex As Exception
 
@@ -1705,7 +1705,7 @@ Public Class ctrlView1
 
         Try
 
-            ks = DiffItemsCheckBox.Checked
+            _pendingShowDiffItems = DiffItemsCheckBox.Checked
 
         Catch ex As Exception
 
