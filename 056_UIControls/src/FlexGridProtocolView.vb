@@ -16,11 +16,11 @@ Public Class FlexGridProtocolView
     Private statusMap As IDictionary(Of Contracts.IMessage.MessageLevel, String) = New Dictionary(Of Contracts.IMessage.MessageLevel, String)()
     Private _GridSelectedItemEventEnable As Boolean = True
     Private GroupColumnMenuItem As ToolStripMenuItem = Nothing
-    Private GrisFilledComlete As Boolean = True
+    Private GridBusy As Boolean = True
     Private pendingShows As Queue(Of Action) = New Queue(Of Action)()
 
 
-    Private clipboardData As System.Collections.Hashtable = New System.Collections.Hashtable()
+    Private menuColumnInfos As System.Collections.Hashtable = New System.Collections.Hashtable()
     Private ProtocolIdField As Integer = -1
 
     Private StatusProtocol As Contracts.IProtocol = Nothing
@@ -107,7 +107,7 @@ Public Class FlexGridProtocolView
 
     Private Sub _FlexGrid_BeforeRowColChange(ByVal sender As Object, ByVal e As C1.Win.C1FlexGrid.RangeEventArgs)
         Try
-            If Not GrisFilledComlete Then
+            If Not GridBusy Then
                 ' Header rows carry no item, so leaving one raises nothing.
                 If _FlexGrid.Rows(e.OldRange.TopRow).IsNode Then
                     Return
@@ -139,7 +139,7 @@ Public Class FlexGridProtocolView
     Private Sub _FlexGrid_AfterRowColChange(ByVal sender As Object, ByVal e As C1.Win.C1FlexGrid.RangeEventArgs)
 
         Try
-            If Not GrisFilledComlete Then
+            If Not GridBusy Then
                 Dim itemId As Integer = CInt(_FlexGrid.GetData(e.NewRange.TopRow, _FlexGrid.Cols(Columns.item_id.Name).Index))
                 Dim protocolIdRaw As Object = _FlexGrid.GetData(e.NewRange.TopRow, _FlexGrid.Cols(Columns.protocol_id.Name).Index)
                 Dim protocolId As Guid = If(protocolIdRaw Is Nothing, Nothing, CType(protocolIdRaw, Guid))
@@ -216,7 +216,7 @@ Public Class FlexGridProtocolView
     End Function
 
     Private Sub _FlexGrid_AfterFilter(ByVal sender As Object, ByVal e As EventArgs) Handles _FlexGrid.AfterFilter
-        If GrisFilledComlete Then Return 'if grid  filled in not filter event
+        If GridBusy Then Return 'if grid  filled in not filter event
         _FilterDefinition = _FlexGrid.FilterDefinition
         RaiseEvent FilterChanged(_FilterDefinition)
 
@@ -376,7 +376,7 @@ Public Class FlexGridProtocolView
             dwGrid = Nothing
             ' Runs whether loading succeeded or failed, so selection events, filter events and
             ' Clear are enabled again.
-            GrisFilledComlete = False
+            GridBusy = False
             If pendingShows.Count > 0 Then pendingShows.Dequeue().Invoke()
 
         End Try
@@ -422,12 +422,12 @@ Public Class FlexGridProtocolView
             Dim protocolDescriptor = FindProtocolDescriptor(protocol.Id)
             If protocolDescriptor IsNot Nothing Then
                 ' The protocol is shown again, so its old header and rows are replaced.
-                GrisFilledComlete = True
+                GridBusy = True
                 Try
                     _FlexGrid.Rows.RemoveRange(protocolDescriptor.Root.Index, protocolDescriptor.Data.r2 - protocolDescriptor.Data.r1 + 2)
                 Catch
                 End Try
-                GrisFilledComlete = False
+                GridBusy = False
                 Protocols.Remove(protocolDescriptor)
             End If
             protocolDescriptor = New ProtocolDescriptor() With {.Protocol = protocol}
@@ -537,14 +537,14 @@ Public Class FlexGridProtocolView
                 AddHandler dwGrid.ProgressChanged, AddressOf ProgressChanged
                 ' Set before the worker starts. While it is True, selection events and
                 ' FilterChanged are not raised, and Clear and ClearAll return at once.
-                GrisFilledComlete = True
+                GridBusy = True
                 dwGrid.RunWorkerAsync(protocolDescriptor)
 
                 ' Collapses all nodes, then opens only the new header.
                 .Tree.Show(0)
                 root.Node.Expanded = True
 
-                ' Fills the column submenu and clipboardData from this protocol.
+                ' Fills the column submenu and menuColumnInfos from this protocol.
                 Me.SetHeaderColumnInfo(protocol, columnInfo)
                 RemoveHandler protocol.ColumnPropertyChanged, AddressOf SetColumnProperties
                 AddHandler protocol.ColumnPropertyChanged, AddressOf SetColumnProperties
@@ -610,7 +610,7 @@ Public Class FlexGridProtocolView
     Private Sub SetHeaderColumnInfo(Optional ByVal protocol As Contracts.IProtocol = Nothing, Optional ByVal columnInfo As String = "")
         Try
             Me.GroupColumnMenuItem.DropDownItems.Clear()
-            clipboardData.Clear()
+            menuColumnInfos.Clear()
 
 
             If _FlexGrid IsNot Nothing AndAlso protocol IsNot Nothing Then
@@ -636,7 +636,7 @@ Public Class FlexGridProtocolView
                             .Checked = visible})
                         ' Keeps the ColumnInfo for each menu entry so a click can update its
                         ' Visible value.
-                        clipboardData.Add(column.ColumnName, columnProperty)
+                        menuColumnInfos.Add(column.ColumnName, columnProperty)
                     End If
                 Next
             End If
@@ -650,8 +650,8 @@ Public Class FlexGridProtocolView
 
             Dim targetItem As ToolStripMenuItem = CType(sender, ToolStripMenuItem)
             _FlexGrid.Cols(targetItem.Name).Visible = targetItem.Checked
-            If clipboardData.ContainsKey(targetItem.Name) Then
-                Dim columnProperty As Contracts.ColumnInfo = CType(clipboardData.Item(targetItem.Name), Contracts.ColumnInfo)
+            If menuColumnInfos.ContainsKey(targetItem.Name) Then
+                Dim columnProperty As Contracts.ColumnInfo = CType(menuColumnInfos.Item(targetItem.Name), Contracts.ColumnInfo)
                 columnProperty.Visible = targetItem.Checked
             End If
 
@@ -674,12 +674,12 @@ Public Class FlexGridProtocolView
     Public Sub Clear(ByVal protocol As Contracts.IProtocol) Implements Contracts.IProtocolView.Clear
         ' Also refuses re-entry while another Clear is running, since that Clear holds the
         ' flag.
-        If GrisFilledComlete Then Return
+        If GridBusy Then Return
         Try
             Dim protocolDescriptor As ProtocolDescriptor = FindProtocolDescriptor(protocol.Id)
             If protocolDescriptor IsNot Nothing Then
                 ' Suppresses selection and filter events while rows are removed.
-                GrisFilledComlete = True
+                GridBusy = True
                 With _FlexGrid
                     If protocolDescriptor IsNot Nothing Then
                         Try
@@ -703,14 +703,14 @@ Public Class FlexGridProtocolView
         Catch
             Throw
         Finally
-            GrisFilledComlete = False
+            GridBusy = False
         End Try
     End Sub
 
 
     Public Sub ClearAll() Implements Contracts.IProtocolView.ClearAll
         Try
-            If GrisFilledComlete Then Return
+            If GridBusy Then Return
             If Protocols.Count > 0 Then
                 ClearingAll = True
                 ' Each pass relies on Clear removing one descriptor from Protocols.
