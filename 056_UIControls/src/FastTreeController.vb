@@ -15,7 +15,7 @@ Public Class FastTreeController
     ''' this is True. Show sets it True. The tree-event handlers set it False while they write into
     ''' a node, so that write is not sent back to the tree.
     ''' </summary>
-    Private mCrtl As Boolean = False
+    Private mForwardNodeChanges As Boolean = False
     Public Event NodeSelectionChanged As ITreeViewController.NodeSelectionChangedEventHandler Implements ITreeViewController.NodeSelectionChanged
     Public Event NodeCheckStateChanged As ITreeViewController.NodeCheckStateChangedEventHandler Implements ITreeViewController.NodeCheckStateChanged
     Private mImageList As ImageList = Nothing
@@ -40,7 +40,7 @@ Public Class FastTreeController
         Try
             mTreeControl = fastTree
             mImageList = imageList
-            mCrtl = False
+            mForwardNodeChanges = False
             bindEvents()
         Catch
             Throw
@@ -295,7 +295,7 @@ Public Class FastTreeController
                 bindEvents()
                 ' Set before Build, so node changes are forwarded to the tree from the moment the
                 ' tree exists.
-                mCrtl = True
+                mForwardNodeChanges = True
                 .Build(Me.mRootNode)
             End With
         Catch
@@ -313,7 +313,7 @@ Public Class FastTreeController
             Me.DataSource = Nothing
             ' After this the controller no longer answers tree callbacks until the next Show.
             unbindEvents()
-            mCrtl = False
+            mForwardNodeChanges = False
         Catch
             Throw
         End Try
@@ -449,14 +449,14 @@ Public Class FastTreeController
         Try
             Dim curNode = DirectCast(e.Node, IListNode)
             'Меняем состояние чекбокса у узла
-            Me.mCrtl = False
+            Me.mForwardNodeChanges = False
             curNode.Checked = e.Checked
             RaiseEvent NodeCheckStateChanged(curNode, e.Checked)
-            Me.mCrtl = True
+            Me.mForwardNodeChanges = True
         Catch
             Throw
         Finally
-            Me.mCrtl = True
+            Me.mForwardNodeChanges = True
         End Try
     End Sub
 
@@ -517,12 +517,12 @@ Public Class FastTreeController
         Dim curNode As IListNode = CType(e.Node, IListNode)
         ' Same guard as the check handler: curNode.Selected is written from the tree's state, so
         ' this write must not be sent back as a new selection.
-        Me.mCrtl = False
+        Me.mForwardNodeChanges = False
         curNode.Selected = e.Selected
         ' mEnableEvents only suppresses the outgoing event. The node's Selected value is updated
         ' either way.
         If Me.mEnableEvents Then RaiseEvent NodeSelectionChanged(CType(e.Node, IListNode), e.Selected)
-        Me.mCrtl = True
+        Me.mForwardNodeChanges = True
     End Sub
 
 
@@ -633,7 +633,7 @@ Public Class FastTreeController
     ''' будет происходить через этот фабричный метод</remarks>
     Public Sub PropertyChangedHandler(PropertyName As String, Node As IListNode) Implements ITreeViewController.PropertyChangedHandler
         Try
-            If Me.mCrtl Then
+            If Me.mForwardNodeChanges Then
                 Select Case PropertyName
                     Case "BackColor"
                         'Задаём новое свойство цвет фона 
@@ -684,9 +684,9 @@ Public Class FastTreeController
                         ProcessProcTextChanged(Node)
                 End Select
             End If
-            ' This runs after every notification, including ones ignored because mCrtl was False.
+            ' This runs after every notification, including ones ignored because mForwardNodeChanges was False.
             ' So one suppressed change turns forwarding back on for the next one.
-            Me.mCrtl = True
+            Me.mForwardNodeChanges = True
         Catch
             Throw
         End Try
