@@ -156,7 +156,7 @@ Public Class rgTextCompare
             m_rBtnTrial = CType(rgTrial.Items("BtnBuyLizenz"), C1.Win.C1Ribbon.RibbonButton)
 
             ' m_CmbFontSize must already be assigned above.
-            FillVipPostCodeWidth(80)
+            FillFontSizeItems(80)
             'FillCmBX Type
             FillCmbModeView(m_CmbModeView)
             'FillCmBX Sync
@@ -372,11 +372,11 @@ Public Class rgTextCompare
 
 #Region "Fill Compare Objects"
 
-#Region "Interface FillVipPostWidth"
-    Private Sub FillVipPostCodeWidth(ByVal maxWidth As Integer)
+#Region "Interface FillFontSizeItems"
+    Private Sub FillFontSizeItems(ByVal maxSize As Integer)
         Try
-            Dim minStartWidth As Integer = 7
-            For i As Integer = minStartWidth To maxWidth
+            Dim minSize As Integer = 7
+            For i As Integer = minSize To maxSize
                 ' Because the body also increments i, every pass adds an even size. 7 becomes 8,
                 ' the loop step makes 9, that becomes 10, and so on up to 80, giving 37 entries.
                 ' Items are appended without clearing, so a second call would duplicate them.
