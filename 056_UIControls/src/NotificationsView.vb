@@ -37,9 +37,8 @@ Public Class NotificationsView
 
             AddHandler MyBase.BeforeSelectedItemChanged, AddressOf BeforeSelectedItemChanged_Handler
             AddHandler MyBase.AfterSelectedItemChanged, AddressOf AfterSelectedItemChanged_Handler
-            ' The one-parameter overload is chosen here, so a removal in the base raises this
-            ' view's AfterRemoveProtocol.
-            AddHandler MyBase.AfterRemoveProtocol, AddressOf BeforeSelectedItemChanged_Handler
+            ' A removal in the base raises this view's AfterRemoveProtocol.
+            AddHandler MyBase.AfterRemoveProtocol, AddressOf AfterRemoveProtocol_Handler
 
 
         Catch ex As Exception
@@ -62,11 +61,11 @@ Public Class NotificationsView
     Private Sub BeforeSelectedItemChanged_Handler(ByVal sender As IProtocol, ByVal msg As IMessage)
         Try
             ' A sender that is not INotifications throws InvalidCastException, which is rethrown.
-            Dim [not] As INotifications = DirectCast(sender, INotifications)
-            Dim notx As INotification = [not].Item(msg.Id)
+            Dim sourceNotifications As INotifications = DirectCast(sender, INotifications)
+            Dim selectedNotification As INotification = sourceNotifications.Item(msg.Id)
             ' Messages with no matching notification raise nothing.
-            If notx IsNot Nothing Then
-                RaiseEvent BeforeSelectedItemChanged([not], notx)
+            If selectedNotification IsNot Nothing Then
+                RaiseEvent BeforeSelectedItemChanged(sourceNotifications, selectedNotification)
             End If
         Catch
             Throw
@@ -75,17 +74,17 @@ Public Class NotificationsView
 
     Private Sub AfterSelectedItemChanged_Handler(ByVal sender As IProtocol, ByVal msg As IMessage)
         Try
-            Dim [not] As INotifications = DirectCast(sender, INotifications)
-            Dim notx As INotification = [not].Item(msg.Id)
-            If notx IsNot Nothing Then
-                RaiseEvent AfterSelectedItemChanged([not], notx)
+            Dim sourceNotifications As INotifications = DirectCast(sender, INotifications)
+            Dim selectedNotification As INotification = sourceNotifications.Item(msg.Id)
+            If selectedNotification IsNot Nothing Then
+                RaiseEvent AfterSelectedItemChanged(sourceNotifications, selectedNotification)
             End If
         Catch
             Throw
         End Try
     End Sub
 
-    Private Sub BeforeSelectedItemChanged_Handler(ByVal sender As IProtocol)
+    Private Sub AfterRemoveProtocol_Handler(ByVal sender As IProtocol)
         RaiseEvent AfterRemoveProtocol(sender)
     End Sub
 
