@@ -809,19 +809,19 @@ Public Class ctrlWorkSpace
     ''' Sortieren
     ''' </summary>
     ''' <param name="navListNav"></param>
-    ''' <param name="navListsimilar"></param>
+    ''' <param name="candidateNodes"></param>
     ''' <param name="excludedNodes">Knoten die aktiv bleiben</param>
     ''' <returns></returns>
     ''' <remarks></remarks>
     Private Function UpdateListNavigator(ByRef navListNav As NavigationList.Contracts.IListNavigator(Of UIControls.Contracts.IListNode), _
-                                         ByRef navListsimilar As IList(Of UIControls.Contracts.IListNode), _
+                                         ByRef candidateNodes As IList(Of UIControls.Contracts.IListNode), _
                                          ByVal excludedNodes As IList(Of UIControls.Contracts.IListNode) _
                                          ) As NavigationList.Contracts.IListNavigator(Of UIControls.Contracts.IListNode)
-        ' Disables every node of navListsimilar that is not in excludedNodes and enables every
+        ' Disables every node of candidateNodes that is not in excludedNodes and enables every
         ' other node of the navigator's list. excludedNodes must be non-null. ClearProgress in
         ' Finally also runs after the early returns, before StartProgress was ever called.
         Try
-            If navListsimilar Is Nothing Then Return Nothing
+            If candidateNodes Is Nothing Then Return Nothing
             If navListNav Is Nothing Then Return Nothing
 
             Dim blnCancel As Boolean = False
@@ -835,16 +835,16 @@ Public Class ctrlWorkSpace
                                                                           True, _
                                                                           String.Empty)
 
-            Dim similarnodes As IList(Of UIControls.Contracts.IListNode) = (From ele As UIControls.Contracts.IListNode In navListsimilar _
+            Dim nodesToDisable As IList(Of UIControls.Contracts.IListNode) = (From ele As UIControls.Contracts.IListNode In candidateNodes _
                                           Where Not excludedNodes.Contains(ele) _
                                           Select ele _
                                           Order By ele.Id).ToList
-            If Not similarnodes Is Nothing Then
+            If Not nodesToDisable Is Nothing Then
                 For Each node As UIControls.Contracts.IListNode In navListNav.List
 
 
                     ' Enabled is written only when the value actually changes.
-                    If similarnodes.Count > 0 AndAlso similarnodes.Contains(node) Then
+                    If nodesToDisable.Count > 0 AndAlso nodesToDisable.Contains(node) Then
                         If node.Enabled Then node.Enabled = False
                     Else
                         If Not node.Enabled Then node.Enabled = True
@@ -876,8 +876,8 @@ Public Class ctrlWorkSpace
     Private Function UpdateListNavigator(ByRef navListNav As NavigationList.Contracts.IListNavigator(Of UIControls.Contracts.IListNode), _
                                         ByVal navDiffItems As Boolean, _
                                         ByRef posList As IList(Of UIControls.Contracts.IListNode), _
-                                        ByRef bListVPosesDiff As IList(Of UIControls.Contracts.IListNode), _
-                                        ByRef bListVPosesSimilar As IList(Of UIControls.Contracts.IListNode) _
+                                        ByRef diffNodes As IList(Of UIControls.Contracts.IListNode), _
+                                        ByRef unmatchedNodes As IList(Of UIControls.Contracts.IListNode) _
                                         ) As NavigationList.Contracts.IListNavigator(Of UIControls.Contracts.IListNode)
         Try
             ' Nodeliste prüfen
@@ -891,9 +891,9 @@ Public Class ctrlWorkSpace
                 navListNav = UpdateListNavigator(navListNav, posList)
             Else
                 ' liste prüfen
-                If bListVPosesSimilar Is Nothing OrElse bListVPosesDiff Is Nothing Then Return Nothing
+                If unmatchedNodes Is Nothing OrElse diffNodes Is Nothing Then Return Nothing
 
-                Dim nodes As IList(Of UIControls.Contracts.IListNode) = bListVPosesSimilar.Concat(bListVPosesDiff).ToList
+                Dim nodes As IList(Of UIControls.Contracts.IListNode) = unmatchedNodes.Concat(diffNodes).ToList
 
                 ' When both marker lists are empty, the navigator is returned as it is and no
                 ' Enabled flag changes.
