@@ -250,17 +250,17 @@ Partial Public Class ctrlGenerals
 		End Try
 	End Sub
 
-	Private Sub ApplyTemplate(ByVal cmbTemplate As IRgTextCompare, ByVal template As ITemplate)
+	Private Sub ApplyTemplate(ByVal ribbonGroups As IRgTextCompare, ByVal template As ITemplate)
 		Try
 			Dim sw As New Stopwatch
 			sw.Start()
 			' init dropDownList with user templates
-			cmbTemplate.FillCmbTemplate(Me.m_Settings, cmbTemplate.CmbTemplate)
+			ribbonGroups.FillCmbTemplate(Me.m_Settings, ribbonGroups.CmbTemplate)
 			' Apply current templates parameter for RibbonGroup CmbTemplate
-			cmbTemplate.ApplyCurrentTemplate(template)
+			ribbonGroups.ApplyCurrentTemplate(template)
 
 			' Update enable status depending on rights
-			cmbTemplate.MakeRGControlsEnabled(template)
+			ribbonGroups.MakeRGControlsEnabled(template)
 			sw.[Stop]()
 			' The elapsed time is zero-padded to three digits, so 7 ms is logged as "007".
 			Me.m_Log.Debug("Init ModalDialog with Templates needs " + sw.ElapsedMilliseconds.ToString("000") + " ms")
