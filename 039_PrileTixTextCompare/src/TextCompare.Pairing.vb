@@ -48,15 +48,15 @@ Partial Public Class TextCompare
             Dim sortedRightShortText As IList(Of UIControls.Contracts.IListNode)
             sortedRightShortText = (From x In rightNodes Where (TypeOf (x) Is ITextDiffNode) Select x Order By (CType(x, ITextDiffNode).OrgNr)).ToList
 
-            Dim IgnoredNames As List(Of String)
-            IgnoredNames = (From x In sortedLeftShortText Where Not CType(x, ITextDiffNode).DiffFieldList Is Nothing Select CType(x, ITextDiffNode).ShortText).ToList
+            Dim leftShortTexts As List(Of String)
+            leftShortTexts = (From x In sortedLeftShortText Where Not CType(x, ITextDiffNode).DiffFieldList Is Nothing Select CType(x, ITextDiffNode).ShortText).ToList
             Dim sortedRightHasShortText As List(Of String)
             sortedRightHasShortText = (From x In sortedRightShortText Where Not CType(x, ITextDiffNode).DiffFieldList Is Nothing Select CType(x, ITextDiffNode).ShortText).ToList
 
             Dim SyncValueSet As List(Of String)
             ' Keeps right short texts that also occur on the left, including duplicates. For
             ' example, left {"Wall","Door"} and right {"Door","Roof"} give {"Door"}.
-            SyncValueSet = (From x In sortedRightHasShortText Where IgnoredNames.Contains(x) Select x).ToList
+            SyncValueSet = (From x In sortedRightHasShortText Where leftShortTexts.Contains(x) Select x).ToList
 
             Dim sortedLeftHasNoOrderNumber As IList(Of UIControls.Contracts.IListNode)
             ' Sorting by Position makes ComparePairwise pair the i-th left node with the i-th
@@ -80,22 +80,20 @@ Partial Public Class TextCompare
             Dim sortedRightFinishWithOrderNumber As IList(Of UIControls.Contracts.IListNode)
             sortedRightFinishWithOrderNumber = (From x In rightNodes Where (TypeOf (x) Is ITextDiffNode) Select x Order By (CType(x, ITextDiffNode).OrgNr)).ToList
 
-            Dim RightValues As List(Of String)
-            ' Despite the names, RightValues holds order numbers taken from the left nodes and
-            ' LeftValues those from the right nodes. Both only include nodes whose
-            ' DiffFieldList is Nothing.
-            RightValues = (From x In sortedLeftFinishWithOrderNumber Where CType(x, ITextDiffNode).DiffFieldList Is Nothing Select CType(x, ITextDiffNode).OrderNumber).ToList
+            Dim leftOrderNumbers As List(Of String)
+            ' Both lists only include nodes whose DiffFieldList is Nothing.
+            leftOrderNumbers = (From x In sortedLeftFinishWithOrderNumber Where CType(x, ITextDiffNode).DiffFieldList Is Nothing Select CType(x, ITextDiffNode).OrderNumber).ToList
             Dim fetchedRightOrderNumberList As List(Of String)
             fetchedRightOrderNumberList = (From x In sortedRightFinishWithOrderNumber Where CType(x, ITextDiffNode).DiffFieldList Is Nothing Select CType(x, ITextDiffNode).OrderNumber).ToList
 
-            Dim LeftValues As List(Of String)
-            LeftValues = (From x In fetchedRightOrderNumberList Where RightValues.Contains(x) Select x).ToList
+            Dim sharedOrderNumbers As List(Of String)
+            sharedOrderNumbers = (From x In fetchedRightOrderNumberList Where leftOrderNumbers.Contains(x) Select x).ToList
 
             Dim sortedLeftHasNoShortTextButOrderNumber As IList(Of UIControls.Contracts.IListNode)
             ' Filtered by order number, taking only nodes whose DiffFieldList is Nothing.
-            sortedLeftHasNoShortTextButOrderNumber = (From x In sortedLeftFinishWithOrderNumber Where CType(x, ITextDiffNode).DiffFieldList Is Nothing AndAlso LeftValues.Contains(CType(x, ITextDiffNode).OrderNumber) Select x Order By CType(x, ITextDiffNode).Position).ToList
+            sortedLeftHasNoShortTextButOrderNumber = (From x In sortedLeftFinishWithOrderNumber Where CType(x, ITextDiffNode).DiffFieldList Is Nothing AndAlso sharedOrderNumbers.Contains(CType(x, ITextDiffNode).OrderNumber) Select x Order By CType(x, ITextDiffNode).Position).ToList
             Dim sortedRightHasOrderNumber As IList(Of UIControls.Contracts.IListNode)
-            sortedRightHasOrderNumber = (From x In sortedRightFinishWithOrderNumber Where CType(x, ITextDiffNode).DiffFieldList Is Nothing AndAlso LeftValues.Contains(CType(x, ITextDiffNode).OrderNumber) Select x Order By CType(x, ITextDiffNode).Position).ToList
+            sortedRightHasOrderNumber = (From x In sortedRightFinishWithOrderNumber Where CType(x, ITextDiffNode).DiffFieldList Is Nothing AndAlso sharedOrderNumbers.Contains(CType(x, ITextDiffNode).OrderNumber) Select x Order By CType(x, ITextDiffNode).Position).ToList
 
             watch.Restart()
 
