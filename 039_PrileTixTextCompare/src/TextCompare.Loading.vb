@@ -611,7 +611,7 @@ Partial Public Class TextCompare
                     ' trial position, and TrialList the trial positions, both in their original order.
                     ' Example: five positions, two of them "TA", give a NotTrialList of 3 and a
                     ' TrialList of 2. With an empty PosList both lists are left as they were.
-                    lvLeft.NotTrialList = AverageFieldWeight(lvLeft.PosList)
+                    lvLeft.NotTrialList = SelectNonTrialNodes(lvLeft.PosList)
                     lvLeft.TrialList = SelectTrialNodes(lvLeft.PosList)
                 End If
 
@@ -641,7 +641,7 @@ Partial Public Class TextCompare
     ''' Returns the nodes that are not trial positions. Every node must be an ILVPos; any other
     ''' node type makes DirectCast throw an InvalidCastException.
     ''' </summary>
-    Private Function AverageFieldWeight(source As IList(Of IListNode)) As IList(Of IListNode)
+    Private Function SelectNonTrialNodes(source As IList(Of IListNode)) As IList(Of IListNode)
         Try
             Dim Query As IList(Of IListNode) =
                 (From n In source Where Not DirectCast(n, ILVPos).Trial
@@ -655,7 +655,7 @@ Partial Public Class TextCompare
     End Function
 
     ''' <summary>
-    ''' Returns the trial positions; the same cast rule as in AverageFieldWeight applies.
+    ''' Returns the trial positions; the same cast rule as in SelectNonTrialNodes applies.
     ''' </summary>
     Private Function SelectTrialNodes(source As IList(Of IListNode)) As IList(Of IListNode)
         Try
