@@ -135,14 +135,13 @@ Partial Public Class TextCompare
                 Dim SortedCU = From Key In CompareUnits Order By Key.Key Ascending
                 CompareUnits = SortedCU.ToDictionary(Function(elem) elem.Key, Function(elem) elem.Value)
 
-                Dim s = CompareUnits.ElementAtOrDefault(CompareUnits.Count - 1).Key
-                Dim a As String = s
-                Dim b As String() = a.Split("_"c)
-                If Not b Is Nothing AndAlso b.Count > 0 Then
+                Dim lastKey As String = CompareUnits.ElementAtOrDefault(CompareUnits.Count - 1).Key
+                Dim keyParts As String() = lastKey.Split("_"c)
+                If Not keyParts Is Nothing AndAlso keyParts.Count > 0 Then
                     Dim LastIndex As Integer
                     ' Compare unit keys need an integer second segment, as in "Workspace_2", which
                     ' yields "Workspace_3"; other shapes make the index or CInt throw.
-                    LastIndex = CInt(b(1))
+                    LastIndex = CInt(keyParts(1))
                     NewWorkSpaceName = "Workspace_" + (LastIndex + 1).ToString
 
                     While CompareUnits.ContainsKey(NewWorkSpaceName)
@@ -175,15 +174,14 @@ Partial Public Class TextCompare
 
                 ' Only the last key after the ascending string sort is used; the name passed in is
                 ' replaced whenever the dictionary is non-empty.
-                Dim s = WorkSpaces.ElementAtOrDefault(WorkSpaces.Count - 1).Key
-                Dim a As String = s
-                Dim b As String() = a.Split("_"c)
-                If Not b Is Nothing AndAlso b.Count > 0 Then
+                Dim lastKey As String = WorkSpaces.ElementAtOrDefault(WorkSpaces.Count - 1).Key
+                Dim keyParts As String() = lastKey.Split("_"c)
+                If Not keyParts Is Nothing AndAlso keyParts.Count > 0 Then
                     Dim LastIndex As Integer
                     ' The third underscore segment of the last sorted key must be an integer; a
                     ' key with fewer segments or a non-numeric third one makes this throw, and the
                     ' exception propagates. Example: last key "X_Workspace_2" yields Name + "_Workspace_3".
-                    LastIndex = CInt(b(2))
+                    LastIndex = CInt(keyParts(2))
                     NewWorkSpaceName = String.Concat(Name, "_Workspace_", (LastIndex + 1).ToString)
 
                     While WorkSpaces.ContainsKey(NewWorkSpaceName)
