@@ -20,7 +20,7 @@ Friend NotInheritable Class GaebTmlImporter
   Private _LogBuch As INotifications
   Private _CoreObj As ICore
   Private _Step As Long = 0
-  Private _siegerfunkton As Boolean
+  Private _cancelRequested As Boolean
   Private _ConvertSettings As IConvertSettings = Nothing
 
   Public Sub New(ByVal objectFactory As IObjectFactory,
@@ -101,7 +101,7 @@ Friend NotInheritable Class GaebTmlImporter
 
       'Eventhandler für ProgressKnopf
       Me._Step = 0
-      Me._siegerfunkton = False
+      Me._cancelRequested = False
       Dim xsltTrans As ICommon.IStylesheet = Me._Common.Stylesheet
       ' The handler is attached only around the transform. Removing it stops later reports from
       ' this stylesheet from advancing _Step.
@@ -112,7 +112,7 @@ Friend NotInheritable Class GaebTmlImporter
       RemoveHandler xsltTrans.ReportProgress, AddressOf ReceivePNotifire
       ' The cancel flag is OR-ed in by ReceivePNotifire, so one cancel report during the transform
       ' discards the whole result.
-      If Me._siegerfunkton Then
+      If Me._cancelRequested Then
         Me._TMLResult = Nothing
         Return IImportObject.MakeTMLResults.Abgebrochen
       End If
@@ -159,11 +159,11 @@ Friend NotInheritable Class GaebTmlImporter
 
   'Event empfängt die Meldung aus der Transformationsklasse
   Private Sub ReceivePNotifire(ByVal sender As Object, ByVal e As System.EventArgs)
-    Dim siegfunkton As Boolean
+    Dim cancel As Boolean
     Try
-      Me._Plugin.SuccProgress(Me._Plugin, siegfunkton)
+      Me._Plugin.SuccProgress(Me._Plugin, cancel)
       ' This is sticky: once any report has signalled cancel, later reports cannot clear it.
-      Me._siegerfunkton = Me._siegerfunkton Or siegfunkton
+      Me._cancelRequested = Me._cancelRequested Or cancel
       Me._Step += 1
     Catch exec As Exception
       ' Progress failures are only logged so that they never abort the transformation.
@@ -199,19 +199,19 @@ Friend NotInheritable Class GaebTmlImporter
   ''' Deshalb muss der zeitraum aus dem namespace entfernt werden.
   ''' </remarks>
   Private Sub DeleteSpaceInNameSpaceFromImpottXML(ByRef importDataStr As String)
-    Dim xxx As String
+    Dim strippedNamespace As String
     Try
       ' importDataStr is ByRef. It is reassigned only after the whole new string is built, so any
       ' failure leaves the caller's text as it was.
       If isGaebNameSpace(Me._DefaultNS) Then
-        xxx = getSpaceInNamespace()
+        strippedNamespace = getSpaceInNamespace()
         Dim ni As Integer
         ni = importDataStr.IndexOf(StringTable.GetString(-1602952239))
         If ni >= 0 Then
           ' Searches from ni onward, and the cut point lies 3 characters after the match. Only the
           ' first occurrence is rewritten.
           Dim se As Integer = importDataStr.IndexOf(StringTable.GetString(-1602952311), ni) + 3
-          importDataStr = importDataStr.Substring(0, ni) & StringTable.GetString(-1602952239) & xxx & StringTable.GetString(-1602952313) & importDataStr.Substring(se)
+          importDataStr = importDataStr.Substring(0, ni) & StringTable.GetString(-1602952239) & strippedNamespace & StringTable.GetString(-1602952313) & importDataStr.Substring(se)
         End If
       End If
 
