@@ -440,7 +440,7 @@ Friend NotInheritable Class GaebXmlTransformer
 															' A failed lookup leaves txtBuffer empty, so the
 															' element is still closed with no content and the
 															' import goes on after the log entry.
-															_notifier.ReportError(CType(29010, MessageFormatter.MessageCode), rootAttributValue, New Object() {BuildTextGroupName(strShortText, strLongtextBuffer)})
+															_notifier.ReportError(MessageFormatter.MessageCode.CheckedAlternateMessage, rootAttributValue, New Object() {BuildTextGroupName(strShortText, strLongtextBuffer)})
 														End Try
 														Exit Select
 
@@ -451,7 +451,7 @@ Friend NotInheritable Class GaebXmlTransformer
 														Try
 															txtBuffer = textBuilderRTF.GetElemFromCollection()
 														Catch
-															_notifier.ReportError(CType(29010, MessageFormatter.MessageCode), rootAttributValue, New Object() {BuildTextGroupName(strShortText, strLongtextBuffer)})
+															_notifier.ReportError(MessageFormatter.MessageCode.CheckedAlternateMessage, rootAttributValue, New Object() {BuildTextGroupName(strShortText, strLongtextBuffer)})
 														End Try
 														Exit Select
 
@@ -459,7 +459,7 @@ Friend NotInheritable Class GaebXmlTransformer
 														Try
 															txtBuffer = textBuilderRTF.GetElemFromCollection()
 														Catch
-															_notifier.ReportError(CType(29010, MessageFormatter.MessageCode), rootAttributValue, New Object() {BuildTextGroupName(strShortText, strLongtextBuffer)})
+															_notifier.ReportError(MessageFormatter.MessageCode.CheckedAlternateMessage, rootAttributValue, New Object() {BuildTextGroupName(strShortText, strLongtextBuffer)})
 														End Try
 														Exit Select
 												End Select
