@@ -214,7 +214,7 @@ Public Class GAEB90
          ' up in g_objdef.
          g_objdef = MakeStructure_GetFieldList()
          MyBase.Structure.Clear()
-         Dim NOTCanceled As Boolean = False
+         Dim canceled As Boolean = False
 
          ' Keep the RTf positions
          Dim orgPositions(Buffer.Count - 1) As System.Xml.Linq.XElement
@@ -283,10 +283,10 @@ Public Class GAEB90
                orgPositions(Buffer.BufferPos) = inst
             End If
             ' Call Progress with every finished line, if Progress running in Plugin
-            _plugin.SuccProgress(Me._Import, NOTCanceled)
+            _plugin.SuccProgress(Me._Import, canceled)
             ' SuccProgress sets the flag to True when cancelling was requested, and the import
             ' then stops at once with Canceled.
-            If NOTCanceled Then
+            If canceled Then
                _Log.Debug("Import Cancel requested.")
                Return SetMakeStructureState(IImportObject.MakeStructureResults.Canceled)
             End If
@@ -455,8 +455,8 @@ Public Class GAEB90
                lastDimension = sourceElem.Name.ToString
             End If
 
-            _plugin.SuccProgress(Me._Import, NOTCanceled)
-            If NOTCanceled Then
+            _plugin.SuccProgress(Me._Import, canceled)
+            If canceled Then
                _Log.Info("Import Cancel requested.")
                Return SetMakeStructureState(IImportObject.MakeStructureResults.Canceled)
             End If
@@ -1000,11 +1000,11 @@ Public Class GAEB90
 
 
          'handel the Next Dimension
-         Dim LevelAbove As Boolean = Mid(aRef, 1, 1) = "%"
+         Dim invertMatch As Boolean = Mid(aRef, 1, 1) = "%"
          ' A "%" after the optional sign inverts the match, so "%Row_30" holds for every row
          ' except Row_30. The sign must come first: in "%+X" the row is tested against the name
          ' "+X".
-         If LevelAbove Then
+         If invertMatch Then
             aRef = Mid(aRef, 2, Len(aRef) - 1)
          End If
 
@@ -1025,7 +1025,7 @@ Public Class GAEB90
             bFound = (copy And lastName = aRef) Or (neutral And currentName = aRef) Or
                      (add And nextName = aRef)
          End If
-         If LevelAbove Then
+         If invertMatch Then
             bFound = Not bFound
          End If
 

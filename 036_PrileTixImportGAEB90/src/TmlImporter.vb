@@ -165,7 +165,7 @@ Friend NotInheritable Class TmlImporter
         Dim verarbeitet As Long
 
 
-        Dim tbHasDown As Boolean
+        Dim canceled As Boolean
         Dim positionOffen As Boolean
 
         ' Aktuelle Regel
@@ -460,11 +460,11 @@ Friend NotInheritable Class TmlImporter
                 ' Every descendant advances progress, skipped ones included, so the count matches
                 ' the total from Descendants.Count.
                 verarbeitet += 1
-                m_plugin.SuccProgress(m_plugin, tbHasDown)
+                m_plugin.SuccProgress(m_plugin, canceled)
 
                 ' On cancel, the post-processing below is not run and mapDocument stays partly
                 ' built. Finally still clears the progress display.
-                If tbHasDown Then Return IImportObject.MakeTMLResults.Cancel
+                If canceled Then Return IImportObject.MakeTMLResults.Cancel
             Next
 
             starta.Stop()

@@ -51,7 +51,7 @@ Partial Public Class TextCompare
         Try
             Dim i As Integer
 
-            Dim locked = False
+            Dim canceled = False
 
             ' Only index pairs up to the shorter list are compared. Extra positions on the longer
             ' list still count in the divisor of the average.
@@ -73,10 +73,10 @@ Partial Public Class TextCompare
 
                     totalConformity += comparedPosition.Conformity
                     comparedList.Add(comparedPosition)
-                    SuccProgress(CType(Me, IPlugin), locked)
-                    ' When the progress step reports locked, the run stops with 0, so no average
+                    SuccProgress(CType(Me, IPlugin), canceled)
+                    ' When the progress step reports cancel, the run stops with 0, so no average
                     ' is computed for a partial list.
-                    If locked Then
+                    If canceled Then
                         Return 0
                     End If
                 Next
