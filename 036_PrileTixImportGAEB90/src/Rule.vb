@@ -17,9 +17,9 @@ Public Class Rule
     'Einzelterms des Strings
     Private _terms() As String = New String(0) {}
     Private _value As String
-    Private _local As Boolean
+    Private _isObject As Boolean
     Private _relativ As Boolean
-    Private _na As String
+    Private _suffix As String
     ''' <summary>
     ''' Stays 0, which is no named action, until Init runs.
     ''' </summary>
@@ -53,7 +53,7 @@ Public Class Rule
 
                 'leerer String, einfach eine ableitung
                 If sTerm = String.Empty Then
-                    _local = False
+                    _isObject = False
                     _relativ = False
                     Exit Sub
                 End If
@@ -66,7 +66,7 @@ Public Class Rule
 
             ' The path is s up to the first "¶", split on "/". A trailing "&" marks the rule as
             ' object and stays among the parts.
-            _local = _terms(_terms.GetUpperBound(0)) = "&"
+            _isObject = _terms(_terms.GetUpperBound(0)) = "&"
 
             ' A leading "&" makes the rule relative and is removed: "&/Stpo/Art" leaves Stpo and
             ' Art, and a lone "&" leaves no parts.
@@ -82,7 +82,7 @@ Public Class Rule
             i = InStr(s, "¶")
             ' The suffix comes from s, so it never includes the action after "=".
             If i > 0 Then
-                _na = Mid(s, i + 1)
+                _suffix = Mid(s, i + 1)
             End If
 
         Catch ex As Exception
@@ -93,7 +93,7 @@ Public Class Rule
 
     Public ReadOnly Property IsObject() As Boolean
         Get
-            Return _local
+            Return _isObject
         End Get
     End Property
 
@@ -145,7 +145,7 @@ Public Class Rule
         ' keep their earlier values.
         _Term = String.Empty
         _terms = New String(0) {}
-        _na = String.Empty
+        _suffix = String.Empty
     End Sub
 
 
@@ -161,7 +161,7 @@ Public Class Rule
 
     Public ReadOnly Property Suffix() As String
         Get
-            Return _na
+            Return _suffix
         End Get
     End Property
 

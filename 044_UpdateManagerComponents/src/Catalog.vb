@@ -10,7 +10,7 @@ Public Class Catalog
     Private _CurrentVersion As Version = Nothing
     Private _Release As Boolean = False
     Private _CheckOnlyRelease As Boolean = True
-    Private _ProductName As String = String.Empty
+    Private _Language As String = String.Empty
 
     Private _Catalog As XDocument = Nothing
 
@@ -26,7 +26,7 @@ Public Class Catalog
 
             _ProductId = productId
             _CurrentVersion = currentVersion
-            _ProductName = language
+            _Language = language
             _Release = release
 
             ' Null data or malformed XML throws here, and the Catch rethrows it unchanged.
