@@ -682,7 +682,7 @@ Public Class GAEB90
             With a(i)
                .FieldName = Children(i).Name.ToString
                .FormatString = Children(i).Attribute("textformat").Value
-               .FieldPosition = CInt(Children(i).Attribute("alignement").Value.ToString)
+               .FieldPosition = CInt(Children(i).Attribute("alignement").Value)
                .FieldLength = GetG90FormatLength(.FormatString)
             End With
          Next

@@ -101,7 +101,7 @@ Friend NotInheritable Class TmlImporter
             'Referenz auf Fortschritt
             m_ProgressTrigger = _objectFactory.Resolve(Of IProgressTrigger)("PrileTix.Core.ProgressTrigger")
 
-            M_Gaeb = CType(_objectFactory.Resolve(Of IImport)("PrileTix.Import.Contracts.IImport", p_ofa), IImport)
+            M_Gaeb = _objectFactory.Resolve(Of IImport)("PrileTix.Import.Contracts.IImport", p_ofa)
             m_tmlSupport = M_Gaeb.TMLSupport
 
             m_plugin = DirectCast(M_Gaeb, IPlugin)

@@ -881,7 +881,7 @@ Partial Public Class TextCompare
 
       Try
 
-        Me.SetProtocolMessage(prot, Global.UIControls.Contracts.IMessage.MessageLevel.Warning_Save, CType(Resources2.GetBitmap1(), Image), "Warning_Save")
+        Me.SetProtocolMessage(prot, Global.UIControls.Contracts.IMessage.MessageLevel.Warning_Save, Resources2.GetBitmap1(), "Warning_Save")
       Catch ex As FileNotFoundException
         Me.Log.Warn("InitNotification: " & ex.Message)
       End Try

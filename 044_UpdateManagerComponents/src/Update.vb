@@ -23,7 +23,7 @@ Public Class Update
             Dim temp As String
             Dim tempver As Version = New Version
 
-            temp = _Item.Attribute("version").Value.ToString()
+            temp = _Item.Attribute("version").Value
 
             ' TryParse always overwrites tempver. On bad text it yields Nothing, not 0.0. A
             ' missing version attribute throws on the line above.

@@ -509,7 +509,7 @@ Public Class Factory
 			If m_Mappings.ContainsKey(key.ToLower) Then
 				' Release only drops a singleton's instance. The mapping and its cached
 				' assembly stay, so the next Resolve builds a new instance.
-				Dim target = CType(m_Mappings.Item(key.ToLower), IFactoryMapping)
+				Dim target = m_Mappings.Item(key.ToLower)
 
 				If target.Singleton Then
 					If target.Instance IsNot Nothing Then

@@ -213,7 +213,7 @@ Public Class ctrlReplaceUnit
           log.Debug("Adding unit=" & unit_replacement.Unit & ", value=" & unit_replacement.Replacements.ToString())
           ' The semicolon separates the two column values, so a unit containing a semicolon would
           ' be split across columns.
-          .AddRow(unit_replacement.Unit & ";" & CStr(unit_replacement.Replacements))
+          .AddRow(unit_replacement.Unit & ";" & unit_replacement.Replacements)
         Next
       End With
     Catch
@@ -435,7 +435,7 @@ Public Class ctrlReplaceUnit
   Private Sub FetchCellStyle(sender As Object, e As FetchCellStyleEventArgs) Handles GetGrid.FetchCellStyle
     Try
       ' Styling is skipped until LoadGridColumns has added the columns.
-      If Me.GetGrid Is Nothing OrElse CType(Me.GetGrid.Columns, CollectionBase).Count <= 0 Then
+      If Me.GetGrid Is Nothing OrElse Me.GetGrid.Columns.Count <= 0 Then
         Exit Sub
       End If
       e.CellStyle.BackColor = Me.BackColor

@@ -1934,7 +1934,7 @@ Public Class ctrlWorkSpace
             If Me.m_Settings.StartDiaShow AndAlso Not lstIList Is Nothing Then
                 If lstIList.Count > 0 Then
                     ' Fortschrittsanzeige starten
-                    Dim cancelBy As PrileTix.Contracts.INotifier.CancelBy = CType(PrileTix.Contracts.INotifier.CancelBy.User Or PrileTix.Contracts.INotifier.CancelBy.Auto, PrileTix.Contracts.INotifier.CancelBy)
+                    Dim cancelBy As PrileTix.Contracts.INotifier.CancelBy = PrileTix.Contracts.INotifier.CancelBy.User Or PrileTix.Contracts.INotifier.CancelBy.Auto
                     CType(Me.m_Plugin, PrileTix.Contracts.INotifier).StartProgress(Me.m_Plugin, _
                                                                                   lstIList.Count, _
                                                                                   1, _
