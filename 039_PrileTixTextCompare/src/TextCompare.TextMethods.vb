@@ -212,9 +212,7 @@ Partial Public Class TextCompare
     Public Function CompareMethodByChar(ByVal TextLeft As String, ByVal TextRight As String,
                                  Optional ByVal SpaceLines As Boolean = False) As Double Implements ITextCompare.CompareMethodByChar
         Try
-            Dim new_dbconformity As Double
-            new_dbconformity = CompareCharsCore(TextLeft, TextRight, SpaceLines)
-            Return new_dbconformity
+            Return CompareCharsCore(TextLeft, TextRight, SpaceLines)
         Catch
             Throw
         End Try
@@ -296,7 +294,7 @@ Partial Public Class TextCompare
             End If
 
             ' pos can be at most the sum of both lengths, so the result stays between 0 and 100.
-            Dim ResultConformity = Math.Round(100.0 - CDbl(pos / (strLeft.Length + strRight.Length) * 100), 2)
+            Dim ResultConformity = Math.Round(100.0 - pos / (strLeft.Length + strRight.Length) * 100, 2)
             Return ResultConformity
 
 
@@ -392,7 +390,7 @@ Partial Public Class TextCompare
 
             ' Same formula as the character method, but the changes come from a word diff, so a
             ' changed word counts with all its characters.
-            ConParam = Math.Round(100 - CDbl(allcount / (strLeft.Length + strRight.Length)) * 100, 2)
+            ConParam = Math.Round(100 - allcount / (strLeft.Length + strRight.Length) * 100, 2)
 
             ' Clamps the result so it never goes below 0.
             If (ConParam <= 0.0) Then
@@ -413,10 +411,7 @@ Partial Public Class TextCompare
     ''' <returns>ein Double</returns>
     Public Function CompareMethodByLine(ByVal TextLeft As String, ByVal TextRight As String) As Double Implements ITextCompare.CompareMethodByLine
         Try
-            Dim new_dbconformity As Double = 0.0
-
-            new_dbconformity = CompareLinesCore(TextLeft, TextRight)
-            Return new_dbconformity
+            Return CompareLinesCore(TextLeft, TextRight)
 
         Catch ex As Exception
             Log.Error(ex.Message)
@@ -480,7 +475,7 @@ Partial Public Class TextCompare
                 Return 100
             End If
 
-            Dim result As Double = Math.Round(100.0 - CDbl(allcount / (strLeft.Length + strRight.Length)) * 100, 2)
+            Dim result As Double = Math.Round(100.0 - allcount / (strLeft.Length + strRight.Length) * 100, 2)
 
             Return result
         Catch ex As Exception
@@ -497,7 +492,6 @@ Partial Public Class TextCompare
     ''' Without any Text setting, FirstOrDefault returns 0.
     ''' </summary>
     Private Function AverageFieldWeight(ByVal CompDiffItems As IList(Of IPosFieldSetting)) As Double
-        Dim functionReturnValue As Double
         Try
 
             Dim CompareLV As IList(Of Double)
@@ -513,14 +507,13 @@ Partial Public Class TextCompare
             Next
 
             If (CompareLV.Count > 0) Then
-                result = (CDbl(result) / CompareLV.Count)
+                result = result / CompareLV.Count
                 result = Math.Round(result, 2)
             Else
                 result = CompDiffItems.Where(Function(x) x.FieldType = IPosFieldSetting.enFieldType.Text).Select(Function(x) x.Conformity).FirstOrDefault
             End If
 
-            functionReturnValue = CDbl(result)
-            Return functionReturnValue
+            Return result
         Catch
             Throw
         End Try

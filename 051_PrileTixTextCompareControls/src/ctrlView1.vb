@@ -995,7 +995,7 @@ Public Class ctrlView1
                     ' Val reads the leading number: "12" gives 12, "3 x" gives 3, and
                     ' non-numeric text gives 0. A value equal to OZFormatLength locks the
                     ' cell.
-                    value = Val(CType(DiffGrid.Item(e.Row, e.Col), Object))
+                    value = Val(DiffGrid.Item(e.Row, e.Col))
 
                     If value = kf.OZFormatLength Then
                         e.CellStyle.ForeColor = Color.Gray
@@ -1024,7 +1024,6 @@ Public Class ctrlView1
     ''' </summary>
     Private Function GetOrderNumber(ByVal nstList As IList(Of ITreeNodeSetting)) As Integer
 
-        Dim num As Integer
         Dim number As Integer
 
         Try
@@ -1036,14 +1035,12 @@ Public Class ctrlView1
                 End If
             Next
 
-            num = number
-
         Catch ex As Exception
             Throw
 
         End Try
 
-        Return num
+        Return number
 
     End Function
 
@@ -1637,7 +1634,6 @@ Public Class ctrlView1
     ''' </summary>
     Private Function fillList(ByVal nstList As IList(Of ITreeNodeSetting)) As IList(Of ITreeNodeSetting)
 
-        Dim nstl As IList(Of ITreeNodeSetting)
         Dim nst As ITreeNodeSetting
 
         Try
@@ -1659,9 +1655,7 @@ Public Class ctrlView1
 
             End If
 
-            nstl = nstList
-
-            Return nstl
+            Return nstList
 
         Catch ex As Exception
 

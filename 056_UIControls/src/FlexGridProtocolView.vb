@@ -303,8 +303,7 @@ Public Class FlexGridProtocolView
         Try
             Dim protocolDescriptor As ProtocolDescriptor = CType(e.Argument, ProtocolDescriptor)
             Dim grid = CType(protocolDescriptor.Root.Grid, C1.Win.C1FlexGrid.C1FlexGrid)
-            Dim go = protocolDescriptor.Root.Grid
-            PaintGrid(grid, go, protocolDescriptor.Protocol.Data(Contracts.IProtocol.MsgRegion.Log))
+            PaintGrid(grid, protocolDescriptor.Root.Grid, protocolDescriptor.Protocol.Data(Contracts.IProtocol.MsgRegion.Log))
             ' WorkComplete finds the descriptor again by this id.
             e.Result = protocolDescriptor.Protocol.Id
         Catch
@@ -347,11 +346,6 @@ Public Class FlexGridProtocolView
             If protocolDescriptor IsNot Nothing Then
 
                 Dim grid = CType(protocolDescriptor.Root.Grid, C1.Win.C1FlexGrid.C1FlexGrid)
-
-                Dim tt = grid.GetCellRange(protocolDescriptor.Root.Index + 1,
-                                     1,
-                                     grid.Rows.Count - 1,
-                                     grid.Cols.Count)
 
                 ' Assumes this protocol's rows are the last ones in the grid. They run from the
                 ' row after its header to the final row, so Clear can later work out how many rows

@@ -49,8 +49,7 @@ Public Class Notifications
     ''' </summary>
     Public Function Items() As IList Implements INotifications.Items
         Try
-            Dim lt As List(Of Notification)
-            lt = Me.dtBody.Rows.Cast(Of DataRow) _
+            Return Me.dtBody.Rows.Cast(Of DataRow) _
                         .Select(Function(row) New Notification With {.Id = row.Item( _
                                                                                    INotifications.Notifications.id.ToString),
                                                                      .Level = GetMessageTypeEnum(row.Item( _
@@ -61,7 +60,6 @@ Public Class Notifications
                                                                      .Message = row.Item("msg0"),
                                                                      .Link = row.Item("msg1")}) _
                                                                      .ToList
-            Return lt
         Catch ex As Exception
             Throw
         End Try
@@ -69,8 +67,7 @@ Public Class Notifications
 
     Public Function Item(id As Integer) As INotification Implements INotifications.Item
         Try
-            Dim lt As Notification
-            lt = Me.dtBody.Rows.Cast(Of DataRow) _
+            Return Me.dtBody.Rows.Cast(Of DataRow) _
                         .Where(Function(row) row.Item(INotifications.Notifications.id.ToString) = id) _
                         .Select(Function(row) New Notification With {.Id = row.Item( _
                                                                                    INotifications.Notifications.id.ToString),
@@ -82,7 +79,6 @@ Public Class Notifications
                                                                      .Message = row.Item("msg0"),
                                                                      .Link = row.Item("msg1")}) _
                                                                      .FirstOrDefault
-            Return lt
         Catch ex As Exception
             Throw
         End Try
@@ -173,10 +169,7 @@ Public Class Notifications
 
             End If
 
-            Dim rt As String
-
-            rt = Msgs.ToString.Replace(vbNewLine, vbCrLf).Trim
-            Return rt
+            Return Msgs.ToString.Replace(vbNewLine, vbCrLf).Trim
 
         Catch ex As Exception
             Return String.Empty

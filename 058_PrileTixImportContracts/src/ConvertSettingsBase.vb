@@ -62,8 +62,7 @@ Public MustInherit Class ConvertSettingsBase
 
     Private Function getMetaInfo() As XElement
         Try
-            Dim info As XElement = _DestStructure.Doc.Descendants().FirstOrDefault()
-            Return info
+            Return _DestStructure.Doc.Descendants().FirstOrDefault()
         Catch ex As Exception
             _Log.Warn(ex)
             Return Nothing
