@@ -49,22 +49,22 @@ Public Class ctrlTemplates
     Private myFactory As IObjectFactory = Nothing
 
     'Kopie der Positionsfelder des Templates
-    Private Templates As IList(Of IPosFieldSetting) = Nothing
+    Private posFieldSnapshot As IList(Of IPosFieldSetting) = Nothing
 
     'temp Pos-values
-    Private tempPosOpeningSchwellwert As Integer = 0
+    Private _oldThreshold As Integer = 0
     ''' <summary>
     ''' Old value of a column 5 cell, captured in BeforeColEdit.
     ''' </summary>
-    Private tempPosAbbinSchwellwert As Integer = 0
+    Private _oldWeight As Integer = 0
     ''' <summary>
     ''' Average weight of the selected fields with a positive weight, computed in Load.
     ''' </summary>
-    Private tempPosOpeningWeight As Integer = 0
+    Private _averageWeight As Integer = 0
     ''' <summary>
     ''' Sum of those weights, recomputed after edits in columns 0 and 5.
     ''' </summary>
-    Private tempPosAbbinWeight As Integer = 0
+    Private _weightSum As Integer = 0
 
     'contextmenu textbox templates
     Private contextMenu1 As BindedComboBox = Nothing
@@ -232,10 +232,10 @@ Public Class ctrlTemplates
             WeightTextlength(Me.C1TrueDBGrid1, currentTempl)
 
             'clone pos templates
-            Me.Templates = New List(Of IPosFieldSetting)
+            Me.posFieldSnapshot = New List(Of IPosFieldSetting)
             ' Snapshot of the current position fields, used by ResetTemplate on Undo and on
             ' discarded changes. The list created just above is cleared and replaced.
-            Me.Templates = ClonePosTemplates(Me.Templates, currentTempl)
+            Me.posFieldSnapshot = ClonePosTemplates(Me.posFieldSnapshot, currentTempl)
 
             'For translation
             SetLableText()
@@ -248,10 +248,10 @@ Public Class ctrlTemplates
                     Select f).ToList()
 
             'Average of weight factors
-            Me.tempPosOpeningWeight = GetMainThreshold(tlist)
+            Me._averageWeight = GetMainThreshold(tlist)
 
             'Sum of weight factors
-            Me.tempPosAbbinWeight = FieldsWeight(tlist)
+            Me._weightSum = FieldsWeight(tlist)
 
             'clone replacements
             Me.UnitReplacements = Me.myFactory.Resolve(Of IUnitReplacements)("PrileTix.TextCompare.Contracts.IUnitReplacements", New Object() {})
@@ -879,7 +879,7 @@ Public Class ctrlTemplates
                                             Select f).ToList
 
                     ' Sum over the current template's selected fields with a weight above 0.
-                    Me.tempPosAbbinWeight = FieldsWeight(listsingle)
+                    Me._weightSum = FieldsWeight(listsingle)
 
                 Case 3
 
@@ -899,10 +899,10 @@ Public Class ctrlTemplates
 
                         ' Values of 100 and above are stored as 99, so 150 becomes
                         ' FieldThreshold 99. Values below 100 are not written here.
-                        Me.tempPosOpeningSchwellwert = 99
+                        Me._oldThreshold = 99
 
                         If Not scd Is Nothing Then
-                            scd.FieldThreshold = CDbl(Me.tempPosOpeningSchwellwert)
+                            scd.FieldThreshold = CDbl(Me._oldThreshold)
                         End If
                     End If
 
@@ -914,7 +914,7 @@ Public Class ctrlTemplates
 
                     ' The sum is taken before the new weight is written below, so it reflects
                     ' the weights as they were before this edit.
-                    Me.tempPosAbbinWeight = FieldsWeight(listtotal)
+                    Me._weightSum = FieldsWeight(listtotal)
 
                     Dim pft As IPosFieldSetting = (From item As IPosFieldSetting _
                                                     In mSettings.Templates.CurrentTemplate().PosFieldSettings _
@@ -1094,8 +1094,8 @@ Public Class ctrlTemplates
     End Sub
 
     ''' <summary>
-    ''' Stores the cell's value before editing: column 3 into tempPosOpeningSchwellwert, column
-    ''' 5 into tempPosAbbinSchwellwert. CInt throws on non-numeric text.
+    ''' Stores the cell's value before editing: column 3 into _oldThreshold, column
+    ''' 5 into _oldWeight. CInt throws on non-numeric text.
     ''' </summary>
     Private Sub C1TrueDBGrid1_BeforeColEdit(ByVal sender As Object, ByVal e As BeforeColEditEventArgs) Handles C1TrueDBGrid1.BeforeColEdit
 
@@ -1115,11 +1115,11 @@ Public Class ctrlTemplates
 
                 Case 3
                     'alten Schwellwert merken
-                    Me.tempPosOpeningSchwellwert = CInt(oldValue)
+                    Me._oldThreshold = CInt(oldValue)
 
                 Case 5
                     'alten Gewichtswert merken
-                    Me.tempPosAbbinSchwellwert = CInt(oldValue)
+                    Me._oldWeight = CInt(oldValue)
             End Select
 
         Catch
@@ -1446,7 +1446,7 @@ Public Class ctrlTemplates
                         ' The snapshot is taken again here, after the switch, so a later
                         ' ResetTemplate restores the new template's own fields and not those
                         ' of the template just left.
-                        Templates = ClonePosTemplates(Templates, mSettings.Templates.CurrentTemplate())
+                        posFieldSnapshot = ClonePosTemplates(posFieldSnapshot, mSettings.Templates.CurrentTemplate())
 
                         'Daten in Grid holen
                         InputOutputConverter(Me.C1TrueDBGrid1, mSettings.Templates.CurrentTemplate())
@@ -1824,7 +1824,7 @@ Public Class ctrlTemplates
 
             template.PosFieldSettings.Clear()
 
-            For Each el As IPosFieldSetting In Templates
+            For Each el As IPosFieldSetting In posFieldSnapshot
                 template.PosFieldSettings.Add(el.Clone)
             Next
 
@@ -2003,7 +2003,7 @@ Public Class ctrlTemplates
                         DirectCast(template, IChangeTracker).RollbackChanges()
                     End If
 
-                    ' Restores the original's position fields from the snapshot in Templates.
+                    ' Restores the original's position fields from the snapshot in posFieldSnapshot.
                     ' This undoes grid edits correctly only when the snapshot was taken from
                     ' this same template.
                     ResetTemplate(template)
@@ -2200,7 +2200,7 @@ Public Class ctrlTemplates
 
                                 ' The saved fields become the new snapshot for Undo and
                                 ' discarded changes.
-                                Me.Templates = ClonePosTemplates(Me.Templates, template)
+                                Me.posFieldSnapshot = ClonePosTemplates(Me.posFieldSnapshot, template)
                                 Me.PosFieldchanged = False
 
                             End If
