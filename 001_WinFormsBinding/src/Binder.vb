@@ -46,11 +46,11 @@ Public Class Binder(Of T)
                 Ctrl.DataBindings.Clear()
                 If formBinding IsNot Nothing Then
                     RemoveHandler formBinding.Format, AddressOf DoFormat
-                    RemoveHandler formBinding.Parse, AddressOf DoScroll
+                    RemoveHandler formBinding.Parse, AddressOf DoParse
                 End If
                 Select Case ControlType.Name
                     Case "CheckBox"
-                        RemoveHandler DirectCast(Ctrl, CheckBox).Click, AddressOf DoFormat
+                        RemoveHandler DirectCast(Ctrl, CheckBox).Click, AddressOf DoCheckBoxClick
                     Case "OptionGroup"
                         RemoveHandler DirectCast(Ctrl, OptionGroup).ValueChanged, AddressOf DoFormat
                     Case "TrackBar"
@@ -73,7 +73,7 @@ Public Class Binder(Of T)
                             Case "CheckBox"
                                 ' Only clicks write back; setting Checked from code does not
                                 ' update the source.
-                                AddHandler DirectCast(Ctrl, CheckBox).Click, AddressOf DoFormat
+                                AddHandler DirectCast(Ctrl, CheckBox).Click, AddressOf DoCheckBoxClick
                             Case "RadioButton"
                             Case "OptionGroup"
                                 AddHandler DirectCast(Ctrl, OptionGroup).ValueChanged, AddressOf DoFormat
@@ -83,7 +83,7 @@ Public Class Binder(Of T)
                                 ' Format shows the source value through the formatter, and Parse
                                 ' converts the user's text back to T.
                                 AddHandler formBinding.Format, AddressOf DoFormat
-                                AddHandler formBinding.Parse, AddressOf DoScroll
+                                AddHandler formBinding.Parse, AddressOf DoParse
                             Case "BindedComboBox"
                                 ' Runs before the binding is added, so DataBindings is still empty
                                 ' and this initial selection is not written back to the source.
@@ -137,7 +137,7 @@ Public Class Binder(Of T)
     End Sub
 
     'fire on parse of textbox
-    Private Sub DoScroll(ByVal sender As Object, e As ConvertEventArgs)
+    Private Sub DoParse(ByVal sender As Object, e As ConvertEventArgs)
         If Not myFormatter Is Nothing Then
             Try
                 ' Empty text becomes Nothing instead of being parsed. A Nothing e.Value makes
@@ -157,7 +157,7 @@ Public Class Binder(Of T)
         PropertyAccess.SetPropertyValue(_DataSource, DataMember, e.Value)
     End Sub
     'fire on click of checkbox
-    Private Sub DoFormat(ByVal sender As Object, e As EventArgs)
+    Private Sub DoCheckBoxClick(ByVal sender As Object, e As EventArgs)
         PropertyAccess.SetPropertyValue(_DataSource, DataMember, DirectCast(sender, CheckBox).Checked)
     End Sub
     Private Sub DoScroll(ByVal dtpValue As Object)
