@@ -65,9 +65,9 @@ Public NotInheritable Partial Class MainDialog
         End Try
     End Sub
 
-    Public Sub ApplyStyle(ui As UIControls.Contracts.Extensions.UIStyle, foreColor As Color, backColor As Color)
+    Public Sub ApplyStyle(ui As UIControls.Contracts.Extensions.UIStyle, backColor As Color, foreColor As Color)
         Try
-            ContentPanel.ChangeButtonLayout(ui, foreColor, backColor)
+            ContentPanel.ChangeButtonLayout(ui, backColor, foreColor)
         Catch ex As Exception
             Throw
         End Try
