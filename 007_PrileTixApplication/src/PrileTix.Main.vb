@@ -37,7 +37,7 @@ Module Program
     Friend EntityStore As IEntityStore = Nothing
     Friend BrowserPrimary As WebBrowser.Contracts.IWebBrowser = Nothing
     Friend BrowserSecondary As WebBrowser.Contracts.IWebBrowser = Nothing
-    Private lastAction As Boolean = False
+    Private workerDone As Boolean = False
 
     Friend Sub ApplyLogConfiguration(debug As Boolean)
         Try
@@ -201,15 +201,15 @@ Module Program
             ' the plugins. It is shown only in GUI mode.
             InitTracer = New SplashForm2(BrowserSecondary, pluginViewSize)
 
-            Dim lastGaebFile As FileInfo = Nothing
+            Dim batchFile As FileInfo = Nothing
             Dim cmdWorker As ICommandWorker = Nothing
 
             ' A file argument selects batch mode, and the file must exist before anything else is
             ' set up.
             If AppSettings.GetHeading() IsNot Nothing Then
-                lastGaebFile = New FileInfo(AppSettings.GetHeading())
-                If lastGaebFile.Exists = False Then
-                    Throw New Exception(My.Resources.S0005_FileNotFound & lastGaebFile.FullName & My.Resources.S0006_NotFound)
+                batchFile = New FileInfo(AppSettings.GetHeading())
+                If batchFile.Exists = False Then
+                    Throw New Exception(My.Resources.S0005_FileNotFound & batchFile.FullName & My.Resources.S0006_NotFound)
                 End If
             End If
 
@@ -256,20 +256,20 @@ Module Program
                 AfterInitPlugins()
                 ' The batch file itself supplies further container mappings. This happens after
                 ' the plugins are initialized and before the worker is resolved.
-                ObjectFactory.LoadMappings(lastGaebFile)
-                cmdWorker = ServiceLocator.Resolve(Of ICommandWorker)(Logger, "CommandWorker", ObjectFactory, lastGaebFile)
+                ObjectFactory.LoadMappings(batchFile)
+                cmdWorker = ServiceLocator.Resolve(Of ICommandWorker)(Logger, "CommandWorker", ObjectFactory, batchFile)
                 cmdWorker.ReportsProgress = True
                 cmdWorker.SupportsCancellation = True
                 AddHandler cmdWorker.RunCompleted, AddressOf WorkerCompleted
                 AddHandler cmdWorker.ProgressChanged, AddressOf ProgressChanged
                 ' Reset before starting so the wait loop below cannot see a value left by an
                 ' earlier run.
-                lastAction = False
+                workerDone = False
                 cmdWorker.RunWorkerAsync()
-                ' Blocks Main until WorkerCompleted sets lastAction to True on the worker's
+                ' Blocks Main until WorkerCompleted sets workerDone to True on the worker's
                 ' completion. If RunCompleted is never raised, this loop never ends and spins a
                 ' CPU core the whole time.
-                While lastAction = False
+                While workerDone = False
                 End While
                 RemoveHandler cmdWorker.RunCompleted, AddressOf WorkerCompleted
                 RemoveHandler cmdWorker.ProgressChanged, AddressOf ProgressChanged
@@ -345,10 +345,10 @@ Module Program
             BrowserSecondary = New WebBrowser.Chrome.Browser(New BrowserContextMenu)
 
             ''load html page
-            Dim appPath As String = CStr(EntityStore.Load(Constants.UctLastLanguage))
+            Dim storedLanguage As String = CStr(EntityStore.Load(Constants.UctLastLanguage))
             ' A stored value "en" gives browser\html\index_en.html under the application
             ' directory.
-            Dim indexHtml As String = New FileInfo(Path.Combine(ApplicationHost.GetApplicationInfo().Info.DirectoryPath, "browser", "html", "index_" + appPath + ".html")).FullName
+            Dim indexHtml As String = New FileInfo(Path.Combine(ApplicationHost.GetApplicationInfo().Info.DirectoryPath, "browser", "html", "index_" + storedLanguage + ".html")).FullName
             If BrowserPrimary IsNot Nothing Then
                 ' Reachability probe with a one-second timeout. On failure errorReq becomes
                 ' Nothing, which keeps the local page instead of the configured address.
@@ -368,7 +368,7 @@ Module Program
                 Try
                     ' Fills the placeholders with the application directory and the stored
                     ' language value.
-                    data = reader.GetValue(ConfigReader.Contracts.Constants.UicSectionGeneral, ConfigReader.Contracts.Constants.UicItemUriToLoad, String.Empty).Replace(ConfigReader.Contracts.Constants.UicValuePath, ApplicationHost.GetApplicationInfo().Info.DirectoryPath).Replace(ConfigReader.Contracts.Constants.UicValueVersion, appPath)
+                    data = reader.GetValue(ConfigReader.Contracts.Constants.UicSectionGeneral, ConfigReader.Contracts.Constants.UicItemUriToLoad, String.Empty).Replace(ConfigReader.Contracts.Constants.UicValuePath, ApplicationHost.GetApplicationInfo().Info.DirectoryPath).Replace(ConfigReader.Contracts.Constants.UicValueVersion, storedLanguage)
 
                     Dim strWidth As String = reader.GetValue(ConfigReader.Contracts.Constants.UicSectionGeneral, ConfigReader.Contracts.Constants.UicItemEditorWidth, ConstantsGUI.DefEditorWidth)
                     ' Integer.TryParse sets width to 0 on failure, so the starting value never
@@ -419,7 +419,7 @@ Module Program
     Private Sub WorkerCompleted(sender As Object, e As RunWorkerCompletedEventArgs)
         ' The flag is set before logging, so Main can leave the wait loop, remove handlers and
         ' terminate Core while this handler is still logging.
-        lastAction = True
+        workerDone = True
         If e.Error IsNot Nothing Then
             Logger.Error(e.Error)
         Else
