@@ -11,7 +11,7 @@ Public Class DelimitedTextIndex
 
     Private m_logger As log4net.ILog = log4net.LogManager.GetLogger(StringResources.GetString(1793911275))
     Private m_rulesList As TextSegment()
-    Private m_actIndex As Integer = 0
+    Private m_lineCount As Integer = 0
 
 #End Region 'Fields
 
@@ -23,8 +23,8 @@ Public Class DelimitedTextIndex
     ''' </summary>
     Public Function Exists(searchString As String) As Boolean Implements IDataQuery.Exists
         Try
-            TestDefaults()
-            TestParameters(searchString)
+            ClearRules()
+            LoadRules(searchString)
         Catch ex As Exception
             m_logger.Debug(ex)
         End Try
@@ -113,30 +113,30 @@ Public Class DelimitedTextIndex
     End Function
 
     Public Function Count() As Integer Implements IDataQuery.Count
-        Return m_actIndex
+        Return m_lineCount
     End Function
 
 #Region "Helper"
 
-    Private Sub TestDefaults()
-        m_actIndex = 0
+    Private Sub ClearRules()
+        m_lineCount = 0
         m_rulesList = Nothing
     End Sub
 
-    Private Sub TestParameters(csv As String)
+    Private Sub LoadRules(csv As String)
         Dim line As TextSegment
         Dim actList As String()
-        Dim seperator As String() = New String(0) {Constants.vbCrLf}
+        Dim separator As String() = New String(0) {Constants.vbCrLf}
 
         ' Blank lines are dropped, so "a\r\n\r\nb" loads two lines with indexes 0 and 1. A bare LF
         ' does not split.
-        actList = csv.Split(seperator, StringSplitOptions.RemoveEmptyEntries)
+        actList = csv.Split(separator, StringSplitOptions.RemoveEmptyEntries)
 
-        m_actIndex = actList.GetUpperBound(0) + 1
+        m_lineCount = actList.GetUpperBound(0) + 1
         ' With no lines, this creates an empty array, and Count returns 0.
-        m_rulesList = New TextSegment(m_actIndex - 1) {}
+        m_rulesList = New TextSegment(m_lineCount - 1) {}
 
-        For index As Integer = 0 To m_actIndex - 1
+        For index As Integer = 0 To m_lineCount - 1
             line = New TextSegment
             line.Line = actList(index)
             m_rulesList(index) = line
