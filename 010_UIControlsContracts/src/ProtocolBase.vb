@@ -107,11 +107,11 @@ Public MustInherit Class ProtocolBase : Implements IProtocol
                 Dim column As DataColumn = .Columns("nr" & pos.ToString)
                 If column Is Nothing Then
                     .Columns.Add(New DataColumn("nr" & pos.ToString, GetType(Integer)))
-                    Dim colInfo As DataColumn = tab.Columns(tab.Columns.Count - 1)
-                    colInfo.AllowDBNull = True
+                    Dim nrColumn As DataColumn = tab.Columns(tab.Columns.Count - 1)
+                    nrColumn.AllowDBNull = True
                     ' The table name is the lower-case region name, so this key matches the keys
                     ' built from the region.
-                    Dim name As String = (tab.TableName & "." & CStr(tab.Columns(tab.Columns.Count - 1).ColumnName)).ToLower
+                    Dim name As String = (tab.TableName & "." & tab.Columns(tab.Columns.Count - 1).ColumnName).ToLower
                     If Not _ColumnExtensions.ContainsKey(name) Then
                         AddColumnExtension(tab, pos, False, caption, Nothing, Nothing)
                     End If
@@ -119,7 +119,7 @@ Public MustInherit Class ProtocolBase : Implements IProtocol
                 column = .Columns("msg" & pos.ToString)
                 If column Is Nothing Then
                     .Columns.Add(New DataColumn("msg" & pos.ToString, GetType(String)))
-                    Dim name As String = (tab.TableName & "." & CStr(tab.Columns(tab.Columns.Count - 1).ColumnName)).ToLower
+                    Dim name As String = (tab.TableName & "." & tab.Columns(tab.Columns.Count - 1).ColumnName).ToLower
                     If Not _ColumnExtensions.ContainsKey(name) Then
                         AddColumnExtension(tab, pos, True, caption, Nothing, Nothing)
                     End If
@@ -138,8 +138,7 @@ Public MustInherit Class ProtocolBase : Implements IProtocol
             Dim key As String = (region.ToString & "." & tab.Columns(tab.Columns.Count - 1).ColumnName).ToLower
             Dim item As ColumnInfo = New ColumnInfo(Me, pos, tab.Columns(tab.Columns.Count - 1).ColumnName) With {.Visible = visible, .Caption = caption, .Width = width, .TextAlign = textAlign}
             _ColumnExtensions.Add(key, item)
-            Dim ext As ColumnInfo = _ColumnExtensions(key)
-            AddHandler ext.PropertyChanged, AddressOf ColExtensionPropertyChanged
+            AddHandler item.PropertyChanged, AddressOf ColExtensionPropertyChanged
         Catch
             Throw
         End Try
@@ -263,11 +262,11 @@ Public MustInherit Class ProtocolBase : Implements IProtocol
             End Select
 
             ' Number of fixed columns before the first nr/msg pair.
-            Const dim_lang_item As Integer = 5
+            Const fixedColumnCount As Integer = 5
 
             ' Pairs already present, e.g. 9 columns give (9 - 5) \ 2 = 2 pairs, nr0/msg0 and
             ' nr1/msg1.
-            Dim itemsCnt As Integer = (table.Columns.Count - dim_lang_item) \ 2
+            Dim itemsCnt As Integer = (table.Columns.Count - fixedColumnCount) \ 2
 
             ' Grows the table to fit this message's items, e.g. with 2 pairs and 3 items only pair
             ' 2 is added. Columns are never removed, so earlier rows hold DBNull in new pairs.
@@ -288,8 +287,8 @@ Public MustInherit Class ProtocolBase : Implements IProtocol
             ' Item i goes to column 5 + 2i for its number and 6 + 2i for its text, e.g. item 1
             ' goes to columns 7 and 8.
             For i = 0 To items.Length - 1
-                values(dim_lang_item + i * 2) = items(i).MsgNo
-                values(dim_lang_item + 1 + i * 2) = items(i).Msg
+                values(fixedColumnCount + i * 2) = items(i).MsgNo
+                values(fixedColumnCount + 1 + i * 2) = items(i).Msg
             Next
 
             Dim dataRow As DataRow = table.Rows.Add(values)
