@@ -112,22 +112,22 @@ Public NotInheritable Class MessageDialog
     ''' </summary>
     Public Sub ApplyStyle(ByVal style As UIControls.Contracts.Extensions.UIStyle, ByVal cargs() As Object)
         ' Used whenever an entry of cargs is Nothing; Nothing here yields the default Color.
-        Dim objBlack As Color = Nothing
+        Dim defaultColor As Color = Nothing
         Try
             ' cargs needs two or more entries: 0 is the back color, 1 the fore color; a
             ' non-Nothing entry that is not a Color makes the cast throw.
-            Me.BackColor = CType(If(cargs(0) Is Nothing, CType(objBlack, Object), cargs(0)), System.Drawing.Color)
-            Me.ForeColor = CType(If(cargs(1) Is Nothing, CType(objBlack, Object), cargs(1)), System.Drawing.Color)
+            Me.BackColor = CType(If(cargs(0) Is Nothing, CType(defaultColor, Object), cargs(0)), System.Drawing.Color)
+            Me.ForeColor = CType(If(cargs(1) Is Nothing, CType(defaultColor, Object), cargs(1)), System.Drawing.Color)
 
             For Each oControl As Control In Me.Controls
-                oControl.BackColor = CType(If(cargs(0) Is Nothing, CType(objBlack, Object), cargs(0)), System.Drawing.Color)
-                oControl.ForeColor = CType(If(cargs(1) Is Nothing, CType(objBlack, Object), cargs(1)), System.Drawing.Color)
+                oControl.BackColor = CType(If(cargs(0) Is Nothing, CType(defaultColor, Object), cargs(0)), System.Drawing.Color)
+                oControl.ForeColor = CType(If(cargs(1) Is Nothing, CType(defaultColor, Object), cargs(1)), System.Drawing.Color)
 
                 ' Only two levels are coloured: the form's children and their children, such as
                 ' the buttons in m_pnlBottom; deeper controls keep their colours.
                 For Each oContainedControl As Control In oControl.Controls
-                    oContainedControl.BackColor = CType(If(cargs(0) Is Nothing, CType(objBlack, Object), cargs(0)), System.Drawing.Color)
-                    oContainedControl.ForeColor = CType(If(cargs(1) Is Nothing, CType(objBlack, Object), cargs(1)), System.Drawing.Color)
+                    oContainedControl.BackColor = CType(If(cargs(0) Is Nothing, CType(defaultColor, Object), cargs(0)), System.Drawing.Color)
+                    oContainedControl.ForeColor = CType(If(cargs(1) Is Nothing, CType(defaultColor, Object), cargs(1)), System.Drawing.Color)
                 Next
             Next
         Catch

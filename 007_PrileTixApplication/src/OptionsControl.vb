@@ -29,7 +29,7 @@ Public Class OptionsControl
   ''' <summary>
   ''' Ermittelt das ActionBarControl, zu dem das Steuerelement gehört
   ''' </summary>
-  Private Function GetThePrileTixMainWindow() As ActionBarControl
+  Private Function FindActionBarControl() As ActionBarControl
     Try
       Dim curCtrl As Control = Me
 
@@ -91,7 +91,7 @@ Public Class OptionsControl
 
   Private Sub OptionsControlLoad(ByVal sender As Object, ByVal e As System.EventArgs) Handles MyBase.Load
     Try
-      Dim actionBar As ActionBarControl = GetThePrileTixMainWindow()
+      Dim actionBar As ActionBarControl = FindActionBarControl()
       _factory = actionBar.GetObjectFactory()
 
       ' _core must be set before ApplyMessageText, which reads every text through it.

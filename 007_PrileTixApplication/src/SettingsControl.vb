@@ -33,7 +33,7 @@ Public NotInheritable Class SettingsControl
 
 	Private InitDone As Boolean
 
-	Private Splitter As Boolean
+	Private userListVisible As Boolean
 
 #End Region
 
@@ -356,7 +356,7 @@ Public NotInheritable Class SettingsControl
 		Try
 			' Checks are ignored until Load has finished and while the user list panel is
 			' collapsed.
-			If InitDone And Splitter Then
+			If InitDone And userListVisible Then
 				Dim mapping As IMappingExtensions
 				Dim item As ListViewItem = e.Item
 				mapping = item.Tag
@@ -418,15 +418,15 @@ Public NotInheritable Class SettingsControl
 	End Sub
 
 	Private Sub btn_Menu_Click(ByVal sender As Object, ByVal e As EventArgs) Handles btn_Menu.Click
-		' Splitter tracks whether the user list panel is visible, which gates lv_Usr_ItemChecked.
-		Splitter = False
+		' Tracks whether the user list panel is visible, which gates lv_Usr_ItemChecked.
+		userListVisible = False
 		splc_Main.Panel1Collapsed = Not splc_Main.Panel1Collapsed
 		If splc_Main.Panel1Collapsed Then
 			btn_Menu.Text = "Menüs"
-			Splitter = False
+			userListVisible = False
 		Else
 			btn_Menu.Text = "Benutzerliste"
-			Splitter = True
+			userListVisible = True
 
 		End If
 	End Sub

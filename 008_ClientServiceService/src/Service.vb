@@ -60,9 +60,9 @@ Public Class [Service]
             log4net.Config.XmlConfigurator.Configure(New FileInfo(My.Application.Info.DirectoryPath & "\log4net.config"))
 
             'ЗАГРУЗКА  С ПРИМЕНИЕНИЕМ ТОЛЬКО ЗАГРУЖАЕМОГО  ПУТИ
-            Dim bedingungsAssembly As Assembly = LoadAssemblyFrom(System.IO.Path.Combine(My.Application.Info.DirectoryPath, "ClientService.dll"))
+            Dim clientServiceAssembly As Assembly = LoadAssemblyFrom(System.IO.Path.Combine(My.Application.Info.DirectoryPath, "ClientService.dll"))
             ' Creates the Factory type from the loaded assembly by full name, ignoring case.
-            _ObjectFactory = CType(bedingungsAssembly.CreateInstance(GetType(Factory).FullName, True, BindingFlags.CreateInstance, Nothing, Nothing, Nothing, Nothing), ObjectFactory.Contracts.IObjectFactory)
+            _ObjectFactory = CType(clientServiceAssembly.CreateInstance(GetType(Factory).FullName, True, BindingFlags.CreateInstance, Nothing, Nothing, Nothing, Nothing), ObjectFactory.Contracts.IObjectFactory)
 
             ' The ILog mapping and SetFactory come before LoadMappings and every Resolve call
             ' below, which rely on this factory.

@@ -61,8 +61,8 @@ Public Class ObjectCatalog
 			' The catalog node's first attribute holds the semicolon-separated names of the
 			' attributes that templates keep. A node without attributes makes First throw, and the
 			' method returns False.
-			Dim s As String = (From xAttr As XAttribute In objectCatalogParent.Attributes Where Not xAttr Is Nothing).First.Value
-			Dim allowedAttributes As String() = s.Split(New Char() {";"c})
+			Dim allowedAttributeList As String = (From xAttr As XAttribute In objectCatalogParent.Attributes Where Not xAttr Is Nothing).First.Value
+			Dim allowedAttributes As String() = allowedAttributeList.Split(New Char() {";"c})
 
 			Dim q As IEnumerable(Of XElement) = objectCatalogParent.Elements
 			For Each xObject As XElement In q
