@@ -113,26 +113,26 @@ Public Class Server
                 Me._Client = Me._Listener.AcceptTcpClient()
                 Me._Stream = Me._Client.GetStream
                 Dim reader = New StreamReader(_Stream)
-                Dim tinc = reader.ReadLine
-                If tinc IsNot Nothing AndAlso tinc.Length > 0 Then
-                    Dim sCh = tinc.IndexOf("$$$$$$")
-                    Dim inc As String = String.Empty
+                Dim receivedLine = reader.ReadLine
+                If receivedLine IsNot Nothing AndAlso receivedLine.Length > 0 Then
+                    Dim separatorIndex = receivedLine.IndexOf("$$$$$$")
+                    Dim payload As String = String.Empty
                     Dim type As Integer = 0
-                    If sCh > 0 Then
-                        Integer.TryParse(tinc.Substring(0, sCh), type)
-                        inc = tinc.Substring(sCh + 6)
+                    If separatorIndex > 0 Then
+                        Integer.TryParse(receivedLine.Substring(0, separatorIndex), type)
+                        payload = receivedLine.Substring(separatorIndex + 6)
                     Else
-                        inc = tinc
+                        payload = receivedLine
                     End If
 
-                    RaiseEvent RecievedMessage(type, inc)
-                    If Not String.IsNullOrEmpty(inc) Then
+                    RaiseEvent RecievedMessage(type, payload)
+                    If Not String.IsNullOrEmpty(payload) Then
                         Try
                             If Me._Stream.CanWrite Then
                                 Me._Stream.Flush()
                                 Try
                                     Using writer = New StreamWriter(_Stream)
-                                        writer.WriteLine(inc)
+                                        writer.WriteLine(payload)
                                         writer.Flush()
                                     End Using
                                 Catch ex As Exception
