@@ -42,21 +42,21 @@ Module Program
                     ' An empty reply means no applications remain registered with the service.
                     If String.IsNullOrEmpty(rc) Then
                         ' Holds whether to uninstall; silent runs uninstall without asking.
-                        Dim silent As Boolean = True
+                        Dim confirmUninstall As Boolean = True
                         If Not _Options.Silent Then
-                            silent = MsgBox("ELVATOR LicenseService deinstallieren ?", vbOKCancel, "ELVATOR LicenseService") = MsgBoxResult.Ok
+                            confirmUninstall = MsgBox("ELVATOR LicenseService deinstallieren ?", vbOKCancel, "ELVATOR LicenseService") = MsgBoxResult.Ok
                         End If
-                        If silent Then
+                        If confirmUninstall Then
                             ' A port above zero only arises from reading the config file, so
                             ' _ConfigFile is always set here.
                             Dim uninstaller As New FileInfo(Path.Combine(Path.GetDirectoryName(_ConfigFile.FullName), "Uninstall.exe"))
                             Dim info As New ProcessStartInfo
-                            Dim server As New Process
+                            Dim uninstallProcess As New Process
                             info.FileName = uninstaller.FullName
                             info.UseShellExecute = True
                             info.WindowStyle = ProcessWindowStyle.Hidden
-                            server.StartInfo = info
-                            server.Start()
+                            uninstallProcess.StartInfo = info
+                            uninstallProcess.Start()
                         End If
                     End If
                 End Using
