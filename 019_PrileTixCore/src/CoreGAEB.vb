@@ -61,16 +61,16 @@ Partial Public Class Core
 
         Public Function GetItemTypeLongName(ByVal shortName As String, ByVal appendCode As Boolean) As String Implements PrileTix.Contracts.ICore.IGAEB.GetItemTypeLongName
             Try
-                Dim ost As String = GetItemTypeLongName(shortName)
+                Dim longName As String = GetItemTypeLongName(shortName)
 
                 If appendCode = True Then
                     ' Prefixes the code, e.g. "LV101: " followed by the text. An empty code gets
                     ' no separator. A Nothing code throws here, and the method then returns an
                     ' empty string.
-                    ost = shortName & If(shortName.Length > 0, ": ", String.Empty) & ost
+                    longName = shortName & If(shortName.Length > 0, ": ", String.Empty) & longName
                 End If
 
-                Return ost
+                Return longName
             Catch ex As Exception
                 _log.Debug(ex)
             End Try

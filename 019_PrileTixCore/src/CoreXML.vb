@@ -111,14 +111,14 @@ Partial Public Class Core
             ' ReadToFollowing matches the qualified name and also counts nested occurrences.
             ' Returning Nothing as Long gives 0, so a failure looks like no match.
             Try
-                Dim ect As Long = 0
+                Dim count As Long = 0
 
                 Using rdr As XmlReader = xDoc.CreateReader()
                     While rdr.ReadToFollowing(countThisElem)
-                        ect += 1
+                        count += 1
                     End While
                 End Using
-                Return ect
+                Return count
             Catch
             End Try
             Return Nothing
@@ -133,7 +133,7 @@ Partial Public Class Core
         ''' <remarks></remarks>
         Public Function CountByName(ByVal xDoc As XDocument, ByVal ParamArray countThisElems() As String) As Long Implements IXML.CountByName
             Try
-                Dim ect As Long = 0
+                Dim count As Long = 0
 
                 Using rdr As XmlReader = xDoc.CreateReader()
                     While rdr.Read()
@@ -141,12 +141,12 @@ Partial Public Class Core
                         ' Enumerable.Contains compares ordinally, so case matters here despite
                         ' Option Compare Text.
                         If rdr.NodeType = XmlNodeType.Element AndAlso countThisElems.Contains(rdr.LocalName) Then
-                            ect += 1
+                            count += 1
                         End If
 
                     End While
                 End Using
-                Return ect
+                Return count
             Catch
             End Try
             Return Nothing
@@ -166,19 +166,19 @@ Partial Public Class Core
             ' siblings of that name. Same-named elements nested below those are not counted.
             ' Failures give 0.
             Try
-                Dim ect As Long = 0
+                Dim count As Long = 0
 
                 Using rdr As XmlReader = xDoc.CreateReader()
                     While rdr.ReadToFollowing(parent)
                         If rdr.ReadToDescendant(child) Then
-                            ect += 1
+                            count += 1
                             While rdr.ReadToNextSibling(child)
-                                ect += 1
+                                count += 1
                             End While
                         End If
                     End While
                 End Using
-                Return ect
+                Return count
             Catch
             End Try
             Return Nothing

@@ -208,11 +208,11 @@ Public Class Reader
                 While nodeEnum.MoveNext
                     node = DirectCast(nodeEnum.Current, XmlNode)
                     If TypeOf node Is XmlElement Then
-                        Dim childVal As XmlElement = node
+                        Dim childElement As XmlElement = node
                         ' An element without the identifier attribute gets the key String.Empty,
                         ' so all such elements collapse into one entry.
-                        Dim key As String = GetElementAttributeByName(childVal, pvtUniqueIdent)
-                        Dim value As String = GetElementAttributeByName(childVal, My.Resources.XMLAttributes.ValueAttrName)
+                        Dim key As String = GetElementAttributeByName(childElement, pvtUniqueIdent)
+                        Dim value As String = GetElementAttributeByName(childElement, My.Resources.XMLAttributes.ValueAttrName)
                         ' Within a section, the later element replaces an earlier one whose key
                         ' has the same spelling. Keys that differ only in case are kept as
                         ' separate entries.
@@ -265,18 +265,18 @@ Public Class Reader
                         node = nodeEnum.Current
                         If TypeOf node Is XmlElement Then
                             Dim hasError As Boolean = False
-                            Dim childVal As XmlElement = node
-                            key = GetElementAttributeByName(childVal, pvtUniqueIdent)
-                            Dim typeString As String = GetElementAttributeByName(childVal, My.Resources.XMLAttributes.ValueTypeAttrName)
-                            Dim valueString As String = GetElementAttributeByName(childVal, My.Resources.XMLAttributes.ValueAttrName)
+                            Dim childElement As XmlElement = node
+                            key = GetElementAttributeByName(childElement, pvtUniqueIdent)
+                            Dim typeString As String = GetElementAttributeByName(childElement, My.Resources.XMLAttributes.ValueTypeAttrName)
+                            Dim valueString As String = GetElementAttributeByName(childElement, My.Resources.XMLAttributes.ValueAttrName)
                             value = Me.ConvertCfgString(typeString, valueString, hasError)
                             ' Values that fail conversion are left out of the dictionary and only
                             ' reported to the handler. A later GetValue(Of T) for that key
                             ' therefore takes the failure path.
                             If hasError = False Then
-                                Dim kvp As Tuple(Of Object, Type) = New Tuple(Of Object, Type)(value, value.GetType)
+                                Dim typedValue As Tuple(Of Object, Type) = New Tuple(Of Object, Type)(value, value.GetType)
                                 If pvtDictWithType.ContainsKey(key) Then pvtDictWithType.Remove(key)
-                                pvtDictWithType.Add(key, kvp)
+                                pvtDictWithType.Add(key, typedValue)
                             Else
                                 If pvtexceptionHandler IsNot Nothing Then
                                     pvtexceptionHandler.Invoke(New ArgumentException(String.Format(My.Resources.ExceptionMessages.ValueValidationError, key, If(pvtConfigFile IsNot Nothing, pvtConfigFile.FullName, String.Empty), valueString)))

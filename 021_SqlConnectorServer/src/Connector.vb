@@ -58,7 +58,7 @@ Public Class Connector
         Return _instancesinfo
     End Function
 
-    Private Function _test(dataSource As String, initialCatalog As String, integratedSecurity As Boolean, userId As String, password As String) As SqlConnection
+    Private Function CreateVerifiedConnection(dataSource As String, initialCatalog As String, integratedSecurity As Boolean, userId As String, password As String) As SqlConnection
         Dim sqlconn As SqlConnection = Nothing
         Try
             Dim sqlstringbuilder As New SqlConnectionStringBuilder()
@@ -95,7 +95,7 @@ Public Class Connector
         Try
 
             Dim sqlstringbuilder As New SqlConnectionStringBuilder(connection)
-            _connection = _test(sqlstringbuilder.DataSource, sqlstringbuilder.InitialCatalog, sqlstringbuilder.IntegratedSecurity, sqlstringbuilder.UserID, sqlstringbuilder.Password)
+            _connection = CreateVerifiedConnection(sqlstringbuilder.DataSource, sqlstringbuilder.InitialCatalog, sqlstringbuilder.IntegratedSecurity, sqlstringbuilder.UserID, sqlstringbuilder.Password)
         Catch
             _connection = Nothing
             Throw
@@ -109,7 +109,7 @@ Public Class Connector
         Try
 
             Dim sqlstringbuilder As SqlConnectionStringBuilder = connection
-            _connection = _test(sqlstringbuilder.DataSource, sqlstringbuilder.InitialCatalog, sqlstringbuilder.IntegratedSecurity, sqlstringbuilder.UserID, sqlstringbuilder.Password)
+            _connection = CreateVerifiedConnection(sqlstringbuilder.DataSource, sqlstringbuilder.InitialCatalog, sqlstringbuilder.IntegratedSecurity, sqlstringbuilder.UserID, sqlstringbuilder.Password)
 
         Catch
             _connection = Nothing

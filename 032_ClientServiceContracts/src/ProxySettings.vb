@@ -35,7 +35,7 @@ Public Class ProxySettings
       ' HostName and Port keep their previous values.
       Try
         Dim uri = New exUri(value)
-        _HostName = uri.Host.ToString
+        _HostName = uri.Host
         _Port = uri.Port
       Catch
       End Try
