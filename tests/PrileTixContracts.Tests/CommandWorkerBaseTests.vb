@@ -15,12 +15,14 @@ Public Class CommandWorkerBaseTests
 
         Public Calls As Integer
         Public ReadOnly Gate As New ManualResetEvent(True)
+        Public ReadOnly Entered As New ManualResetEvent(False)
 
         Public Sub New()
             MyBase.New(Nothing, Nothing)
         End Sub
 
         Public Overrides Sub Work(sender As Object, e As DoWorkEventArgs)
+            Entered.Set()
             Gate.WaitOne()
             e.Result = Interlocked.Increment(Calls)
         End Sub
@@ -63,6 +65,8 @@ Public Class CommandWorkerBaseTests
 
         worker.Gate.Reset()
         cmd.RunWorkerAsync()
+        ' Refused while Work runs (once DoWork has begun).
+        Assert.True(worker.Entered.WaitOne(10000))
         Assert.Throws(Of InvalidOperationException)(Sub() cmd.RunWorkerAsync())
         worker.Gate.Set()
         Assert.True(done.WaitOne(10000))
