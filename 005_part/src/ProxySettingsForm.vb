@@ -78,11 +78,10 @@ Public NotInheritable Class ProxySettingsForm
                 HostTextBox.Focus()
                 HostTextBox.Select()
             End If
-        Catch
-        Finally
-            ' This runs even when loading throws, since the empty Catch discards the error; the
-            ' call blocks until the dialog closes.
+            ' The call blocks until the dialog closes.
             Me.ShowDialog()
+        Catch
+            Throw
         End Try
     End Sub
 

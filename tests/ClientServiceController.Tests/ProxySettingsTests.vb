@@ -58,4 +58,17 @@ Public Class ProxySettingsTests
         Assert.Equal(3128, proxy.Port)
     End Sub
 
+    <Fact>
+    Public Sub SettingsOfAnotherTypeAreRefusedAndNoDialogOpens()
+        Dim opened = False
+        Using form As New ProxySettingsForm
+            AddHandler form.Shown, Sub()
+                                       opened = True
+                                       form.Close()
+                                   End Sub
+            Assert.Throws(Of InvalidCastException)(Sub() form.LoadSettings(New Object(), True))
+        End Using
+        Assert.False(opened)
+    End Sub
+
 End Class
