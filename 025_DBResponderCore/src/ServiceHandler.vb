@@ -323,7 +323,7 @@ out:
 
                 End If
                 If InStr(RequestID, "|") > 0 Then
-                    Dim targetID As String = RequestID.Split(":"c)(1)
+                    Dim targetID As String = RequestID.Split("|"c)(1)
                     Dim userByTargetID As String = Me.getUserByExternalID(targetID)
                     result = responseSTR & "|" & userByTargetID
                 Else

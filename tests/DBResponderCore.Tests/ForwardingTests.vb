@@ -78,6 +78,11 @@ Public Class ForwardingTests
             m = NextMessage()
             Assert.Equal(3003, m.type)
             Assert.Equal("4711", m.data)
+            ' A caller of the Response operation itself: a request ID with its target
+            ' (requestID|targetID) gets the target's user appended.
+            Dim channel = New ServiceModel.ChannelFactory(Of DBResponder.Contracts.IDBResponder)(New ServiceModel.BasicHttpBinding(), New ServiceModel.EndpointAddress(serviceAddress)).CreateChannel()
+            Assert.Equal("DOC 4712|T7|T7", channel.Response("4712|T7"))
+            Assert.Equal("4712|T7", NextMessage().data)
 
             ' Other types and messages pass through unchanged.
             Assert.Equal("DOC x", client.SendRequest(3003, "x"))
