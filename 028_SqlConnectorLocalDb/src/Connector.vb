@@ -48,7 +48,7 @@ Public Class Connector
             'Create connection
             Dim m_connectionStringBuilder As New SqlConnectionStringBuilder
             'Data source
-            m_connectionStringBuilder.DataSource = "(localdb)\" + dataSource
+            m_connectionStringBuilder.DataSource = If(dataSource.StartsWith("(localdb)\", StringComparison.OrdinalIgnoreCase), dataSource, "(localdb)\" + dataSource)
             'Database file path
             m_connectionStringBuilder.AttachDBFilename = attachDBFilename
             'Windows integrated security
@@ -58,9 +58,8 @@ Public Class Connector
             'Password
             m_connectionStringBuilder.Password = password
 
-            ' dataSource must be the bare instance name, because the "(localdb)\" prefix is added
-            ' above. For example, "MSSQLLocalDB" becomes "(localdb)\MSSQLLocalDB", and a value
-            ' that already has the prefix gets it twice.
+            ' The "(localdb)\" prefix is added above where dataSource lacks it, so "MSSQLLocalDB"
+            ' and "(localdb)\MSSQLLocalDB" both become "(localdb)\MSSQLLocalDB".
             result = New SqlConnection(m_connectionStringBuilder.ConnectionString)
             'Open connection
             result.Open()
