@@ -66,7 +66,7 @@ Public Class Entities
         Using sqlCommand As New SqlCommand("Select * From sys.tables Where Name In ('settings')", connection)
             Dim tableName = sqlCommand.ExecuteScalar()
             If tableName Is Nothing Then
-                sqlCommand.CommandText = "CREATE TABLE Settings (Id UniqueIdentifier NOT NULL DEFAULT NEWSEQUENTIALID() PRIMARY KEY, Kind nvarchar(250) NULL, Description nvarchar(250) NULL, Partition nvarchar(max) NULL, StoreTime datetime, AccessTime datetime, [Key] nvarchar(max)  NULL, [Value] nvarchar(max) NULL)"
+                sqlCommand.CommandText = "CREATE TABLE Settings (Id bigint IDENTITY NOT NULL PRIMARY KEY, Kind nvarchar(250) NULL, Description nvarchar(250) NULL, Partition nvarchar(128) NULL, StoreTime datetime, AccessTime datetime, [Key] nvarchar(128)  NULL, [Value] nvarchar(max) NULL)"
                 sqlCommand.ExecuteNonQuery()
                 sqlCommand.CommandText = "CREATE NONCLUSTERED INDEX IDX_Key_Partition ON Settings ([Key], Partition)"
                 sqlCommand.ExecuteNonQuery()
