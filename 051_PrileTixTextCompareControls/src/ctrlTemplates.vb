@@ -1263,8 +1263,8 @@ Public Class ctrlTemplates
             With MyBindings
                 ' These strings are the bound template properties and do not follow the
                 ' control names. Match them by property, not by checkbox label.
-                .AddOptionGroup(Me.optDiffMethod, "WeightMethod", 0)
-                .AddOptionGroup(Me.optWeighting, "WeightTextLength", 4)
+                .AddOptionGroup(Me.optDiffMethod, "CompareMethod", 0)
+                .AddOptionGroup(Me.optWeighting, "WeightMethod", 4)
                 .AddCheckBox(Me.chkLcsOptimizationTextLength, "LogLevenshtein", False)
                 .AddCheckBox(Me.chkOptimizationTextLength, "Levenshtein", False)
                 .AddCheckBox(Me.chkOptimizationNone, "MoveObjects", False)
