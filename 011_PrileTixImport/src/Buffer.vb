@@ -45,13 +45,14 @@ Public Class Buffer
             Me._objectFactory = factory
             'set interface
             Me._importer = Me._objectFactory.Resolve(Of PrileTix.Import.Contracts.IImport)(Consts.IFACE_GAEB_IMPORT, factory)
-            ' If the importer does not implement IPlugin, this cast throws. The catch then
-            ' skips the progress trigger as well, leaving both fields Nothing.
+            ' If the importer does not implement IPlugin, this cast throws, and the error is passed
+            ' on, since loading needs the plugin.
             Me._plugin = CType(Me._importer, PrileTix.Contracts.IPlugin)
 
             Me._progressTrigger = Me._objectFactory.Resolve(Of PrileTix.Contracts.IProgressTrigger)(Consts.IFACE_PROGRESS_TRIGGER)
         Catch
-            ' just ignore errors here, because an implementation could miss the plugin interface
+            ' Only a missing progress trigger is ignored here.
+            If Me._plugin Is Nothing Then Throw
         End Try
     End Sub
     ''' <summary>Filename</summary>
