@@ -437,7 +437,9 @@ Partial Public Class Template
     End Function
 
     Public Function OrigValues() As System.Collections.Generic.IDictionary(Of String, Object) Implements Contracts.ITemplate.OrigValues
-        Return Me.ChangeTracker.OrigValues
+        If (Not (ChangeTracker Is Nothing)) Then Return ChangeTracker.OrigValues
+
+        Return Nothing
     End Function
 
 #End Region
