@@ -189,7 +189,7 @@ Public Class Connector
 
     ''' <summary>
     ''' With no active transaction this does nothing. The transaction is cleared before the
-    ''' connection is closed.
+    ''' connection is closed, also when Commit fails, so that a later BeginTransaction can start.
     ''' </summary>
     Public Sub CommitTransaction() Implements ISqlConnector.CommitTransaction
         Try
@@ -199,6 +199,9 @@ Public Class Connector
                 _connection.Close()
             End If
         Catch
+            ' Closing the connection rolls back what the failed Commit left open.
+            SqlHelper.Transaction = Nothing
+            _connection.Close()
             Throw
         End Try
     End Sub

@@ -166,7 +166,7 @@ Public Class Connector
     Public Sub CommitTransaction() Implements ISqlConnector.CommitTransaction
         Try
             ' When no transaction is running, nothing happens. If Commit throws, the transaction
-            ' stays set and the connection stays open, so RollbackTransaction can still be called.
+            ' is cleared and the connection closed as well, which rolls back what was left open.
             If SqlHelper.Transaction IsNot Nothing Then
                 'Commit transaction
                 SqlHelper.Transaction.Commit()
@@ -176,6 +176,8 @@ Public Class Connector
                 _connection.Close()
             End If
         Catch
+            SqlHelper.Transaction = Nothing
+            _connection.Close()
             Throw
         End Try
     End Sub
