@@ -43,7 +43,7 @@ Public Class ForwardingTests
 
     <Fact>
     Public Sub ResponderHostForwardsRequestsThroughTheConnectorToItsHost()
-        Dim connectorAddress As New Uri(String.Format("net.tcp://127.0.0.1:{0}/Connector", FreePort()))
+        Dim connectorAddress As New Uri(String.Format("http://127.0.0.1:{0}/Connector", FreePort()))
         Dim serviceAddress As New Uri(String.Format("http://127.0.0.1:{0}/DBResponder", FreePort()))
         Dim connectorHost As New WCFConnector.Core.Host(connectorAddress, AddressOf OnConnectorMessage, AddressOf OnConnectorError)
         Dim responderHost As New DBResponder.Core.ServiceHost(serviceAddress, connectorAddress, AddressOf OnResponderError, connectorTimeOut:=10000)
@@ -80,8 +80,9 @@ Public Class ForwardingTests
             Assert.Equal("4711", m.data)
             ' A caller of the Response operation itself: a request ID with its target
             ' (requestID|targetID) gets the target's user appended.
-            Dim channel = New ServiceModel.ChannelFactory(Of DBResponder.Contracts.IDBResponder)(New ServiceModel.BasicHttpBinding(), New ServiceModel.EndpointAddress(serviceAddress)).CreateChannel()
-            Assert.Equal("DOC 4712|T7|T7", channel.Response("4712|T7"))
+            Dim channels As New ServiceModel.ChannelFactory(Of DBResponder.Contracts.IDBResponder)(New ServiceModel.BasicHttpBinding(), New ServiceModel.EndpointAddress(serviceAddress))
+            Assert.Equal("DOC 4712|T7|T7", channels.CreateChannel().Response("4712|T7"))
+            channels.Close()
             Assert.Equal("4712|T7", NextMessage().data)
 
             ' Other types and messages pass through unchanged.
